@@ -1,0 +1,370 @@
+Imports System.ComponentModel
+
+Imports ProjectGooManager
+Imports Xceed.Wpf.DataGrid
+
+Partial Public Class MainPane
+    Inherits System.Windows.Window
+
+    'Define class level variables/objects
+    Private _projects As List(Of String)
+    Private _resources As List(Of ResourceItem)
+    Private _tasks As List(Of TaskItem)
+    Private _statusBarText As String
+
+    ''' <summary>
+    ''' The Handles clauses in this class bind only to WithEvents fields, so a control whose events
+    ''' are handled here must stay declared WithEvents under the same name.
+    ''' </summary>
+    Friend WithEvents helpPopUp As System.Windows.Controls.Primitives.Popup
+    Friend WithEvents helpImage As System.Windows.Controls.Image
+    Friend WithEvents helpTextBlock As System.Windows.Controls.TextBlock
+    Friend WithEvents entityTabControl As System.Windows.Controls.TabControl
+    Friend WithEvents assignmentTabItem As System.Windows.Controls.TabItem
+    Friend WithEvents assignmentTabItemImage As System.Windows.Controls.Image
+    Friend WithEvents assignmentTabItemTextBlock As System.Windows.Controls.TextBlock
+    Friend WithEvents assignmentLayoutGrid As System.Windows.Controls.Grid
+    Friend WithEvents assignmentsTabToolBar As System.Windows.Controls.ToolBar
+    Friend WithEvents proposeScheduleChangeToolBarButton As System.Windows.Controls.Button
+    Friend WithEvents discussAssignmentToolBarButton As System.Windows.Controls.Button
+    Friend WithEvents assignmentsDataGridControl As Xceed.Wpf.DataGrid.DataGridControl
+    Friend WithEvents assignmentFormGroupBox As System.Windows.Controls.GroupBox
+    Friend WithEvents editAssignmentButton As System.Windows.Controls.Button
+    Friend WithEvents saveAssignmentButton As System.Windows.Controls.Button
+    Friend WithEvents cancelAssignmentButton As System.Windows.Controls.Button
+    Friend WithEvents estTotalWorkAssignmentTextBox As System.Windows.Controls.TextBox
+    Friend WithEvents actTotalWorkAssignmentTextBox As System.Windows.Controls.TextBox
+    Friend WithEvents latestRemainingWorkTextBox As System.Windows.Controls.TextBox
+    Friend WithEvents estTotalWorkAssignmentLabel As System.Windows.Controls.Label
+    Friend WithEvents actTotalWorkAssignmentLabel As System.Windows.Controls.Label
+    Friend WithEvents latestRemainingWorkLabel As System.Windows.Controls.Label
+    Friend WithEvents pendingPercentCompleteLabel As System.Windows.Controls.Label
+    Friend WithEvents pendingPercentCompleteTextBox As System.Windows.Controls.TextBox
+    Friend WithEvents pendingActualWorkLabel As System.Windows.Controls.Label
+    Friend WithEvents pendingActualWorkTextBox As System.Windows.Controls.TextBox
+    Friend WithEvents pendingRemainingWorkLabel As System.Windows.Controls.Label
+    Friend WithEvents pendingRemainingWorkTextBox As System.Windows.Controls.TextBox
+    Friend WithEvents latestPercentCompleteTextBox As System.Windows.Controls.TextBox
+    Friend WithEvents latestPercentCompleteLabel As System.Windows.Controls.Label
+    Friend WithEvents lastPublishDateLabel As System.Windows.Controls.Label
+    Friend WithEvents assignmentsStatusBar As System.Windows.Controls.Primitives.StatusBar
+    Friend WithEvents assignmentsStatusBarItem As System.Windows.Controls.Primitives.StatusBarItem
+    Friend WithEvents assignmentsStatusBarTextBlock As System.Windows.Controls.TextBlock
+    Friend WithEvents defectTabItem As System.Windows.Controls.TabItem
+    Friend WithEvents defectTabItemImage As System.Windows.Controls.Image
+    Friend WithEvents defectTabItemTextBlock As System.Windows.Controls.TextBlock
+    Friend WithEvents defectLayoutGrid As System.Windows.Controls.Grid
+    Friend WithEvents defectsToolBar As System.Windows.Controls.ToolBar
+    Friend WithEvents newDefectToolBarButton As System.Windows.Controls.Button
+    Friend WithEvents editDefectsToolBarButton As System.Windows.Controls.Button
+    Friend WithEvents discussDefectsToolBarButton As System.Windows.Controls.Button
+    Friend WithEvents defectsDataGridControl As Xceed.Wpf.DataGrid.DataGridControl
+    Friend WithEvents defectFormGroupBox As System.Windows.Controls.GroupBox
+    Friend WithEvents editDefectButton As System.Windows.Controls.Button
+    Friend WithEvents saveDefectButton As System.Windows.Controls.Button
+    Friend WithEvents cancelDefectButton As System.Windows.Controls.Button
+    Friend WithEvents defectStatusLabel As System.Windows.Controls.Label
+    Friend WithEvents defectStatusComboBox As System.Windows.Controls.ComboBox
+    Friend WithEvents defectAssignedToLabel As System.Windows.Controls.Label
+    Friend WithEvents defectAssignedToComboBox As System.Windows.Controls.ComboBox
+    Friend WithEvents defectReproducibilityLabel As System.Windows.Controls.Label
+    Friend WithEvents defectReproducibilityComboBox As System.Windows.Controls.ComboBox
+    Friend WithEvents defectSeverityLabel As System.Windows.Controls.Label
+    Friend WithEvents defectSeverityComboBox As System.Windows.Controls.ComboBox
+    Friend WithEvents defectAdditionalInfoTextBox As System.Windows.Controls.TextBox
+    Friend WithEvents defectAdditionalInfoLabel As System.Windows.Controls.Label
+    Friend WithEvents defectsStatusBar As System.Windows.Controls.Primitives.StatusBar
+    Friend WithEvents defectsStatusBarItem As System.Windows.Controls.Primitives.StatusBarItem
+    Friend WithEvents defectsStatusBarTextBlock As System.Windows.Controls.TextBlock
+    Friend WithEvents issueTabItem As System.Windows.Controls.TabItem
+    Friend WithEvents issueTabItemImage As System.Windows.Controls.Image
+    Friend WithEvents issueTabItemTextBlock As System.Windows.Controls.TextBlock
+    Friend WithEvents issueLayoutGrid As System.Windows.Controls.Grid
+    Friend WithEvents issuesToolBar As System.Windows.Controls.ToolBar
+    Friend WithEvents newIssueToolBarButton As System.Windows.Controls.Button
+    Friend WithEvents editIssueToolBarButton As System.Windows.Controls.Button
+    Friend WithEvents discussIssuesToolBarButton As System.Windows.Controls.Button
+    Friend WithEvents issuesDataGridControl As Xceed.Wpf.DataGrid.DataGridControl
+    Friend WithEvents issueFormGroupBox As System.Windows.Controls.GroupBox
+    Friend WithEvents editIssueButton As System.Windows.Controls.Button
+    Friend WithEvents saveIssueButton As System.Windows.Controls.Button
+    Friend WithEvents cancelIssueButton As System.Windows.Controls.Button
+    Friend WithEvents issueStatusLabel As System.Windows.Controls.Label
+    Friend WithEvents issueStatusComboBox As System.Windows.Controls.ComboBox
+    Friend WithEvents issueOwnerLabel As System.Windows.Controls.Label
+    Friend WithEvents issueOwnerComboBox As System.Windows.Controls.ComboBox
+    Friend WithEvents issueDiscussionLabel As System.Windows.Controls.Label
+    Friend WithEvents issueDiscussionTextBox As System.Windows.Controls.TextBox
+    Friend WithEvents issueResolutionLabel As System.Windows.Controls.Label
+    Friend WithEvents issueResolutionTextBox As System.Windows.Controls.TextBox
+    Friend WithEvents issuesStatusBar As System.Windows.Controls.Primitives.StatusBar
+    Friend WithEvents issuesStatusBarItem As System.Windows.Controls.Primitives.StatusBarItem
+    Friend WithEvents issuesStatusBarTextBlock As System.Windows.Controls.TextBlock
+    Friend WithEvents riskTabItem As System.Windows.Controls.TabItem
+    Friend WithEvents riskTabItemImage As System.Windows.Controls.Image
+    Friend WithEvents riskTabItemTextBlock As System.Windows.Controls.TextBlock
+    Friend WithEvents riskLayoutGrid As System.Windows.Controls.Grid
+    Friend WithEvents risksToolBar As System.Windows.Controls.ToolBar
+    Friend WithEvents newRiskToolBarButton As System.Windows.Controls.Button
+    Friend WithEvents editRiskToolBarButton As System.Windows.Controls.Button
+    Friend WithEvents discussRisksToolBarButton As System.Windows.Controls.Button
+    Friend WithEvents risksDataGridControl As Xceed.Wpf.DataGrid.DataGridControl
+    Friend WithEvents riskFormGroupBox As System.Windows.Controls.GroupBox
+    Friend WithEvents editRiskButton As System.Windows.Controls.Button
+    Friend WithEvents saveRiskButton As System.Windows.Controls.Button
+    Friend WithEvents cancelRiskButton As System.Windows.Controls.Button
+    Friend WithEvents riskStatusLabel As System.Windows.Controls.Label
+    Friend WithEvents riskStatusComboBox As System.Windows.Controls.ComboBox
+    Friend WithEvents riskOwnerLabel As System.Windows.Controls.Label
+    Friend WithEvents riskOwnerComboBox As System.Windows.Controls.ComboBox
+    Friend WithEvents riskDescriptionLabel As System.Windows.Controls.Label
+    Friend WithEvents riskDescriptionTextBox As System.Windows.Controls.TextBox
+    Friend WithEvents riskMitigationLabel As System.Windows.Controls.Label
+    Friend WithEvents riskMitigationTextBox As System.Windows.Controls.TextBox
+    Friend WithEvents risksStatusBar As System.Windows.Controls.Primitives.StatusBar
+    Friend WithEvents risksStatusBarItem As System.Windows.Controls.Primitives.StatusBarItem
+    Friend WithEvents risksStatusBarTextBlock As System.Windows.Controls.TextBlock
+    Friend WithEvents documentTabItem As System.Windows.Controls.TabItem
+    Friend WithEvents documentTabItemImage As System.Windows.Controls.Image
+    Friend WithEvents documentTabItemTextBlock As System.Windows.Controls.TextBlock
+    Friend WithEvents documentLayoutGrid As System.Windows.Controls.Grid
+    Friend WithEvents documentsToolBar As System.Windows.Controls.ToolBar
+    Friend WithEvents openDocumentToolBarButton As System.Windows.Controls.Button
+    Friend WithEvents discussDocumentsToolBarButton As System.Windows.Controls.Button
+    Friend WithEvents documentsDataGridControl As Xceed.Wpf.DataGrid.DataGridControl
+    Friend WithEvents documentsStatusBar As System.Windows.Controls.Primitives.StatusBar
+    Friend WithEvents documentsStatusBarItem As System.Windows.Controls.Primitives.StatusBarItem
+    Friend WithEvents documentsStatusBarTextBlock As System.Windows.Controls.TextBlock
+    Friend WithEvents mainPaneMenu As System.Windows.Controls.Menu
+    Friend WithEvents fileMenuItem As System.Windows.Controls.MenuItem
+    Friend WithEvents signInMenuItem As System.Windows.Controls.MenuItem
+    Friend WithEvents signOutMenuItem As System.Windows.Controls.MenuItem
+    Friend WithEvents exitMenuItem As System.Windows.Controls.MenuItem
+    Friend WithEvents toolsMenuItem As System.Windows.Controls.MenuItem
+    Friend WithEvents viewScheduleChangesMenuItem As System.Windows.Controls.MenuItem
+    Friend WithEvents viewAllDefectsMenuItem As System.Windows.Controls.MenuItem
+    Friend WithEvents viewAllIssuesMenuItem As System.Windows.Controls.MenuItem
+    Friend WithEvents viewAllRisksMenuItem As System.Windows.Controls.MenuItem
+    Friend WithEvents helpMenuItem As System.Windows.Controls.MenuItem
+    Friend WithEvents helpTutorialModeMenuItem As System.Windows.Controls.MenuItem
+    Friend WithEvents onlineUserDocMenuItem As System.Windows.Controls.MenuItem
+    Friend WithEvents checkForUpdatesMenuItem As System.Windows.Controls.MenuItem
+    Friend WithEvents aboutProjectGooMenuItem As System.Windows.Controls.MenuItem
+
+#Region "Subs"
+
+    ''' <summary>
+    ''' Grouping and sorting are set once here and are not changed when a grid's ItemsSource is
+    ''' replaced at sign-in or cleared at sign-out.
+    ''' </summary>
+    Public Sub New()
+
+        InitializeComponent()
+
+        'create a new data group description
+        Dim grouping As New DataGridGroupDescription()
+
+        'specify the group by in this case Name regardless of the column header
+        grouping.PropertyName = "ProjectName"
+
+        'create a new data group description for the defect, issue, risk, and Document data grids
+        Dim groupingTwo As New DataGridGroupDescription()
+
+        'specify the group by in this case Name regardless of the column header
+        groupingTwo.PropertyName = "projName"
+
+        ' The same groupingTwo instance is also added to the defects, issues, risks and documents
+        ' grids below, so those four share one group description while the assignments grid has
+        ' its own.
+        assignmentsDataGridControl.Items.GroupDescriptions.Add(grouping)
+
+        'add grouping descriptions for the defects, issues, risk, and documents data grids based on projName
+        defectsDataGridControl.Items.GroupDescriptions.Add(groupingTwo)
+
+        ' Grouping matches on the property name only, so the items bound to these grids must
+        ' expose "projName" while assignment items must expose "ProjectName"; a mismatch in either
+        ' spelling leaves that grid without project groups.
+        issuesDataGridControl.Items.GroupDescriptions.Add(groupingTwo)
+
+        risksDataGridControl.Items.GroupDescriptions.Add(groupingTwo)
+
+        documentsDataGridControl.Items.GroupDescriptions.Add(groupingTwo)
+
+        'add a sorting description for the assignment data grid
+        Dim sortDescriptionAssignment As New System.ComponentModel.SortDescription()
+        ' With a group description in place, this sort orders rows by StartTime inside each
+        ' project group rather than across the whole grid.
+        sortDescriptionAssignment.PropertyName = "StartTime"
+        sortDescriptionAssignment.Direction = System.ComponentModel.ListSortDirection.Ascending
+        assignmentsDataGridControl.Items.SortDescriptions.Add(sortDescriptionAssignment)
+
+        ' The window shows itself at the end of construction, so creating a MainPane is enough to
+        ' display it and the caller must not expect to call Show first.
+        Me.Show()
+
+    End Sub 'New
+
+    Private Sub signInMenuItem_Click(ByVal sender As System.Object, _
+            ByVal e As System.Windows.RoutedEventArgs) _
+            Handles signInMenuItem.Click
+
+        Dim signInDialog As New SignIn
+        ' ShowDialog blocks until the dialog has closed and Closed is raised before it returns, so
+        ' the handler has to be attached before this call or it would never run.
+        AddHandler signInDialog.Closed, AddressOf SignInClosed
+
+        signInDialog.ShowDialog()
+
+    End Sub
+
+    Private Sub signOutMenuItem_Click(ByVal sender As System.Object, _
+            ByVal e As System.Windows.RoutedEventArgs) _
+            Handles signOutMenuItem.Click
+
+        'set the itemssource of the five data grid controls to no items
+        assignmentsDataGridControl.ItemsSource = Nothing
+        ' Clearing the sources empties the grids but leaves the _projects list as it was.
+        defectsDataGridControl.ItemsSource = Nothing
+        issuesDataGridControl.ItemsSource = Nothing
+        risksDataGridControl.ItemsSource = Nothing
+        documentsDataGridControl.ItemsSource = Nothing
+
+        ' The Tools menu and the tab control stay disabled until sign-in enables them again, so
+        ' the views opened from Tools and the entity tabs cannot act on the cleared grids.
+        toolsMenuItem.IsEnabled = False
+        entityTabControl.IsEnabled = False
+
+        ' Exactly one of the sign-in and sign-out items is enabled at any time.
+        signOutMenuItem.IsEnabled = False
+        signInMenuItem.IsEnabled = True
+
+    End Sub 'signOutMenuItem_Click
+
+    Private Sub exitMenuItem_Click(ByVal sender As System.Object, _
+            ByVal e As System.Windows.RoutedEventArgs) _
+            Handles exitMenuItem.Click
+
+        Me.Close()
+
+    End Sub 'exitMenuItem_Click
+
+    Private Sub viewScheduleChangesMenuItem_Click(ByVal sender As System.Object, _
+            ByVal e As System.Windows.RoutedEventArgs) _
+            Handles viewScheduleChangesMenuItem.Click
+
+        ' The window receives whatever the assignments grid is bound to at the moment of the
+        ' click, not a list held by this class.
+        Dim scheduleChangesForm As New ScheduleChanges(_projects, _
+        assignmentsDataGridControl.ItemsSource)
+
+        scheduleChangesForm.Show()
+
+    End Sub
+
+    Private Sub viewAllDefectsMenuItem_Click(ByVal sender As System.Object, _
+            ByVal e As System.Windows.RoutedEventArgs) Handles viewAllDefectsMenuItem.Click
+
+        ' Each click opens a new modeless window, so several copies can be open at once alongside
+        ' the main pane.
+        Dim projectDefectForm As New ProjectDefects
+        projectDefectForm.Show()
+
+    End Sub
+
+    Private Sub viewAllIssuesMenuItem_Click(ByVal sender As System.Object, _
+            ByVal e As System.Windows.RoutedEventArgs) Handles viewAllIssuesMenuItem.Click
+
+        ' Each click opens a new modeless window, as the other view windows do.
+        Dim projectIssueForm As New ProjectIssues
+        projectIssueForm.Show()
+
+    End Sub
+
+    Private Sub viewAllRisksMenuItem_Click(ByVal sender As System.Object, _
+            ByVal e As System.Windows.RoutedEventArgs) Handles viewAllRisksMenuItem.Click
+
+        ' Each click opens a new modeless window, as the other view windows do.
+        Dim projectRiskForm As New ProjectRisks
+        projectRiskForm.Show()
+
+    End Sub
+
+    Private Sub helpMenuItem_Click(ByVal sender As System.Object, _
+            ByVal e As System.Windows.RoutedEventArgs) Handles helpMenuItem.Click
+
+        ' The header is refreshed every time the Help menu is opened, so it always names the
+        ' action a click will take, which is the opposite of the current setting.
+        If My.Settings.tutorialModeOn = True Then
+            helpTutorialModeMenuItem.Header = "Tutorial Mode Off"
+        Else
+            helpTutorialModeMenuItem.Header = "Tutorial Mode On"
+        End If
+
+    End Sub
+
+    Private Sub helpTutorialModeMenuItem_Click(ByVal sender As System.Object, _
+            ByVal e As System.Windows.RoutedEventArgs) Handles helpTutorialModeMenuItem.Click
+
+        ' The setting is saved in both branches, so the new mode persists to the next run without
+        ' waiting for application exit.
+        If My.Settings.tutorialModeOn = True Then
+            My.Settings.tutorialModeOn = False
+            My.Settings.Save()
+        Else
+            My.Settings.tutorialModeOn = True
+            My.Settings.Save()
+        End If
+
+    End Sub
+
+    Private Sub onlineUserDocMenuItem_Click(ByVal sender As System.Object, _
+            ByVal e As System.Windows.RoutedEventArgs) Handles onlineUserDocMenuItem.Click
+
+        'read url from application settings
+        Dim startInfo As New ProcessStartInfo
+        ' Shell execute is what lets a URL be opened with its registered handler, normally the
+        ' default browser; without it the text would be started as a program file.
+        startInfo.UseShellExecute = True
+
+        'get the url from application settings
+        Dim pgUserDoc = My.Settings.projectGooOnlineHelpURL
+
+        startInfo.FileName = pgUserDoc
+
+        ' There is no error handling here, so a setting that the shell cannot open raises its
+        ' exception out of this click handler.
+        Process.Start(startInfo)
+
+    End Sub
+
+    Private Sub checkForUpdatesMenuItem_Click(ByVal sender As System.Object, _
+        ByVal e As System.Windows.RoutedEventArgs) Handles checkForUpdatesMenuItem.Click
+
+        'read url from application settings
+        Dim startInfo As New ProcessStartInfo
+        ' Shell execute is required for the same reason as in onlineUserDocMenuItem_Click.
+        startInfo.UseShellExecute = True
+
+        'get the url from application settings
+        Dim pgUserDoc = My.Settings.projectGooCheckForUpdatesURL
+
+        startInfo.FileName = pgUserDoc
+
+        ' As with the online help, a failure to start propagates out of the click handler.
+        Process.Start(startInfo)
+
+    End Sub
+
+    Private Sub aboutProjectGooMenuItem_Click(ByVal sender As System.Object, _
+            ByVal e As System.Windows.RoutedEventArgs) Handles aboutProjectGooMenuItem.Click
+
+        Dim projectGooInfo As New AboutProjectGoo
+        ' Unlike the view windows, the about box is modal and blocks the main pane until it is
+        ' closed.
+        projectGooInfo.ShowDialog()
+
+    End Sub
+
+#End Region 'Subs
+
+End Class 'MainPane 

@@ -1,0 +1,6 @@
+''' <summary>
+''' Has no code-behind logic; the XAML defines all window content.
+''' </summary>
+Public Class AboutProjectGoo
+
+End Class

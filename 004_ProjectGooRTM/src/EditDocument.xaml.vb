@@ -1,0 +1,174 @@
+Imports ProjectGooManager
+Imports System.Windows
+Imports System.Windows.Controls
+Imports System.Windows.Documents
+''' <summary>
+''' Dialog that edits one workspace document and rebuilds its sharing list from the selected team
+''' members plus the portfolio administrator.
+''' </summary>
+Public Class EditDocument
+
+    Dim _portfolioAdministrator As ResourceItem
+    Dim _editDocument As WorkSpaceItem
+    Public Sub New(ByVal editDocument As WorkSpaceItem)
+
+
+        InitializeComponent()
+
+
+        Try
+            '********************************************************************
+            'capture items params
+            '********************************************************************
+            _editDocument = editDocument
+
+            ' Username is compared with resource emails below, so it is matched as an email
+            ' address.
+            Dim am As New AuthManager
+            '********************************************************************
+            'Display the Project Name
+            '********************************************************************
+            editDocumentProjectNameTextBox.Text = editDocument.projName
+
+            '********************************************************************
+            'get the project resources
+            '********************************************************************
+            Dim resources As List(Of ResourceItem) = Nothing
+            Dim rm As New ResourceManager
+            Try
+                resources = rm.GetItems(True)
+            Catch ex As Exception
+                System.Windows.Forms.MessageBox.Show("Retrieving The Necessary Data To Create This New Document Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Data To Create Document Failed", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Hand, System.Windows.Forms.MessageBoxDefaultButton.Button1, System.Windows.Forms.MessageBoxOptions.DefaultDesktopOnly)
+                Close()
+            End Try
+            '********************************************************************
+            'capture Porforlio Administrator from the list of resources
+            '********************************************************************
+            For Each i As ResourceItem In resources
+                ' If several resources are in the administrator group, the last one in the list is
+                ' kept.
+                If i.ResourceGroup = "Portfolio Administrator" Then _portfolioAdministrator = i
+            Next
+
+            '********************************************************************
+            'do a manual join of the previous resultset and the resource manager result set
+            '********************************************************************
+            Dim projResouces As List(Of ResourceItem) = (New ProjectManager).GetProjectResources()
+            Dim combinedResourceList As List(Of ResourceItem) = New List(Of ResourceItem)
+            For Each pj In projResouces
+                For Each r In resources
+                    ' Resources are matched on both name and email. The administrator is left out
+                    ' because the save adds them back, and inactive members and the current user
+                    ' are never offered. Each matching pair adds one entry.
+                    If pj.ResourceName = r.ResourceName And pj.ResourceEmail = r.ResourceEmail And Not r.ResourceGroup = "Portfolio Administrator" And Not r.ResourceStatus = "Inactive" And Not r.ResourceEmail = am.Username Then
+                        combinedResourceList.Add(r)
+                    End If
+                Next
+            Next
+
+            '********************************************* 
+            'set the data source and create the view
+            '********************************************* 
+            editDocumentSharedWithListBox.ItemsSource = combinedResourceList
+
+            '********************************************************************
+            'get resources tied to this document
+            '********************************************************************
+            Dim w As New WorkSpaceManager
+            Dim sharedWith As List(Of String) = Nothing
+            Try
+                sharedWith = w.GetSharedWith(editDocument)
+            Catch ex As Exception
+                System.Windows.Forms.MessageBox.Show("Retrieving The Necessary Data To Create This New Document Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Data To Create Document Failed", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Hand, System.Windows.Forms.MessageBoxDefaultButton.Button1, System.Windows.Forms.MessageBoxOptions.DefaultDesktopOnly)
+                Close()
+            End Try
+            '********************************************************************
+            'select the resources this document is shared with
+            '********************************************************************
+
+            For Each i As String In sharedWith
+                Dim sr As ResourceItem = ListSorter.findResourceItemByEmail(i, combinedResourceList)
+                ' Emails with no entry in the offered list, such as the administrator's, stay
+                ' unselected and are not part of the list that gets saved.
+                If Not sr Is Nothing Then editDocumentSharedWithListBox.SelectedItems.Add(ListSorter.findResourceItemByEmail(i, combinedResourceList))
+            Next
+
+            '********************************************************************
+            'fill the text boxes
+            '********************************************************************
+            editDocumentNameTextBox.Text = editDocument.DocumentName
+            editDocumentURLTextBox.Text = editDocument.DocumentLink
+            editDocumentDescriptionTextBox.Text = editDocument.Description
+            editDocumentLocalPathTextBox.Text = editDocument.LocalPath
+
+        Catch ex As Exception
+            ' Any other failure while loading shows the message and stack trace and leaves the
+            ' dialog open with whatever was already filled.
+            System.Windows.Forms.MessageBox.Show(ex.Message & " " & ex.StackTrace)
+        End Try
+
+
+    End Sub
+
+    Private Sub saveeditDocumentButton_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles saveeditDocumentButton.Click
+        '******************************************************
+        'validate
+        '******************************************************
+        If Not String.IsNullOrEmpty(editDocumentNameTextBox.Text) Then
+            '******************************************************
+            'create the new document
+            '******************************************************
+            Dim newSharedWith As List(Of ResourceItem) = New List(Of ResourceItem)
+            ' Every selected item is a ResourceItem because the list box is bound to a List(Of
+            ' ResourceItem).
+            For Each item In editDocumentSharedWithListBox.SelectedItems
+                newSharedWith.Add(CType(item, ResourceItem))
+            Next
+            '****************************************
+            'add in the portfolio administraitor to 
+            'to the list if u r not him
+            '****************************************
+            Dim am As New AuthManager
+            ' The administrator is never in the list box, so adding them here cannot create a
+            ' duplicate. They are skipped when they are the current user.
+            If Not _portfolioAdministrator.ResourceEmail = am.Username Then newSharedWith.Add(_portfolioAdministrator)
+
+            Dim d As New WorkSpaceItem
+            ' Keeps this record's ID so the save refers to the document being edited.
+            d.ID = _editDocument.ID
+            ' The project name box is read-only, so this is the name loaded when the dialog
+            ' opened.
+            d.projName = editDocumentProjectNameTextBox.Text
+            d.DocumentName = editDocumentNameTextBox.Text
+            d.DocumentLink = editDocumentURLTextBox.Text
+            d.Description = editDocumentDescriptionTextBox.Text
+            d.LocalPath = editDocumentLocalPathTextBox.Text
+            Dim w As New WorkSpaceManager
+            Try
+
+                w.SaveItem(d, newSharedWith)
+                ' The dialog closes only after a successful save. On failure it stays open with
+                ' the user's edits.
+                Close()
+            Catch ex As Exception
+                System.Windows.Forms.MessageBox.Show("Saving Changes To This Document Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Saving Document Failed", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Hand, System.Windows.Forms.MessageBoxDefaultButton.Button1, System.Windows.Forms.MessageBoxOptions.DefaultDesktopOnly)
+
+            End Try
+        Else
+            '******************************************************
+            'validation failed
+            '******************************************************
+            System.Windows.Forms.MessageBox.Show("Document Name Is A Required Field For All Documents.", "Required Field Is Missing", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Hand, System.Windows.Forms.MessageBoxDefaultButton.Button1, System.Windows.Forms.MessageBoxOptions.DefaultDesktopOnly)
+
+        End If
+    End Sub
+
+    Private Sub editDocumentLocalPathButton_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles editDocumentLocalPathButton.Click
+        Dim fileDialog As System.Windows.Forms.OpenFileDialog = New System.Windows.Forms.OpenFileDialog
+        fileDialog.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyDocuments
+        fileDialog.AutoUpgradeEnabled = True
+        fileDialog.ShowDialog()
+        ' A cancelled dialog leaves FileName empty, so the existing path is kept.
+        If Not String.IsNullOrEmpty(fileDialog.FileName) Then editDocumentLocalPathTextBox.Text = fileDialog.FileName
+    End Sub
+End Class
