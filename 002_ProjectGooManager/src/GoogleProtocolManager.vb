@@ -97,7 +97,7 @@ Public Class GoogleProtocolManager
         Try
 
             Dim _httpwebrequest As HttpWebRequest = _
-               WebRequest.Create("https://docs.google.com/feeds/documents/private/full/-/folder?showfolders=true")
+               WebRequest.Create(Global.System.Configuration.ConfigurationManager.AppSettings("DocFeedURI") & "/-/folder?showfolders=true")
             _httpwebrequest.Headers.Add(HttpRequestHeader.Authorization, "GoogleLogin auth=" & _authManager.DocAuthToken)
             _httpwebrequest.Headers.Add("GData-Version", "2")
 
@@ -154,7 +154,7 @@ Public Class GoogleProtocolManager
         Try
 
             'create a post request
-            Dim _httpwebrequest As HttpWebRequest = WebRequest.Create("https://docs.google.com/feeds/documents/private/full")
+            Dim _httpwebrequest As HttpWebRequest = WebRequest.Create(Global.System.Configuration.ConfigurationManager.AppSettings("DocFeedURI"))
 
             'the http method should be POST
             _httpwebrequest.Method = "POST"

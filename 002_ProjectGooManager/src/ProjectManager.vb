@@ -40,6 +40,50 @@ Public Class ProjectManager
     End Sub
 
     ''' <summary>
+    ''' Opens the plan in Project and makes it the active plan. A path Project cannot open throws
+    ''' to the caller.
+    ''' </summary>
+    Public Sub OpenProject(ByVal path As String)
+        AttachApplication()
+        _activeApplication.FileOpen(Name:=path)
+        _activeProject = _activeApplication.ActiveProject
+    End Sub
+
+    Public Sub NewProject()
+        AttachApplication()
+        _activeApplication.FileNew()
+        _activeProject = _activeApplication.ActiveProject
+    End Sub
+
+    ''' <summary>
+    ''' Starts Project once and hooks its events: an activated window makes its plan the active one,
+    ''' and closing the active plan detaches Project.
+    ''' </summary>
+    Private Sub AttachApplication()
+        If _activeApplication Is Nothing Then
+            _activeApplication = New MSProject.Application
+            _activeApplication.Visible = True
+            AddHandler _activeApplication.WindowActivate, AddressOf WindowActivate
+            AddHandler _activeApplication.ProjectBeforeClose, AddressOf ProjectBeforeClose
+        End If
+    End Sub
+
+    Private Sub WindowActivate(ByVal activatedWindow As MSProject.Window)
+        _activeProject = _activeApplication.ActiveProject
+        ActiveProjectChange(_activeProject)
+    End Sub
+
+    Private Sub ProjectBeforeClose(ByVal pj As MSProject.Project, ByRef Cancel As Boolean)
+        If pj Is _activeProject Then
+            RemoveHandler _activeApplication.WindowActivate, AddressOf WindowActivate
+            RemoveHandler _activeApplication.ProjectBeforeClose, AddressOf ProjectBeforeClose
+            _activeProject = Nothing
+            _activeApplication = Nothing
+            RaiseEvent ProjectPlanClosed()
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Returns an empty string when no application is attached.
     ''' </summary>
     Public Function GetActiveProject() As String

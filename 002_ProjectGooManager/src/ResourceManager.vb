@@ -13,7 +13,7 @@ Public Class ResourceManager
     ''' </summary>
     Private Shared cachedItems As List(Of ResourceItem)
 
-    Public Function GetItems(ByVal useCache As Boolean) As List(Of ResourceItem)
+    Public Function GetItems(Optional ByVal useCache As Boolean = True) As List(Of ResourceItem)
         ' An empty list is not Nothing, so an empty read still counts as a cache hit.
         If useCache AndAlso Not cachedItems Is Nothing Then
             Return cachedItems
@@ -180,8 +180,10 @@ Public Class ResourceManager
             Dim conMan As New GoogleConfigurationManager
             conMan._resourceItem = _resourceItem
             conMan._resourceDeleted = True
-            ' Unlike SaveItem, this runs on the calling thread, and no current email is set. If it
-            ' fails, the row is already gone when the exception is rethrown.
+            conMan._recourceCurrentEmail = _resourceItem.ResourceEmail
+            ' Unlike SaveItem, this runs on the calling thread; the deleted resource's email is the
+            ' one whose grants are revoked. If it fails, the row is already gone when the exception
+            ' is rethrown.
             conMan.SetPermissionsOnConfigFiles()
         Catch ex As Exception
             LogManager.LogIt(System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, ex.StackTrace)

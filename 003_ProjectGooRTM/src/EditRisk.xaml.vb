@@ -87,6 +87,14 @@ Public Class EditRisk
     End Sub
 
     ''' <summary>
+    ''' FOR CALLERS THAT HAND IN ONLY THE RISK (THE PROJECT-MANAGER CLIENT): THE PROJECTS ARE THE
+    ''' PORTFOLIO'S.
+    ''' </summary>
+    Public Sub New(ByVal editRisk As RiskItem)
+        Me.New(editRisk, NewRisk.PortfolioProjectNames())
+    End Sub
+
+    ''' <summary>
     ''' STATUS, DUE DATE, IMPACT, PROBABILITY, COST, PLANS AND TRIGGER ARE OPTIONAL. ONLY THE FIVE
     ''' FIELDS CHECKED BELOW BLOCK THE SAVE, AND NOTHING IS WRITTEN TO THE RISK UNTIL ALL FIVE HAVE
     ''' TEXT.

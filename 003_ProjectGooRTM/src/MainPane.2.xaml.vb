@@ -64,9 +64,9 @@ Partial Public Class MainPane
                 helpPopUp.IsOpen = True
                 helpTextBlock.Text = "To request a schedule change, please suggest a new date and reason for the change of your assignment." + Environment.NewLine + Environment.NewLine + "Tip: You can view the status of your proposed schedule changes by selecting Tools --> View Your Schedule Changes ..."
             End If
+            AddHandler newScheduleChangeForm.Unloaded, AddressOf Me.UtilRowEventHandler
             ' ShowDialog blocks until the form closes.
             newScheduleChangeForm.ShowDialog()
-            AddHandler newScheduleChangeForm.Unloaded, AddressOf Me.UtilRowEventHandler
         Else
             MessageBox.Show("Please Select An Assignment To Propose A Schedule Change.", "No Assignment Selected", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
         End If
@@ -86,8 +86,8 @@ Partial Public Class MainPane
                 helpTextBlock.Text = "Discussions enable you to discuss assignments, defects, documents, issues and risks with your team members. All discussions are timestamped and the user who entered the discussion is recorded as well." + Environment.NewLine + Environment.NewLine + "Tip: You can view the previous discussion items by scrolling up in the Discussions Previous Discussions TextBox."
             End If
 
-            newDiscussion.ShowDialog()
             AddHandler newDiscussion.Unloaded, AddressOf Me.UtilRowEventHandler
+            newDiscussion.ShowDialog()
         Else
 
             MessageBox.Show("Please Select An Assignment To Discuss Before Selecting 'Discuss'.", "No Assignment Selected", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
@@ -287,8 +287,8 @@ Partial Public Class MainPane
                 helpTextBlock.Text = "Discussions enable you to discuss assignments, defects, documents, issues and risks with your team members. All discussions are timestamped and the user who entered the discussion is recorded as well." + Environment.NewLine + Environment.NewLine + "Tip: You can view the previous discussion items by scrolling up in the Discussions Previous Discussions TextBox."
             End If
 
-            newDiscussion.ShowDialog()
             AddHandler newDiscussion.Unloaded, AddressOf Me.UtilRowEventHandler
+            newDiscussion.ShowDialog()
         Else
 
             MessageBox.Show("Please Select A Defect To Discuss Before Selecting 'Discuss'.", "No Defect Selected", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
@@ -487,8 +487,8 @@ Partial Public Class MainPane
                 helpTextBlock.Text = "Discussions enable you to discuss assignments, defects, documents, issues and risks with your team members. All discussions are timestamped and the user who entered the discussion is recorded as well." + Environment.NewLine + Environment.NewLine + "Tip: You can view the previous discussion items by scrolling up in the Discussions Previous Discussions TextBox."
             End If
 
-            newDiscussion.ShowDialog()
             AddHandler newDiscussion.Unloaded, AddressOf Me.UtilRowEventHandler
+            newDiscussion.ShowDialog()
         Else
 
             MessageBox.Show("Please Select An Issue To Discuss Before Selecting 'Discuss'.", "No Issue Selected", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)

@@ -196,10 +196,10 @@ Partial Public Class MainPane
                 helpTextBlock.Text = "Discussions enable you to discuss assignments, defects, documents, issues and risks with your team members. All discussions are timestamped and the user who entered the discussion is recorded as well." & Environment.NewLine & Environment.NewLine & "Tip: You can view the previous discussion items by scrolling up in the Discussions Previous Discussions TextBox."
             End If
 
+            AddHandler _discussion.Unloaded, AddressOf ReloadRisksList
             'and then we'll show the forms
             _discussion.ShowDialog()
 
-            AddHandler _discussion.Unloaded, AddressOf ReloadRisksList
         Else
             'Show Error Message
             MessageBox.Show("Please Select A Risk To Discuss Before Selecting 'Discuss'.", "No Risk Selected", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
@@ -354,10 +354,10 @@ Partial Public Class MainPane
                 helpTextBlock.Text = "Discussions enable you to discuss assignments, defects, documents, issues and risks with your team members. All discussions are timestamped and the user who entered the discussion is recorded as well." & Environment.NewLine & Environment.NewLine & "Tip: You can view the previous discussion items by scrolling up in the Discussions Previous Discussions TextBox."
             End If
 
+            AddHandler _discussion.Unloaded, AddressOf ReloadDocumentsList
             'and then we'll show the forms
             _discussion.ShowDialog()
 
-            AddHandler _discussion.Unloaded, AddressOf ReloadDocumentsList
         Else
             'Show Error Message
             MessageBox.Show("Please Select A Document To Discuss Before Selecting 'Discuss'.", "No Document Selected", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
@@ -406,6 +406,36 @@ Partial Public Class MainPane
             Finally
                 Me.Cursor = Nothing
             End Try
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Attached to the Unloaded event of the dialogs opened from the Assignments, Defects and Issues
+    ''' tool bars; reloads the grid of the tab the dialog came from as a click on its header does.
+    ''' </summary>
+    Private Sub UtilRowEventHandler(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+        If entityTabControl.SelectedItem Is defectTabItem Then
+            defectsDataGridControl.ItemsSource = New DefectsController().GetDefects(_projects)
+            If defectsDataGridControl.Items.Count > 0 Then
+                defectsDataGridControl.SelectedIndex = 0
+            End If
+        ElseIf entityTabControl.SelectedItem Is issueTabItem Then
+            issuesDataGridControl.ItemsSource = New IssuesController().GetIssues(_projects)
+            If issuesDataGridControl.Items.Count > 0 Then
+                issuesDataGridControl.SelectedIndex = 0
+            End If
+        Else
+            _tasks = New AssignmentsController().GetAssignments(_projects)
+            assignmentsDataGridControl.ItemsSource = _tasks
+            If assignmentsDataGridControl.Items.Count > 0 Then
+                assignmentsDataGridControl.SelectedIndex = 0
+            End If
+            Dim _manager As New TaskManager
+            _manager.updatedTaskItems = _tasks
+            AddHandler _manager.UpdateStatusProgress, AddressOf UpdateStatusProgress
+            AddHandler _manager.UpdateStatusReady, AddressOf UpdateStatusReady
+            Dim _managerStatusUpdateThread As New Thread(New ThreadStart(AddressOf _manager.GetStatusUpdates))
+            _managerStatusUpdateThread.Start()
         End If
     End Sub
 
@@ -495,6 +525,17 @@ Partial Public Class MainPane
         End If
     End Sub
 
+    ''' <summary>
+    ''' Attached to the Unloaded event of the discussion opened from the Risks tab; reloads the risks
+    ''' grid as a click on the tab header does.
+    ''' </summary>
+    Private Sub ReloadRisksList(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+        risksDataGridControl.ItemsSource = New RisksController().GetRisks(_projects)
+        If risksDataGridControl.Items.Count > 0 Then
+            risksDataGridControl.SelectedIndex = 0
+        End If
+    End Sub
+
 #End Region
 
 #Region "Documents"
@@ -520,6 +561,17 @@ Partial Public Class MainPane
             Finally
                 Me.Cursor = Nothing
             End Try
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Attached to the Unloaded event of the discussion opened from the Documents tab; reloads the
+    ''' documents grid as a click on the tab header does.
+    ''' </summary>
+    Private Sub ReloadDocumentsList(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+        documentsDataGridControl.ItemsSource = New DocumentsController().GetDocuments(_projects)
+        If documentsDataGridControl.Items.Count > 0 Then
+            documentsDataGridControl.SelectedIndex = 0
         End If
     End Sub
 

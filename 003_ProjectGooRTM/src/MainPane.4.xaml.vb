@@ -49,6 +49,11 @@ Partial Public Class MainPane
         toolsMenuItem.IsEnabled = False
         entityTabControl.IsEnabled = False
         signOutMenuItem.IsEnabled = False
+        ' Registration opens on every start until an activation has stored regRunTimes.
+        If My.Settings.regRunTimes <> Helper.EncryptString("Registered") Then
+            Dim _registrationWindow As New Registration
+            _registrationWindow.ShowDialog()
+        End If
         Dim _signInWindow = New SignIn
         ' The handler is attached before ShowDialog, which blocks until the dialog closes, so the
         ' Closed event cannot be missed.

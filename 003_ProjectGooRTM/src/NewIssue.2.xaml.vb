@@ -3,9 +3,6 @@ Imports System.Windows.Controls
 Imports System.Windows.Documents
 Imports System.Windows.Input
 
-''' <summary>
-''' Interaction logic for NewIssue.xaml
-''' </summary>
 Partial Public Class NewIssue
 
     Dim _issues As List(Of ProjectGooManager.IssueItem)

@@ -43,6 +43,19 @@ Partial Public Class NewRisk
         Me.newRiskReporterNameComboBox.SelectedItem = ListSorter.findResourceItem(newRisk.riskReporter, _resourceItems)
 
     End Sub
+
+    ''' <summary>
+    ''' For callers that hand in only the risk (the project-manager client): the resources and the
+    ''' portfolio's projects are fetched here, and the risk's project is preselected.
+    ''' </summary>
+    Public Sub New(newRisk As RiskItem)
+        Me.New(New List(Of RiskItem), New ResourceManager().GetItems(True), newRisk, PortfolioProjectNames())
+        Me.newRiskProjectNameComboBox.SelectedItem = newRisk.projName
+    End Sub
+
+    Friend Shared Function PortfolioProjectNames() As List(Of String)
+        Return New PortfolioManager().GetItems("", True).ConvertAll(Function(p) p.ProjName)
+    End Function
 #End Region
 #Region ". . . Subroutine: Save Risk . . ."
     Private Sub saveNewRiskButton_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles saveNewRiskButton.Click

@@ -52,6 +52,7 @@ Public Class Registration
             messageString.AppendLine("")
             messageString.AppendLine("ProjectGoo Registration Team")
 
+            Try
             Dim sendFrom As New ProjectGooManager.MailItem
             sendFrom.smtpUsername = Helper.DecryptString(My.Settings.regFromAddress)
             sendFrom.smtpPassword = Helper.DecryptString(My.Settings.regFromPassword)
@@ -59,7 +60,6 @@ Public Class Registration
             sendFrom.smtpPort = CInt(Helper.DecryptString(My.Settings.regFromPort))
             sendFrom.smtpEnableSSL = CBool(Helper.DecryptString(My.Settings.regFromUseSSL))
 
-            Try
                 Me.Cursor = Cursors.Wait
                 Dim notification As New ProjectGooManager.NotificationManager
                 notification.SendEmail(sendFrom, Me.emailNameTextBox.Text.Trim, "ProjectGoo Activation Code", messageString.ToString)
@@ -106,6 +106,7 @@ Public Class Registration
             messageString.AppendLine(CStr(Me.q3TextBoxLabel.Content))
             messageString.AppendLine(Me.a3TextBox.Text)
 
+            Try
             Dim sendFrom As New ProjectGooManager.MailItem
             sendFrom.smtpUsername = Helper.DecryptString(My.Settings.regFromAddress)
             sendFrom.smtpPassword = Helper.DecryptString(My.Settings.regFromPassword)
@@ -113,7 +114,6 @@ Public Class Registration
             sendFrom.smtpPort = CInt(Helper.DecryptString(My.Settings.regFromPort))
             sendFrom.smtpEnableSSL = CBool(Helper.DecryptString(My.Settings.regFromUseSSL))
 
-            Try
                 Me.Cursor = Cursors.Wait
                 Dim notification As New ProjectGooManager.NotificationManager
                 notification.SendEmail(sendFrom, Helper.DecryptString(My.Settings.regToAddress), "ProjectGoo Registration (Team Client)", messageString.ToString)

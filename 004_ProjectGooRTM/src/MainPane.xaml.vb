@@ -150,6 +150,22 @@ Partial Public Class MainPane
 
     End Sub
 
+    ''' <summary>
+    ''' Like ProjectPlanChanged, this goes through the Dispatcher: the title goes back and the
+    ''' menus take the "ProjectClosed" state.
+    ''' </summary>
+    Private Sub ProjectPlanClosed()
+
+        'Set The Title Back And The Menus To The Closed State
+        Me._titleText = "ProjectGoo v2.0"
+        Me._menuController.DetailSetting = "ProjectClosed"
+
+        'Call UpdateTitle And UpdateMenuController To Show The Closed Project
+        Me.Dispatcher.BeginInvoke(DispatcherPriority.Normal, New ThreadStart(AddressOf UpdateTitle))
+        Me.Dispatcher.BeginInvoke(DispatcherPriority.Normal, New ThreadStart(AddressOf Me._menuController.UpdateMenuController))
+
+    End Sub
+
 #End Region
 
 #Region "Event Handling Methods For Authentication"
@@ -719,6 +735,9 @@ Partial Public Class MainPane
     'Procedure To Handle DoneWithPublish
     Private Sub DoneWithPublish(ByVal _success As Boolean, ByVal _errorTasks As List(Of ProjectGooManager.TaskItem))
 
+        'Background Process Is No Longer Running
+        Me._backgroundProcessRunning = False
+
         'Alert User Of Error With Publish
         If _errorTasks.Count > 0 Then
             ' Invalid tasks are checked before the success flag, so this message wins even when
@@ -748,6 +767,9 @@ Partial Public Class MainPane
     'Procedure To Handle DoneWithDelete
     Private Sub DoneWithDelete(ByVal _success As Boolean)
 
+        'Background Process Is No Longer Running
+        Me._backgroundProcessRunning = False
+
         'Alert User Of Error With Delete
         If _success = False Then
             'Show MessageBox To The User
@@ -769,6 +791,9 @@ Partial Public Class MainPane
 
     'Procedure To Handle DoneWithUpdate
     Private Sub DoneWithUpdate(ByVal _success As Boolean)
+
+        'Background Process Is No Longer Running
+        Me._backgroundProcessRunning = False
 
         'Alert User Of Error With Update
         If _success = False Then
@@ -1144,6 +1169,7 @@ Partial Public Class MainPane
         ' The delete runs on its own foreground thread. Progress reaches the status bar through
         ' DeleteCountUpdate and the result through DoneWithDelete.
         Dim updateProjectThread As New System.Threading.Thread(AddressOf syncManager.DeleteProject)
+        Me._backgroundProcessRunning = True
         updateProjectThread.Start()
 
     End Sub
@@ -1161,6 +1187,7 @@ Partial Public Class MainPane
         ' The update has no count handler, so the status text is set here before the thread
         ' starts. DoneWithUpdate later restores the username.
         Dim updateProjectThread As New System.Threading.Thread(AddressOf syncManager.UpdateProject)
+        Me._backgroundProcessRunning = True
         updateProjectThread.Start()
 
     End Sub
@@ -1181,6 +1208,7 @@ Partial Public Class MainPane
         Dim publishThread As New System.Threading.Thread(AddressOf syncManager.PublishProject)
         ' The publish runs on a foreground thread. Results come back through DoneWithPublish,
         ' which may run off the UI thread.
+        Me._backgroundProcessRunning = True
         publishThread.Start()
 
     End Sub

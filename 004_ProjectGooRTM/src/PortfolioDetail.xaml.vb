@@ -50,10 +50,10 @@ Partial Public Class PortfolioDetail
             _cvIcon.Margin = _spacing
 
             Dim _costOverrun As Double
-            ' This is actual cost as a whole percent of planned cost, not the excess over it. For
-            ' example, ActualCost 11500 and Cost 10000 give 115. Math.Round sends halves to the
+            ' This is the excess of actual over planned cost as a whole percent of planned cost. For
+            ' example, ActualCost 11500 and Cost 10000 give 15. Math.Round sends halves to the
             ' even neighbour.
-            _costOverrun = Math.Round((_portfolioProject.ActualCost / _portfolioProject.Cost * 100), 0)
+            _costOverrun = Math.Round(((_portfolioProject.ActualCost - _portfolioProject.Cost) / _portfolioProject.Cost * 100), 0)
 
             ' Green at 10 or below, orange above 10 up to 20, red for anything else.
             If _costOverrun <= 10.0 Then

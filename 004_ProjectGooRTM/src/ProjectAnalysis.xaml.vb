@@ -59,7 +59,7 @@ Public Class ProjectAnalysis
         End While
         Dim defectsByDateDataSeries As New Visifire.Charts.DataSeries
         'LOOP THROUGH EACH DAY AND LOOP THROUGH EACH DEFECT AND SEE HOW MANY DEFECTS ARE ASSIGNED TO THAT DAY
-        For Each day In chartDays
+        For Each day As Date In chartDays
             'CREATE A NEW DATAPOINT FOR THIS DAY
             Dim dayDataPoint As New Visifire.Charts.DataPoint
 
@@ -386,7 +386,7 @@ Public Class ProjectAnalysis
         End While
         Dim issuesByDateDataSeries As New Visifire.Charts.DataSeries
         'LOOP THROUGH EACH DAY AND LOOP THROUGH EACH ISSUE AND SEE HOW MANY ISSUES ARE ASSIGNED TO THAT DAY
-        For Each day In chartDays
+        For Each day As Date In chartDays
             'CREATE A NEW DATAPOINT FOR THIS DAY
             Dim dayDataPoint As New Visifire.Charts.DataPoint
 
@@ -623,7 +623,7 @@ Public Class ProjectAnalysis
         End While
         Dim risksByDateDataSeries As New Visifire.Charts.DataSeries
         'LOOP THROUGH EACH DAY AND LOOP THROUGH EACH RISK AND SEE HOW MANY RISKS ARE ASSIGNED TO THAT DAY
-        For Each day In chartDays
+        For Each day As Date In chartDays
             'CREATE A NEW DATAPOINT FOR THIS DAY
             Dim dayDataPoint As New Visifire.Charts.DataPoint
 

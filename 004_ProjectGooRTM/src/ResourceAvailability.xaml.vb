@@ -63,7 +63,7 @@ Public Class ResourceAvailability
                 assignedValues.RenderAs = RenderAs.Bar
                 Dim workingDayValue As New DataSeries()
                 workingDayValue.RenderAs = RenderAs.Bar
-                For Each day In dateList
+                For Each day As Date In dateList
                     Dim dayUsedHours As New DataPoint()
                     Dim dayWorkingHours As New DataPoint()
                     dayWorkingHours.YValue = workingDayLength

@@ -1,0 +1,6 @@
+''' <summary>
+''' Class File for Application.xaml
+''' </summary>
+Class Application
+
+End Class

@@ -1,0 +1,13 @@
+''' <summary>
+''' One comment of the Discussions sheet, kept under the entity it discusses.
+''' </summary>
+Public Class DiscussionItem
+
+    Public Property ID As String = ""
+    Public Property EntityID As String
+    Public Property EntityType As String
+    Public Property EnteredDate As Date
+    Public Property Author As String
+    Public Property Comment As String
+
+End Class
