@@ -157,7 +157,7 @@ Namespace My
 
         <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
-         Global.System.Configuration.DefaultSettingValueAttribute("")> _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://www.example.com/projectgoo/help")> _
         Public ReadOnly Property projectGooOnlineHelpURL() As String
             Get
                 Return CType(Me("projectGooOnlineHelpURL"), String)
@@ -166,7 +166,7 @@ Namespace My
 
         <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
-         Global.System.Configuration.DefaultSettingValueAttribute("")> _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://www.example.com/projectgoo/updates")> _
         Public ReadOnly Property projectGooCheckForUpdatesURL() As String
             Get
                 Return CType(Me("projectGooCheckForUpdatesURL"), String)
