@@ -373,69 +373,61 @@ Partial Public Class MainPane
         ' PreviewMouseDown tunnels through the tab item for clicks inside its content as well, so
         ' only clicks on the header image or header text reload the grid.
         If e.OriginalSource Is assignmentTabItemImage OrElse e.OriginalSource Is assignmentTabItemTextBlock Then
-            Me.Cursor = Cursors.Wait
-
-            Try
-
-                'Get All Assignments
-                Dim _assignmentController As New AssignmentsController
-                _tasks = _assignmentController.GetAssignments(_projects)
-
-                'Add New Assignments To Grid
-                assignmentsDataGridControl.ItemsSource = Nothing
-                assignmentsDataGridControl.ItemsSource = _tasks
-
-                'Select First Task
-                If assignmentsDataGridControl.Items.Count > 0 Then
-                    assignmentsDataGridControl.SelectedIndex = 0
-                End If
-
-                'Create Task Manager
-                Dim _manager As New TaskManager
-                ' The manager works on the same list instance as _tasks, which ResetAssignmentGrid
-                ' rebinds once updates are done.
-                _manager.updatedTaskItems = _tasks
-                AddHandler _manager.UpdateStatusProgress, AddressOf UpdateStatusProgress
-                AddHandler _manager.UpdateStatusReady, AddressOf UpdateStatusReady
-
-                'Start Task Manager In Task Manager Thread
-                Dim _managerStatusUpdateThread As New Thread(New ThreadStart(AddressOf _manager.GetStatusUpdates))
-                _managerStatusUpdateThread.Start()
-
-            Catch _ex As Exception
-            Finally
-                Me.Cursor = Nothing
-            End Try
+            ReloadAssignmentsList(Nothing, Nothing)
         End If
     End Sub
 
     ''' <summary>
-    ''' Attached to the Unloaded event of the dialogs opened from the Assignments, Defects and Issues
-    ''' tool bars; reloads the grid of the tab the dialog came from as a click on its header does.
+    ''' Loads the assignments grid and starts reading their status updates: for a click on the tab
+    ''' header, and after a dialog opened from the tab (through UtilRowEventHandler).
     ''' </summary>
-    Private Sub UtilRowEventHandler(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        If entityTabControl.SelectedItem Is defectTabItem Then
-            defectsDataGridControl.ItemsSource = New DefectsController().GetDefects(_projects)
-            If defectsDataGridControl.Items.Count > 0 Then
-                defectsDataGridControl.SelectedIndex = 0
-            End If
-        ElseIf entityTabControl.SelectedItem Is issueTabItem Then
-            issuesDataGridControl.ItemsSource = New IssuesController().GetIssues(_projects)
-            If issuesDataGridControl.Items.Count > 0 Then
-                issuesDataGridControl.SelectedIndex = 0
-            End If
-        Else
-            _tasks = New AssignmentsController().GetAssignments(_projects)
+    Private Sub ReloadAssignmentsList(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+        Me.Cursor = Cursors.Wait
+
+        Try
+
+            'Get All Assignments
+            Dim _assignmentController As New AssignmentsController
+            _tasks = _assignmentController.GetAssignments(_projects)
+
+            'Add New Assignments To Grid
+            assignmentsDataGridControl.ItemsSource = Nothing
             assignmentsDataGridControl.ItemsSource = _tasks
+
+            'Select First Task
             If assignmentsDataGridControl.Items.Count > 0 Then
                 assignmentsDataGridControl.SelectedIndex = 0
             End If
+
+            'Create Task Manager
             Dim _manager As New TaskManager
+            ' The manager works on the same list instance as _tasks, which ResetAssignmentGrid
+            ' rebinds once updates are done.
             _manager.updatedTaskItems = _tasks
             AddHandler _manager.UpdateStatusProgress, AddressOf UpdateStatusProgress
             AddHandler _manager.UpdateStatusReady, AddressOf UpdateStatusReady
+
+            'Start Task Manager In Task Manager Thread
             Dim _managerStatusUpdateThread As New Thread(New ThreadStart(AddressOf _manager.GetStatusUpdates))
             _managerStatusUpdateThread.Start()
+
+        Catch _ex As Exception
+        Finally
+            Me.Cursor = Nothing
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Attached to the Unloaded event of the dialogs opened from the Assignments, Defects and Issues
+    ''' tool bars; reloads the grid of the tab the dialog came from.
+    ''' </summary>
+    Private Sub UtilRowEventHandler(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+        If entityTabControl.SelectedItem Is defectTabItem Then
+            ReloadDefectsList(sender, e)
+        ElseIf entityTabControl.SelectedItem Is issueTabItem Then
+            ReloadIssuesList(sender, e)
+        Else
+            ReloadAssignmentsList(sender, e)
         End If
     End Sub
 
@@ -447,26 +439,34 @@ Partial Public Class MainPane
         ' Same header-only test as the assignments tab; defects are fetched only once _projects
         ' has been set.
         If _projects IsNot Nothing AndAlso (e.OriginalSource Is defectTabItemImage OrElse e.OriginalSource Is defectTabItemTextBlock) Then
-            Me.Cursor = Cursors.Wait
-            Try
-
-                'Get All Defects
-                Dim _defectsController As New DefectsController
-                defectsDataGridControl.ItemsSource = Nothing
-                defectsDataGridControl.ItemsSource = _defectsController.GetDefects(_projects)
-
-                If defectsDataGridControl.Items.Count > 0 Then
-                    defectsDataGridControl.SelectedIndex = 0
-                End If
-
-                Dim _auth As New AuthManager
-                ' Counted after binding, so the total matches the rows the grid shows.
-                defectsStatusBarTextBlock.Text = "Authenticated User:  " & _auth.Username & ", Total Defect(s): " & defectsDataGridControl.Items.Count.ToString
-            Catch
-            Finally
-                Me.Cursor = Nothing
-            End Try
+            ReloadDefectsList(Nothing, Nothing)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Loads the defects grid: for a click on the tab header, and after a dialog opened from the tab
+    ''' (through UtilRowEventHandler).
+    ''' </summary>
+    Private Sub ReloadDefectsList(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+        Me.Cursor = Cursors.Wait
+        Try
+
+            'Get All Defects
+            Dim _defectsController As New DefectsController
+            defectsDataGridControl.ItemsSource = Nothing
+            defectsDataGridControl.ItemsSource = _defectsController.GetDefects(_projects)
+
+            If defectsDataGridControl.Items.Count > 0 Then
+                defectsDataGridControl.SelectedIndex = 0
+            End If
+
+            Dim _auth As New AuthManager
+            ' Counted after binding, so the total matches the rows the grid shows.
+            defectsStatusBarTextBlock.Text = "Authenticated User:  " & _auth.Username & ", Total Defect(s): " & defectsDataGridControl.Items.Count.ToString
+        Catch
+        Finally
+            Me.Cursor = Nothing
+        End Try
     End Sub
 
 #End Region
@@ -476,25 +476,33 @@ Partial Public Class MainPane
     Private Sub issueTabItem_PreviewMouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles issueTabItem.PreviewMouseDown
         ' Fetched only once _projects is set, and only for clicks on the tab header.
         If _projects IsNot Nothing AndAlso (e.OriginalSource Is issueTabItemImage OrElse e.OriginalSource Is issueTabItemTextBlock) Then
-            Me.Cursor = Cursors.Wait
-            Try
-
-                'Get All Issues
-                Dim _issuesController As New IssuesController
-                issuesDataGridControl.ItemsSource = Nothing
-                issuesDataGridControl.ItemsSource = _issuesController.GetIssues(_projects)
-
-                If issuesDataGridControl.Items.Count > 0 Then
-                    issuesDataGridControl.SelectedIndex = 0
-                End If
-
-                Dim _auth As New AuthManager
-                issuesStatusBarTextBlock.Text = "Authenticated User:  " & _auth.Username & ", Total Issue(s): " & issuesDataGridControl.Items.Count.ToString
-            Catch
-            Finally
-                Me.Cursor = Nothing
-            End Try
+            ReloadIssuesList(Nothing, Nothing)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Loads the issues grid: for a click on the tab header, and after a dialog opened from the tab
+    ''' (through UtilRowEventHandler).
+    ''' </summary>
+    Private Sub ReloadIssuesList(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+        Me.Cursor = Cursors.Wait
+        Try
+
+            'Get All Issues
+            Dim _issuesController As New IssuesController
+            issuesDataGridControl.ItemsSource = Nothing
+            issuesDataGridControl.ItemsSource = _issuesController.GetIssues(_projects)
+
+            If issuesDataGridControl.Items.Count > 0 Then
+                issuesDataGridControl.SelectedIndex = 0
+            End If
+
+            Dim _auth As New AuthManager
+            issuesStatusBarTextBlock.Text = "Authenticated User:  " & _auth.Username & ", Total Issue(s): " & issuesDataGridControl.Items.Count.ToString
+        Catch
+        Finally
+            Me.Cursor = Nothing
+        End Try
     End Sub
 
 #End Region
@@ -504,36 +512,33 @@ Partial Public Class MainPane
     Private Sub riskTabItem_PreviewMouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles riskTabItem.PreviewMouseDown
         ' Fetched only once _projects is set, and only for clicks on the tab header.
         If _projects IsNot Nothing AndAlso (e.OriginalSource Is riskTabItemImage OrElse e.OriginalSource Is riskTabItemTextBlock) Then
-            Me.Cursor = Cursors.Wait
-            Try
-
-                'Get All Risks
-                Dim _risksController As New RisksController
-                risksDataGridControl.ItemsSource = Nothing
-                risksDataGridControl.ItemsSource = _risksController.GetRisks(_projects)
-
-                If risksDataGridControl.Items.Count > 0 Then
-                    risksDataGridControl.SelectedIndex = 0
-                End If
-
-                Dim _auth As New AuthManager
-                risksStatusBarTextBlock.Text = "Authenticated User:  " & _auth.Username & ", Total Risk(s): " & risksDataGridControl.Items.Count.ToString
-            Catch
-            Finally
-                Me.Cursor = Nothing
-            End Try
+            ReloadRisksList(Nothing, Nothing)
         End If
     End Sub
 
     ''' <summary>
-    ''' Attached to the Unloaded event of the discussion opened from the Risks tab; reloads the risks
-    ''' grid as a click on the tab header does.
+    ''' Loads the risks grid: for a click on the tab header, and when the discussion opened from the
+    ''' tab unloads.
     ''' </summary>
     Private Sub ReloadRisksList(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        risksDataGridControl.ItemsSource = New RisksController().GetRisks(_projects)
-        If risksDataGridControl.Items.Count > 0 Then
-            risksDataGridControl.SelectedIndex = 0
-        End If
+        Me.Cursor = Cursors.Wait
+        Try
+
+            'Get All Risks
+            Dim _risksController As New RisksController
+            risksDataGridControl.ItemsSource = Nothing
+            risksDataGridControl.ItemsSource = _risksController.GetRisks(_projects)
+
+            If risksDataGridControl.Items.Count > 0 Then
+                risksDataGridControl.SelectedIndex = 0
+            End If
+
+            Dim _auth As New AuthManager
+            risksStatusBarTextBlock.Text = "Authenticated User:  " & _auth.Username & ", Total Risk(s): " & risksDataGridControl.Items.Count.ToString
+        Catch
+        Finally
+            Me.Cursor = Nothing
+        End Try
     End Sub
 
 #End Region
@@ -543,36 +548,33 @@ Partial Public Class MainPane
     Private Sub documentTabItem_PreviewMouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles documentTabItem.PreviewMouseDown
         ' Fetched only once _projects is set, and only for clicks on the tab header.
         If _projects IsNot Nothing AndAlso (e.OriginalSource Is documentTabItemImage OrElse e.OriginalSource Is documentTabItemTextBlock) Then
-            Me.Cursor = Cursors.Wait
-            Try
-
-                'Get All Documents
-                Dim _documentsController As New DocumentsController
-                documentsDataGridControl.ItemsSource = Nothing
-                documentsDataGridControl.ItemsSource = _documentsController.GetDocuments(_projects)
-
-                If documentsDataGridControl.Items.Count > 0 Then
-                    documentsDataGridControl.SelectedIndex = 0
-                End If
-
-                Dim _auth As New AuthManager
-                documentsStatusBarTextBlock.Text = "Authenticated User:  " & _auth.Username & ", Total Document(s): " & documentsDataGridControl.Items.Count.ToString
-            Catch
-            Finally
-                Me.Cursor = Nothing
-            End Try
+            ReloadDocumentsList(Nothing, Nothing)
         End If
     End Sub
 
     ''' <summary>
-    ''' Attached to the Unloaded event of the discussion opened from the Documents tab; reloads the
-    ''' documents grid as a click on the tab header does.
+    ''' Loads the documents grid: for a click on the tab header, and when the discussion opened from
+    ''' the tab unloads.
     ''' </summary>
     Private Sub ReloadDocumentsList(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        documentsDataGridControl.ItemsSource = New DocumentsController().GetDocuments(_projects)
-        If documentsDataGridControl.Items.Count > 0 Then
-            documentsDataGridControl.SelectedIndex = 0
-        End If
+        Me.Cursor = Cursors.Wait
+        Try
+
+            'Get All Documents
+            Dim _documentsController As New DocumentsController
+            documentsDataGridControl.ItemsSource = Nothing
+            documentsDataGridControl.ItemsSource = _documentsController.GetDocuments(_projects)
+
+            If documentsDataGridControl.Items.Count > 0 Then
+                documentsDataGridControl.SelectedIndex = 0
+            End If
+
+            Dim _auth As New AuthManager
+            documentsStatusBarTextBlock.Text = "Authenticated User:  " & _auth.Username & ", Total Document(s): " & documentsDataGridControl.Items.Count.ToString
+        Catch
+        Finally
+            Me.Cursor = Nothing
+        End Try
     End Sub
 
 #End Region
@@ -697,7 +699,6 @@ Partial Public Class MainPane
         helpPopUp.IsOpen = False
         helpTextBlock.Text = Nothing
     End Sub
-
 
 #End Region
 

@@ -34,7 +34,7 @@ Public Class NewIssue
         newissueProjectNameComboBox.ItemsSource = _projects
 
         Dim resources As New ResourceManager
-        Dim resourcesProvided = resources.GetItems(True)
+        Dim resourcesProvided = resources.GetItems
 
         newissueReporterNameComboBox.ItemsSource = resourcesProvided
         newissueOwnerComboBox.ItemsSource = resourcesProvided
