@@ -215,6 +215,9 @@ Partial Public Class MainPane
                     'If There Are No Resources Then Create One With The Role Of Resource Manager To Serve As The Portfolio Administrator
                     If resourceCollection.Count = 0 Then
 
+                        'Create The ProjectGoo Sheets Of A New Portfolio
+                        Call New ProjectGooManager.GoogleConfigurationManager().UploadConfigFiles()
+
                         'Show MessageBox To The User
                         Me.Cursor = Nothing
                         ' An empty resource list means nobody has set up this portfolio yet, so
