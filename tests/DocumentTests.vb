@@ -154,9 +154,9 @@ Public Class DocumentTests
         IO.File.WriteAllText(file, "the plan")
         Dim manager As New WorkSpaceManager
         Dim sharedWith = {GoogleServerFixture.MemberEmail, "ann@projectgoo.test"}
-        manager.SaveItem(New WorkSpaceItem With {.projName = "Apollo", .DocumentName = "Plan", .Description = "first", .taskID = "t-1", .LocalPath = file},
+        manager.SaveItem(New WorkSpaceItem With {.projName = "Apollo", .DocumentName = "Plan", .Description = "first", .LocalPath = file},
             sharedWith.Select(Function(e) NewResource(e, e, "Team Member")).ToList)
-        manager.SaveItem(New WorkSpaceItem With {.projName = "Gemini", .DocumentName = "Notes", .Description = "", .taskID = "", .LocalPath = file}, New List(Of ResourceItem))
+        manager.SaveItem(New WorkSpaceItem With {.projName = "Gemini", .DocumentName = "Notes", .Description = "", .LocalPath = file}, New List(Of ResourceItem))
 
         Dim saved = Assert.Single(manager.GetItems("Apollo"))
         Assert.Equal("Plan", saved.DocumentName)
@@ -167,8 +167,8 @@ Public Class DocumentTests
         WaitUntil(Function() manager.GetSharedWith(saved).Count = 2)
         Assert.Equal(sharedWith.OrderBy(Function(e) e), manager.GetSharedWith(saved).OrderBy(Function(e) e))
 
-        saved.Description = "second"
-        manager.SaveItem(saved, New List(Of ResourceItem))
+        manager.SaveItem(New WorkSpaceItem With {.ID = saved.ID, .projName = "Apollo", .DocumentName = "Plan", .Description = "second", .LocalPath = file},
+            New List(Of ResourceItem))
         Dim changed = Assert.Single(manager.GetItems("Apollo"))
         Assert.Equal("second", changed.Description)
         Assert.Equal(saved.ID, changed.ID)

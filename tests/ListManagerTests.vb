@@ -95,7 +95,7 @@ Public Class ListManagerTests
     Public Sub ScheduleChangesAreListedAddedChangedAndDeleted()
         Dim manager As New ScheduleChangeManager
         manager.SaveItem(New ScheduleChangeItem With {.projName = "Pioneer", .Owner = "Tom", .TaskID = "t-1", .EnteredDate = #1/2/2026#,
-            .NewStartDate = #2/2/2026#, .NewEndDate = #2/9/2026#, .Reason = "late parts", .Status = "Pending", .StatusReason = ""})
+            .NewStartDate = #2/2/2026#, .NewEndDate = #2/9/2026#, .Reason = "late parts", .Status = "1 - Pending"})
 
         Dim saved = Assert.Single(manager.GetItems("Pioneer"))
         Assert.Equal(#2/9/2026#, saved.NewEndDate)
@@ -161,12 +161,13 @@ Public Class ListManagerTests
     <Fact>
     Public Sub DiscussionsAreKeptByEntityAddedChangedAndDeleted()
         Dim manager As New DiscussionManager
-        manager.SaveItem(New DiscussionItem With {.EntityID = "ab-12", .EntityType = "Defect", .EnteredDate = Date.Now, .Author = "Pat", .Comment = "first"})
-        manager.SaveItem(New DiscussionItem With {.EntityID = "cd-34", .EntityType = "Issue", .EnteredDate = Date.Now, .Author = "Tom", .Comment = "other"})
+        manager.SaveItem(New DiscussionItem With {.EntityID = "ab-12", .EntityType = "Defect", .Author = "Pat", .Comment = "first"})
+        manager.SaveItem(New DiscussionItem With {.EntityID = "cd-34", .EntityType = "Issue", .Author = "Tom", .Comment = "other"})
 
         Dim saved = Assert.Single(manager.GetItems("ab-12"))
         Assert.Equal("first", saved.Comment)
         Assert.Equal("eidab12", saved.EntityID)
+        Assert.InRange(saved.EnteredDate, Date.Now.AddMinutes(-1), Date.Now)
 
         saved.Comment = "edited"
         manager.SaveItem(saved)

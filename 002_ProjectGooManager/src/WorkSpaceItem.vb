@@ -4,11 +4,11 @@
 Public Class WorkSpaceItem
 
     Public Property ID As String = ""
-    Public Property projName As String
-    Public Property DocumentName As String
+    Public Property projName As String = ""
+    Public Property DocumentName As String = ""
     Public Property DocumentLink As String
-    Public Property Description As String
-    Public Property taskID As String
+    Public Property Description As String = ""
+    Public Property taskID As String = ""
     Public Property LocalPath As String
 
 End Class
