@@ -84,13 +84,12 @@ Public Class MenuController
                 _mainPane.openProjectAnalysisButton.IsEnabled = False
                 _mainPane.openProjectDocumentsButton.IsEnabled = False
 
-                ' Non-administrators lose the new-client buttons here. For "Portfolio
-                ' Administrator" they are left in whatever state they already had.
-                If authMan.ResourceGroup <> "Portfolio Administrator" Then
-                    _mainPane.newClientDefectButton.IsEnabled = False
-                    _mainPane.newClientRisksButton.IsEnabled = False
-                    _mainPane.newClientIssuesButton.IsEnabled = False
-                End If
+                ' The new-client buttons follow the signed-in user's group: enabled for a
+                ' "Portfolio Administrator", disabled for every other group.
+                Dim isAdministrator As Boolean = authMan.ResourceGroup = "Portfolio Administrator"
+                _mainPane.newClientDefectButton.IsEnabled = isAdministrator
+                _mainPane.newClientRisksButton.IsEnabled = isAdministrator
+                _mainPane.newClientIssuesButton.IsEnabled = isAdministrator
 
                 _mainPane.clientTabControl.SelectedItem = _mainPane.portfolioTabItem
                 _mainPane.portfolioTabItem.BringIntoView()

@@ -107,8 +107,8 @@ Public Class PortfolioResources
         'Refresh datagrid
         portfolioResourcesDataGrid.ItemsSource = Nothing
         Dim itemManager As New ProjectGooManager.ResourceManager
-        Dim portfolioResources As List(Of ProjectGooManager.ResourceItem) = itemManager.GetItems(False)
-        portfolioResourcesDataGrid.ItemsSource = portfolioResources
+        _portfolioResources = itemManager.GetItems(False)
+        portfolioResourcesDataGrid.ItemsSource = _portfolioResources
     End Sub
 
     Private Sub deletePortfolioResourcesButton_Click(sender As Object, e As Windows.RoutedEventArgs) Handles deletePortfolioResourcesButton.Click
@@ -125,8 +125,8 @@ Public Class PortfolioResources
 
                 'Refresh datagrid
                 portfolioResourcesDataGrid.ItemsSource = Nothing
-                Dim portfolioResources As List(Of ProjectGooManager.ResourceItem) = resourceManager.GetItems(False)
-                portfolioResourcesDataGrid.ItemsSource = portfolioResources
+                _portfolioResources = resourceManager.GetItems(False)
+                portfolioResourcesDataGrid.ItemsSource = _portfolioResources
             Else
                 MessageBox.Show("The Portfolio Administrator Cannot Be Deleted.", "Not Allowed", MessageBoxButton.OK, MessageBoxImage.Warning, MessageBoxResult.OK, MessageBoxOptions.None)
             End If

@@ -24,7 +24,7 @@ Public Class ResourceAvailability
         Dim startDate As Date = resourceAvailabilityStartDatePicker.SelectedDate
         Dim endDate As Date = resourceAvailabilityEndDatePicker.SelectedDate
         Dim workingDayLength As Double
-        If workingDayLengthTextBox.Text IsNot Nothing Then
+        If Not String.IsNullOrEmpty(workingDayLengthTextBox.Text) Then
         workingDayLength = Convert.ToDouble(workingDayLengthTextBox.Text)
         End If
         ' The start time must read hours:minutes, so "8:00" yields 8 and 0.
