@@ -89,7 +89,7 @@ Partial Public Class MainPane
 
         'set the itemssource of the five data grid controls to no items
         assignmentsDataGridControl.ItemsSource = Nothing
-        ' Clearing the sources empties the grids but leaves the _projects list as it was.
+        ' Clearing the sources empties the grids; the signed-out user's projects are forgotten below.
         defectsDataGridControl.ItemsSource = Nothing
         issuesDataGridControl.ItemsSource = Nothing
         risksDataGridControl.ItemsSource = Nothing
@@ -103,6 +103,10 @@ Partial Public Class MainPane
         ' Exactly one of the sign-in and sign-out items is enabled at any time.
         signOutMenuItem.IsEnabled = False
         signInMenuItem.IsEnabled = True
+
+        'sign out of google and forget the signed-out user's projects
+        Call New AuthManager().SignOut()
+        _projects = Nothing
 
     End Sub 'signOutMenuItem_Click
 
