@@ -163,6 +163,7 @@ Public Class DocumentTests
         Assert.Equal("first", saved.Description)
         Dim document = New GoogleFeedManager().GetDocumentFeed().Entries.Single(Function(e) e.Title.Text = "Plan | Apollo")
         Assert.Equal(document.AlternateUri.ToString, saved.DocumentLink)
+        Assert.Equal("the plan", New WebClient().DownloadString(saved.DocumentLink))
         Assert.Equal(2, manager.GetItems(Nothing).Count)
         WaitUntil(Function() manager.GetSharedWith(saved).Count = 2)
         Assert.Equal(sharedWith.OrderBy(Function(e) e), manager.GetSharedWith(saved).OrderBy(Function(e) e))

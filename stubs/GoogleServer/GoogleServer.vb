@@ -1,5 +1,6 @@
 ' Stands in for Google's sign-in (ClientLogin), Spreadsheets, Documents and Calendar servers: a small Atom server
 ' on HttpListener, bound to 127.0.0.1, that keeps everything the clients write in memory while it runs.
+' A document's link (docs/{key}) is served without a token, as a signed-in browser sees it; every other route checks it.
 ' Usage: GoogleServer.exe PORT email:password [email:password ...]
 Imports System.Collections.Specialized
 Imports System.IO
@@ -170,6 +171,12 @@ Module GoogleServer
     Function Route(r As Req, seg As String()) As Reply
         Dim v As String() = Nothing
         If M(r, seg, "POST accounts/ClientLogin", v) Then Return Login(r)
+        ' A document's link opens in a browser, which sends no token: it is served by its key alone.
+        If M(r, seg, "GET docs/*", v) Then
+            Dim d = Docs.FirstOrDefault(Function(x) x.Key = v(0))
+            If d Is Nothing Then Throw New Fault(404, "No such document")
+            Return New Reply With {.Code = 200, .Type = d.ContentType, .Data = d.Data}
+        End If
         If r.Auth Is Nothing OrElse r.Auth.IndexOf("auth=") < 0 OrElse
            Not Tokens.TryGetValue(r.Auth.Substring(r.Auth.IndexOf("auth=") + 5).Trim.Trim(""""c), r.User) Then
             Throw New Fault(401, "Token invalid")
@@ -191,10 +198,6 @@ Module GoogleServer
         If M(r, seg, "GET feeds/acl/private/full/*", v) Then Return ListRules(r, v(0))
         If M(r, seg, "POST feeds/acl/private/full/*", v) Then Return AddRule(r, v(0))
         If M(r, seg, "DELETE feeds/acl/private/full/*/*", v) Then Return DeleteRule(r, v(0), v(1))
-        If M(r, seg, "GET docs/*", v) Then
-            Dim d = FindDoc(r, v(0), False)
-            Return New Reply With {.Code = 200, .Type = d.ContentType, .Data = d.Data}
-        End If
         ' Calendar
         If M(r, seg, "GET calendar/feeds/*/private/full", v) Then Return ListEvents(r, v(0))
         If M(r, seg, "POST calendar/feeds/*/private/full", v) Then Return InsertEvent(r, v(0))
