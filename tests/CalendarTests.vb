@@ -2,7 +2,7 @@ Imports System.Threading
 Imports Google.GData.Calendar
 
 ''' <summary>
-''' The calendar jobs on data\SamplePlan.xml (work tasks 2, 3 and 4; pm@ on 2 and 3, tm@ on 3 and 4): the
+''' The calendar jobs on data\SamplePlan.xml (work tasks 2, 3 and 4, then a blank row; pm@ on 2 and 3, tm@ on 3 and 4): the
 ''' project manager publishes the plan as the manager's client does, the team member reads and updates the
 ''' assignments as the team client does, and the manager applies the updates, deletes the plan and analyses
 ''' the resources. Each test starts its own seeded server, so no event, comment or row of one test reaches
@@ -74,6 +74,7 @@ Public Class CalendarTests
 
     <Fact>
     Public Sub RepublishUpdatesTheSameEventsAndDropsThoseOfTasksNoLongerWorkTasks()
+        _plan.ActiveProject.Resources(1).EMailAddress = "r&d@projectgoo.test"
         Publish()
         Dim first = PlanEvents()
         _plan.ActiveProject.Tasks(2).Name = "Write the specification"

@@ -156,7 +156,9 @@ Public Class DocumentTests
         Dim sharedWith = {GoogleServerFixture.MemberEmail, "ann@projectgoo.test"}
         manager.SaveItem(New WorkSpaceItem With {.projName = "Apollo", .DocumentName = "Plan", .Description = "first", .LocalPath = file},
             sharedWith.Select(Function(e) NewResource(e, e, "Team Member")).ToList)
-        manager.SaveItem(New WorkSpaceItem With {.projName = "Gemini", .DocumentName = "Notes", .Description = "", .LocalPath = file}, New List(Of ResourceItem))
+        Dim notes = New WorkSpaceItem With {.projName = "Gemini", .DocumentName = "Notes", .Description = "", .LocalPath = file}
+        manager.SaveItem(notes, New List(Of ResourceItem))
+        manager.SaveItem(notes, New List(Of ResourceItem))
 
         Dim saved = Assert.Single(manager.GetItems("Apollo"))
         Assert.Equal("Plan", saved.DocumentName)
@@ -168,16 +170,17 @@ Public Class DocumentTests
         WaitUntil(Function() manager.GetSharedWith(saved).Count = 2)
         Assert.Equal(sharedWith.OrderBy(Function(e) e), manager.GetSharedWith(saved).OrderBy(Function(e) e))
 
-        manager.SaveItem(New WorkSpaceItem With {.ID = saved.ID, .projName = "Apollo", .DocumentName = "Plan", .Description = "second", .LocalPath = file},
+        manager.SaveItem(New WorkSpaceItem With {.ID = saved.ID, .projName = "Apollo", .DocumentName = "Plan v2", .Description = "second", .LocalPath = file},
             New List(Of ResourceItem))
         Dim changed = Assert.Single(manager.GetItems("Apollo"))
         Assert.Equal("second", changed.Description)
         Assert.Equal(saved.ID, changed.ID)
+        Assert.Equal(document.Id.AbsoluteUri, New GoogleFeedManager().GetDocumentFeed().Entries.Single(Function(e) e.Title.Text = "Plan v2 | Apollo").Id.AbsoluteUri)
 
         manager.DeleteItem(changed)
         Assert.Empty(manager.GetItems("Apollo"))
         Assert.Empty(manager.GetSharedWith(changed))
-        Assert.DoesNotContain("Plan | Apollo", New GoogleFeedManager().GetDocumentFeed().Entries.Select(Function(e) e.Title.Text))
+        Assert.DoesNotContain("Plan v2 | Apollo", New GoogleFeedManager().GetDocumentFeed().Entries.Select(Function(e) e.Title.Text))
         IO.File.Delete(file)
     End Sub
 

@@ -18,7 +18,10 @@ Public Class ListManagerTests
     <Fact>
     Public Sub DefectsAreListedByProjectAddedChangedAndDeleted()
         Dim manager As New DefectManager
-        manager.SaveItem(NewDefect("Apollo", "Crash on save"))
+        Dim apollo = NewDefect("Apollo", "Crash on save")
+        ' Saving the same item again, as an edit window does, changes its row.
+        manager.SaveItem(apollo)
+        manager.SaveItem(apollo)
         manager.SaveItem(NewDefect("Gemini", "Wrong total"))
 
         Dim saved = Assert.Single(manager.GetItems("Apollo"))
@@ -58,9 +61,11 @@ Public Class ListManagerTests
     <Fact>
     Public Sub IssuesAreListedAddedChangedAndDeleted()
         Dim manager As New IssueManager
-        manager.SaveItem(New IssueItem With {.projName = "Skylab", .issueReporter = "Pat", .issueOwner = "Tom", .issueStatus = "Open",
+        Dim skylab = New IssueItem With {.projName = "Skylab", .issueReporter = "Pat", .issueOwner = "Tom", .issueStatus = "Open",
             .issueCategory = "Scope", .issuePriority = "High", .issueDueDate = #5/6/2026#, .issueDiscussion = "talk",
-            .issueResolution = "", .issueTaskID = ""})
+            .issueResolution = "", .issueTaskID = ""}
+        manager.SaveItem(skylab)
+        manager.SaveItem(skylab)
 
         Dim saved = Assert.Single(manager.GetItems("Skylab"))
         Assert.Equal(#5/6/2026#, saved.issueDueDate)
@@ -75,10 +80,12 @@ Public Class ListManagerTests
     <Fact>
     Public Sub RisksAreListedAddedChangedAndDeleted()
         Dim manager As New RiskManager
-        manager.SaveItem(New RiskItem With {.projName = "Voyager", .riskReporter = "Pat", .riskOwner = "Tom", .riskStatus = "Open",
+        Dim voyager = New RiskItem With {.projName = "Voyager", .riskReporter = "Pat", .riskOwner = "Tom", .riskStatus = "Open",
             .riskCategory = "Cost", .riskDueDate = #7/8/2026#, .riskProbability = 40, .riskImpact = "High", .riskCost = 1250.5,
             .riskDesc = "desc", .riskMitigationPlan = "m", .riskContingencyPlan = "c", .riskTriggerDesc = "t", .riskTrigger = "x",
-            .riskTaskID = ""})
+            .riskTaskID = ""}
+        manager.SaveItem(voyager)
+        manager.SaveItem(voyager)
 
         Dim saved = Assert.Single(manager.GetItems("Voyager"))
         Assert.Equal(40, saved.riskProbability)
@@ -94,8 +101,10 @@ Public Class ListManagerTests
     <Fact>
     Public Sub ScheduleChangesAreListedAddedChangedAndDeleted()
         Dim manager As New ScheduleChangeManager
-        manager.SaveItem(New ScheduleChangeItem With {.projName = "Pioneer", .Owner = "Tom", .TaskID = "t-1", .EnteredDate = #1/2/2026#,
-            .NewStartDate = #2/2/2026#, .NewEndDate = #2/9/2026#, .Reason = "late parts", .Status = "1 - Pending"})
+        Dim pioneer = New ScheduleChangeItem With {.projName = "Pioneer", .Owner = "Tom", .TaskID = "t-1", .EnteredDate = #1/2/2026#,
+            .NewStartDate = #2/2/2026#, .NewEndDate = #2/9/2026#, .Reason = "late parts", .Status = "1 - Pending"}
+        manager.SaveItem(pioneer)
+        manager.SaveItem(pioneer)
 
         Dim saved = Assert.Single(manager.GetItems("Pioneer"))
         Assert.Equal(#2/9/2026#, saved.NewEndDate)
@@ -127,9 +136,11 @@ Public Class ListManagerTests
     Public Sub ResourcesAreListedWithAndWithoutCacheAddedChangedAndDeleted()
         Dim manager As New ResourceManager
         Dim before = manager.GetItems(False).Count
-        manager.SaveItem(New ResourceItem With {.ResourceName = "Ann Lee", .ResourceEmail = "ann@projectgoo.test", .ResourcePhone = "1",
+        Dim ann = New ResourceItem With {.ResourceName = "Ann Lee", .ResourceEmail = "ann@projectgoo.test", .ResourcePhone = "1",
             .ResourceIM = "ann", .ResourceType = "Work", .ResourceInitials = "AL", .ResourceGroup = "Portfolio Administrator",
-            .ResourceStdRate = 50.5, .ResourceOvtRate = 75, .CostUse = 0, .BaseCalendar = "Standard", .ResourceStatus = "Active"}, "")
+            .ResourceStdRate = 50.5, .ResourceOvtRate = 75, .CostUse = 0, .BaseCalendar = "Standard", .ResourceStatus = "Active"}
+        manager.SaveItem(ann, "")
+        manager.SaveItem(ann, ann.ResourceEmail)
 
         Assert.Equal(before, manager.GetItems(True).Count)
         Dim saved = manager.GetItems(False).Single(Function(r) r.ResourceEmail = "ann@projectgoo.test")
@@ -161,7 +172,9 @@ Public Class ListManagerTests
     <Fact>
     Public Sub DiscussionsAreKeptByEntityAddedChangedAndDeleted()
         Dim manager As New DiscussionManager
-        manager.SaveItem(New DiscussionItem With {.EntityID = "ab-12", .EntityType = "Defect", .Author = "Pat", .Comment = "first"})
+        Dim first = New DiscussionItem With {.EntityID = "ab-12", .EntityType = "Defect", .Author = "Pat", .Comment = "first"}
+        manager.SaveItem(first)
+        manager.SaveItem(first)
         manager.SaveItem(New DiscussionItem With {.EntityID = "cd-34", .EntityType = "Issue", .Author = "Tom", .Comment = "other"})
 
         Dim saved = Assert.Single(manager.GetItems("ab-12"))

@@ -2,7 +2,7 @@ Imports Microsoft.Office.Interop
 
 ''' <summary>
 ''' The plan jobs of ProjectManager, called as the project manager's client calls them, on the MS Project
-''' stand-in with data\SamplePlan.xml: a summary row 1 over the work tasks 2, 3 and 4.
+''' stand-in with data\SamplePlan.xml: a summary row 1 over the work tasks 2, 3 and 4, then a blank row.
 ''' </summary>
 Public Class ProjectManagerTests
 

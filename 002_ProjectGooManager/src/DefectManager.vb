@@ -101,8 +101,9 @@ Public Class DefectManager
                 'if the entry was not found add it
                 Dim newItem As New ListEntry
                 ' A new row always gets a fresh GUID rather than _defectItem.ID, and the item is
-                ' not given the new value. Saving the same unsaved item twice adds two rows.
-                newItem.Elements.Add(CreateListEntry("id", Guid.NewGuid.ToString))
+                ' given the new value, so saving the same item again updates this row.
+                _defectItem.ID = Guid.NewGuid.ToString
+                newItem.Elements.Add(CreateListEntry("id", _defectItem.ID))
                 newItem.Elements.Add(CreateListEntry("projectname", _defectItem.projName))
                 ' ToString is called on each field, so every field must be set. One Nothing field
                 ' throws before anything is inserted.

@@ -41,7 +41,7 @@ Public Class DiscussionManager
             ' Entity IDs are stored as "eid" plus the ID with hyphens removed, so the filter must
             ' apply the same transform as the insert. For example, "ab-12" is searched as
             ' "eidab12". An empty ID passes an empty filter value.
-            Dim listFeed As ListFeed = gfm.GetListFeedEx(worksheetFeed, ConfigurationManager.AppSettings("DiscussionsWorksheetList"), "entityid", IIf(String.IsNullOrEmpty(_entityID), "", "eid" + _entityID.Replace("-", "")), False)
+            Dim listFeed As ListFeed = gfm.GetListFeedEx(worksheetFeed, ConfigurationManager.AppSettings("DiscussionsWorksheetList"), "entityid", If(String.IsNullOrEmpty(_entityID), "", "eid" + _entityID.Replace("-", "")), False)
 
             For Each listEntry As ListEntry In listFeed.Entries
                 Dim discussionItem As New DiscussionItem
@@ -86,8 +86,9 @@ Public Class DiscussionManager
                 'entry was not found add it
                 Dim newItem As New ListEntry
                 ' A new row gets "id" plus a GUID with its 32 hex digits and no hyphens. The
-                ' item's own ID is ignored.
-                newItem.Elements.Add(CreateListEntry("id", "id" + Guid.NewGuid.ToString.Replace("-", "")))
+                ' item's own ID is replaced by it.
+                _discussionItem.ID = "id" + Guid.NewGuid.ToString.Replace("-", "")
+                newItem.Elements.Add(CreateListEntry("id", _discussionItem.ID))
                 ' EntityID must not be Nothing, or Replace throws before the insert.
                 newItem.Elements.Add(CreateListEntry("entityid", "eid" + _discussionItem.EntityID.Replace("-", "")))
                 newItem.Elements.Add(CreateListEntry("entitytype", _discussionItem.EntityType))

@@ -140,10 +140,8 @@ Public Class GoogleConfigurationManager
 
             For Each Path As String In filePaths
                 Dim fiInfo As New FileInfo(Path)
-                ' Drops the last four characters, e.g. "ProjectGoo Risks.xls" gives
-                ' "ProjectGoo Risks" but "Defects.xlsx" gives "Defects.". A name shorter than
-                ' four characters throws.
-                Dim fileTitle As String = fiInfo.Name.Substring(0, fiInfo.Name.Length - 4)
+                ' Drops the extension, e.g. "ProjectGoo Risks.xls" gives "ProjectGoo Risks".
+                Dim fileTitle As String = IO.Path.GetFileNameWithoutExtension(fiInfo.Name)
                 If Not ExistsInGoogleDocuments(systemFiles, fileTitle) Then
                     Dim query As New DocumentsListQuery
                     query.Title = fileTitle

@@ -143,7 +143,7 @@ Public Class GoogleFeedManager
                 linkURI = entry.Links.Item(0).HRef.ToString()
                 If Not String.IsNullOrEmpty(searchString) Then
                     ' q runs a full-text search over the rows.
-                    linkURI = linkURI & "?q=" & searchString
+                    linkURI = linkURI & "?q=" & HttpUtility.UrlEncode(searchString)
                 End If
 
                 Dim lquery As ListQuery = New ListQuery(linkURI)
@@ -172,7 +172,7 @@ Public Class GoogleFeedManager
                     ' "Status" and "Open" give "?sq=status%3dOpen".
                     linkURI = linkURI & "?sq=" & HttpUtility.UrlEncode(columnName.ToLower & "=" & searchString)
                 ElseIf Not String.IsNullOrEmpty(searchString) Then
-                    linkURI = linkURI & "?q=" & searchString
+                    linkURI = linkURI & "?q=" & HttpUtility.UrlEncode(searchString)
                 End If
 
                 Dim lquery As ListQuery = New ListQuery(linkURI)

@@ -89,9 +89,10 @@ Public Class IssueManager
 
                 listEntry = New ListEntry
 
-                ' A new row always gets a freshly generated GUID rather than _issueItem.ID, so the
-                ' caller's item does not learn the stored id from this call.
-                listEntry.Elements.Add(Helpers.CreateListEntry("id", Guid.NewGuid.ToString))
+                ' A new row always gets a freshly generated GUID rather than _issueItem.ID, and the
+                ' caller's item is given the stored id.
+                _issueItem.ID = Guid.NewGuid.ToString
+                listEntry.Elements.Add(Helpers.CreateListEntry("id", _issueItem.ID))
 
                 listEntry.Elements.Add(Helpers.CreateListEntry("projectname", _issueItem.projName))
                 listEntry.Elements.Add(Helpers.CreateListEntry("reporter", _issueItem.issueReporter.ToString))

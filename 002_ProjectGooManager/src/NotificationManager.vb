@@ -80,6 +80,8 @@ Public Class NotificationManager
             notifyNewEnterpriseResource = False
             Call LogManager.LogIt(System.Reflection.MethodBase.GetCurrentMethod.Name, serr.Message, serr.StackTrace)
         End Try
+        mail.Dispose()
+        smtpMail.Dispose()
 
         If newResourceObject.ResourceGroup <> "Team Member" Then
 
@@ -122,6 +124,8 @@ Public Class NotificationManager
         Catch serr As Exception
             Call LogManager.LogIt(System.Reflection.MethodBase.GetCurrentMethod.Name, serr.Message, serr.StackTrace)
         End Try
+        mail.Dispose()
+        smtpMail.Dispose()
 
     End Sub
 

@@ -223,7 +223,7 @@ Public Class ProjectManager
         Dim returnTask As New TaskItem
         Try
             For Each _task As MSProject.Task In _activeProject.Tasks
-                If Not Convert.ToBoolean(_task.Summary) Then
+                If _task IsNot Nothing AndAlso Not Convert.ToBoolean(_task.Summary) Then
                     Select Case ConfigurationManager.AppSettings("MSProjectVersion")
                         Case ("P12")
                             ' The key depends on MSProjectVersion. P12 compares the task Guid, and
@@ -257,7 +257,7 @@ Public Class ProjectManager
 
         Try
             For Each _task As MSProject.Task In _activeProject.Tasks
-                If Not Convert.ToBoolean(_task.Summary) Then
+                If _task IsNot Nothing AndAlso Not Convert.ToBoolean(_task.Summary) Then
                     taskItem = New TaskItem
                     Select Case ConfigurationManager.AppSettings("MSProjectVersion")
                         Case ("P12")

@@ -97,11 +97,12 @@ Public Class ResourceManager
             Next
 
             ' When no row matches, a stale or empty ID produces a new record with a fresh GUID.
-            ' The caller's item keeps its old ID.
+            ' The caller's item is given the new ID.
             If row Is Nothing Then
                 Dim itm As New Google.GData.Spreadsheets.ListEntry
                 ' Every property must be set, because ToString on a Nothing value throws.
-                itm.Elements.Add(Helpers.CreateListEntry("id", Guid.NewGuid.ToString))
+                _resourceItem.ID = Guid.NewGuid.ToString
+                itm.Elements.Add(Helpers.CreateListEntry("id", _resourceItem.ID))
                 itm.Elements.Add(Helpers.CreateListEntry("resourcename", _resourceItem.ResourceName.ToString))
                 itm.Elements.Add(Helpers.CreateListEntry("resourceemail", _resourceItem.ResourceEmail.ToString))
                 itm.Elements.Add(Helpers.CreateListEntry("resourcephone", _resourceItem.ResourcePhone.ToString))

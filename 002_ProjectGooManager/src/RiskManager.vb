@@ -83,10 +83,11 @@ Public Class RiskManager
             Next
 
             ' A new row always gets a fresh GUID, whatever ID the item carries, and the item
-            ' itself is not given the new ID.
+            ' itself is given the new ID.
             If row Is Nothing Then
                 Dim itm As New Google.GData.Spreadsheets.ListEntry
-                itm.Elements.Add(Helpers.CreateListEntry("id", Guid.NewGuid.ToString))
+                _riskItem.ID = Guid.NewGuid.ToString
+                itm.Elements.Add(Helpers.CreateListEntry("id", _riskItem.ID))
                 itm.Elements.Add(Helpers.CreateListEntry("projectname", _riskItem.projName))
                 itm.Elements.Add(Helpers.CreateListEntry("reporter", _riskItem.riskReporter.ToString))
                 itm.Elements.Add(Helpers.CreateListEntry("owner", _riskItem.riskOwner.ToString))

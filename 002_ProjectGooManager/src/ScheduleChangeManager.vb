@@ -68,10 +68,11 @@ Public Class ScheduleChangeManager
             Next
 
             ' A new row always gets a fresh Guid, and the item's own ID is ignored. The new ID is
-            ' not written back to the item, so saving the same item again inserts another row.
+            ' written back to the item, so saving the same item again updates this row.
             If rowfound Is Nothing Then
                 Dim newEntry As New ListEntry
-                newEntry.Elements.Add(Helpers.CreateListEntry("id", Guid.NewGuid.ToString))
+                _scheduleChangeItem.ID = Guid.NewGuid.ToString
+                newEntry.Elements.Add(Helpers.CreateListEntry("id", _scheduleChangeItem.ID))
                 newEntry.Elements.Add(Helpers.CreateListEntry("entereddate", CStr(_scheduleChangeItem.EnteredDate.ToUniversalTime)))
                 newEntry.Elements.Add(Helpers.CreateListEntry("projectname", _scheduleChangeItem.projName))
                 newEntry.Elements.Add(Helpers.CreateListEntry("owner", _scheduleChangeItem.Owner.ToString))

@@ -65,6 +65,8 @@ Public Class SynchManager
                 taskXMLExisting.LoadXml(eventEntryExisting.Content.Content)
                 ' Loop through each task in the MS Project plan
                 For Each taskob As Task In CType(projMgr.ActiveProject, _IProjectDoc).Tasks
+                    ' A blank row of the plan is Nothing in the Tasks collection.
+                    If taskob Is Nothing Then Continue For
                     Dim taskRetrieved As Boolean = False
                     Dim mpVersion As String = Configuration.ConfigurationManager.AppSettings("MSProjectVersion")
                     ' MSProjectVersion selects the key stored in TaskData/Guid. P12 uses the task
@@ -73,11 +75,11 @@ Public Class SynchManager
                     If mpVersion = "P12" Then
                         ' An entry without a TaskData/Guid node makes SelectSingleNode return
                         ' Nothing, and InnerXml then throws.
-                        If taskXMLExisting.SelectSingleNode("TaskData/Guid").InnerXml = taskob.Guid Then
+                        If taskXMLExisting.SelectSingleNode("TaskData/Guid").InnerText = taskob.Guid Then
                             taskRetrieved = True
                         End If
                     ElseIf mpVersion = "P11" Then
-                        If taskXMLExisting.SelectSingleNode("TaskData/Guid").InnerXml = taskob.UniqueID & "_" & taskob.Project Then
+                        If taskXMLExisting.SelectSingleNode("TaskData/Guid").InnerText = taskob.UniqueID & "_" & taskob.Project Then
                             taskRetrieved = True
                         End If
                     End If
@@ -315,8 +317,8 @@ Public Class SynchManager
             For i As Integer = 1 To mpTaskCnt
                 ' The Tasks collection is indexed from 1.
                 Dim taskob As Task = CType(projMgr.ActiveProject, _IProjectDoc).Tasks(i)
-                'Skip over the task if it is a Summary Task - we want work packages
-                If Not (Convert.ToBoolean(taskob.Summary)) Then
+                'Skip over the task if it is a blank row or a Summary Task - we want work packages
+                If taskob IsNot Nothing AndAlso Not (Convert.ToBoolean(taskob.Summary)) Then
                     'Add the task id to the list
                     Dim mpVersion As String = Configuration.ConfigurationManager.AppSettings("MSProjectVersion")
                     If mpVersion = "P12" Then
@@ -349,12 +351,12 @@ Public Class SynchManager
                             taskXMLExisting.LoadXml(_entry.Content.Content)
                             mpVersion = Configuration.ConfigurationManager.AppSettings("MSProjectVersion")
                             If mpVersion = "P12" Then
-                                If taskXMLExisting.SelectSingleNode("TaskData/Guid").InnerXml = taskob.Guid Then
+                                If taskXMLExisting.SelectSingleNode("TaskData/Guid").InnerText = taskob.Guid Then
                                     _eventEntry = _entry
                                     Exit For
                                 End If
                             ElseIf mpVersion = "P11" Then
-                                If taskXMLExisting.SelectSingleNode("TaskData/Guid").InnerXml = taskob.UniqueID & "_" & taskob.Project Then
+                                If taskXMLExisting.SelectSingleNode("TaskData/Guid").InnerText = taskob.UniqueID & "_" & taskob.Project Then
                                     _eventEntry = _entry
                                     Exit For
                                 End If
@@ -409,7 +411,7 @@ Public Class SynchManager
                                                               """ RemainingWork=""" & _
                                                               a.RemainingWork / 60 & _
                                                               """ Email=""" & _
-                                                              r.EMailAddress & _
+                                                              Security.SecurityElement.Escape(r.EMailAddress) & _
                                                               """ />")
                                         End If
                                     Next
@@ -420,7 +422,7 @@ Public Class SynchManager
                             If mpVersion = "P12" Then
                                 stbTaskXML.Append("<Guid>" & taskob.Guid & "</Guid>")
                             ElseIf mpVersion = "P11" Then
-                                stbTaskXML.Append("<Guid>" & taskob.UniqueID & "_" & taskob.Project & "</Guid>")
+                                stbTaskXML.Append("<Guid>" & Security.SecurityElement.Escape(taskob.UniqueID & "_" & taskob.Project) & "</Guid>")
                             End If
                             stbTaskXML.Append("<Work>" & taskob.Work / 60 & "</Work>")
                             stbTaskXML.Append("<ActualWork>" & taskob.ActualWork / 60 & "</ActualWork>")
@@ -471,7 +473,7 @@ Public Class SynchManager
                                                               """ RemainingWork=""" & _
                                                               a.RemainingWork / 60 & _
                                                               """ Email=""" & _
-                                                              r.EMailAddress & _
+                                                              Security.SecurityElement.Escape(r.EMailAddress) & _
                                                               """ />")
                                         End If
                                     Next
@@ -482,7 +484,7 @@ Public Class SynchManager
                             If mpVersion = "P12" Then
                                 stbTaskXML.Append("<Guid>" & taskob.Guid & "</Guid>")
                             ElseIf mpVersion = "P11" Then
-                                stbTaskXML.Append("<Guid>" & taskob.UniqueID & "_" & taskob.Project & "</Guid>")
+                                stbTaskXML.Append("<Guid>" & Security.SecurityElement.Escape(taskob.UniqueID & "_" & taskob.Project) & "</Guid>")
                             End If
                             stbTaskXML.Append("<Work>" & taskob.Work / 60 & "</Work>")
                             stbTaskXML.Append("<ActualWork>" & taskob.ActualWork / 60 & "</ActualWork>")
@@ -513,7 +515,7 @@ Public Class SynchManager
                     ' deleted. This includes events for tasks that were removed or have since
                     ' become summary tasks. If MSProjectVersion is neither P12 nor P11, no IDs are
                     ' collected and every existing event is deleted.
-                    If Not projectTaskIDs.Contains(taskXMLExisting.SelectSingleNode("TaskData/Guid").InnerXml) Then
+                    If Not projectTaskIDs.Contains(taskXMLExisting.SelectSingleNode("TaskData/Guid").InnerText) Then
                         eventEntryExisting.BatchData = New GDataBatchEntryData(GDataBatchOperationType.delete)
                         _eventEntries.Add(eventEntryExisting)
                     End If

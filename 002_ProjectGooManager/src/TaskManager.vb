@@ -38,7 +38,7 @@ Public Class TaskManager
                 ' indexing throws.
                 newTask.ProjectName = eventEntry.Locations(0).ValueString
                 newTask.taskName = eventEntry.Title.Text
-                newTask.taskGuid = eeXml.SelectSingleNode("TaskData/Guid").InnerXml
+                newTask.taskGuid = eeXml.SelectSingleNode("TaskData/Guid").InnerText
                 newTask.StartTime = eventEntry.Times(0).StartTime
                 newTask.FinishTime = eventEntry.Times(0).EndTime
                 newTask.taskLastUpdated = CDate(eeXml.SelectSingleNode("TaskData/LastUpdated").InnerXml)

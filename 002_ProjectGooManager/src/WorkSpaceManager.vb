@@ -63,7 +63,7 @@ Public Class WorkSpaceManager
             Dim workspaceItemToUpdate As ListEntry = Nothing
             For Each entry As ListEntry In lf.Entries
                 ' IDs are compared as strings against the id column. A new row gets a fresh Guid,
-                ' not the ID passed in.
+                ' not the ID passed in, and the item is given it.
                 If _workspaceItem.ID.ToString = entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("id", ""))).Value Then
                     workspaceItemToUpdate = entry
                     Exit For
@@ -80,7 +80,8 @@ Public Class WorkSpaceManager
 
                 'Document is added, so now add spreadsheet entry to hold it together
                 Dim newEntry As New ListEntry
-                newEntry.Elements.Add(Helpers.CreateListEntry("id", Guid.NewGuid.ToString))
+                _workspaceItem.ID = Guid.NewGuid.ToString
+                newEntry.Elements.Add(Helpers.CreateListEntry("id", _workspaceItem.ID))
                 newEntry.Elements.Add(Helpers.CreateListEntry("projectname", _workspaceItem.projName))
                 newEntry.Elements.Add(Helpers.CreateListEntry("documentname", _workspaceItem.DocumentName.ToString))
                 ' The row stores the document's alternate link. Edits never change this column.
@@ -93,6 +94,8 @@ Public Class WorkSpaceManager
                 docAcl = de.Id.AbsoluteUri.Replace("/documents/", "/acl/")
             Else
                 'Have this item and just editing, so just update the spreadsheet entry fields
+                ' The document still has the title it was given from the row's stored values.
+                Dim storedTitle As String = workspaceItemToUpdate.Elements(workspaceItemToUpdate.Elements.IndexOf(Helpers.CreateListEntry("documentname", ""))).Value & " | " & workspaceItemToUpdate.Elements(workspaceItemToUpdate.Elements.IndexOf(Helpers.CreateListEntry("projectname", ""))).Value
                 workspaceItemToUpdate.Elements.Item(workspaceItemToUpdate.Elements.IndexOf(Helpers.CreateListEntry("projectname", ""))).Value = _workspaceItem.projName.ToString
                 workspaceItemToUpdate.Elements.Item(workspaceItemToUpdate.Elements.IndexOf(Helpers.CreateListEntry("documentname", ""))).Value = _workspaceItem.DocumentName.ToString
                 workspaceItemToUpdate.Elements.Item(workspaceItemToUpdate.Elements.IndexOf(Helpers.CreateListEntry("description", ""))).Value = _workspaceItem.Description.ToString
@@ -100,14 +103,17 @@ Public Class WorkSpaceManager
                 workspaceItemToUpdate.Update()
 
                 Dim query As New DocumentsListQuery()
-                ' The title is built from the item's current values, so it must match the title
-                ' the document was uploaded with. The first exact match is used.
-                query.Title = _workspaceItem.DocumentName.ToString & " | " & _workspaceItem.projName.ToString
+                ' The document is found by the title built from the row's values before this edit,
+                ' and is then given the title of the item's current values. The first exact match
+                ' is used.
+                query.Title = storedTitle
                 query.TitleExact = True
                 query.UseSSL = True
                 Dim dlf As DocumentsFeed = docsVar.Query(query)
                 If dlf.Entries.Count > 0 Then
                     Dim de As DocumentEntry = dlf.Entries.Item(0)
+                    de.Title.Text = _workspaceItem.DocumentName.ToString & " | " & _workspaceItem.projName.ToString
+                    de.Update()
                     docAcl = de.Id.AbsoluteUri.Replace("/documents/", "/acl/")
                 Else
                     ' When this throws, the row is already updated and no sharing is started.

@@ -192,6 +192,7 @@ Module GoogleServer
         If M(r, seg, "GET feeds/documents/private/full", v) Then Return ListDocs(r, False)
         If M(r, seg, "GET feeds/documents/private/full/-/folder", v) Then Return ListDocs(r, True)
         If M(r, seg, "POST feeds/documents/private/full", v) Then Return CreateDoc(r)
+        If M(r, seg, "PUT feeds/documents/private/full/*", v) Then Return RenameDoc(r, v(0))
         If M(r, seg, "DELETE feeds/documents/private/full/*", v) Then Return DeleteDoc(r, v(0))
         If M(r, seg, "GET feeds/folders/private/full/*", v) Then Return FolderContents(r, v(0))
         If M(r, seg, "POST feeds/folders/private/full/*", v) Then Return MoveIntoFolder(r, v(0))
@@ -443,6 +444,14 @@ Module GoogleServer
         End If
         Docs.Add(d)
         Return AtomReply(DocXml(d), 201)
+    End Function
+
+    ''' <summary>A PUT entry gives the document its title.</summary>
+    Function RenameDoc(r As Req, key As String) As Reply
+        Dim d = FindDoc(r, key, True)
+        d.Title = If(r.Xml().Element(Atom + "title")?.Value, d.Title)
+        d.Updated = Date.UtcNow
+        Return AtomReply(DocXml(d))
     End Function
 
     Function DeleteDoc(r As Req, key As String) As Reply

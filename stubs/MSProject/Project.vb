@@ -50,6 +50,8 @@ Namespace Microsoft.Office.Interop.MSProject
             Dim byUid As New Dictionary(Of String, Task), resByUid As New Dictionary(Of String, Resource)
 
             For Each t In plan.<p:Tasks>.<p:Task>
+                ' A blank row of the plan (IsNull) is Nothing in Tasks, as in the object model.
+                If t.<p:IsNull>.Value = "1" Then pj.Tasks.Items.Add(Nothing) : Continue For
                 Dim task As New Task With {.UniqueID = CInt(t.<p:UID>.Value), .ID = CInt(t.<p:ID>.Value), .Guid = t.<p:GUID>.Value,
                     .Name = t.<p:Name>.Value, .Project = pj.Name, .Summary = t.<p:Summary>.Value = "1",
                     .Start = AsDate(t.<p:Start>.Value), .Finish = AsDate(t.<p:Finish>.Value),
