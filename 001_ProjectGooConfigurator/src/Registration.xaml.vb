@@ -310,7 +310,12 @@ Public Class Registration
         smtpclient.Port = CInt(Helper.DecryptString(My.Settings.regFromPort))
         smtpclient.EnableSsl = CBool(Helper.DecryptString(My.Settings.regFromUseSSL))
 
-        smtpclient.Send(mail)
+        Try
+            smtpclient.Send(mail)
+        Finally
+            smtpclient.Dispose()
+            mail.Dispose()
+        End Try
     End Sub
 
 End Class
