@@ -23,6 +23,7 @@ Public Class DocumentsController
 
         Try
             Dim workSpaceProjects As List(Of WorkSpaceItem) = workSpaceMgr.GetItems("")
+            _projectDocuments = New List(Of WorkSpaceItem)
 
             'Loop workspaces retrieved and add those whose project is in the projects passed.
             For Each wsProject As WorkSpaceItem In workSpaceProjects

@@ -66,6 +66,7 @@ Public Class EditDefect
             _editDefect.projName = CStr(editDefectProjectNameComboBox.SelectedItem)
         Else
             MessageBox.Show("Project Name, Defect Reporter, Assigned To and Defect Summary Are Required Fields. Please Enter In Required Data and Retry 'Save'.", "Missing Required Fields", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
+            Exit Sub
         End If
         ' Both combo boxes are non-editable and bound to _resList, so non-empty Text means
         ' SelectedItem is a ResourceItem and the casts below hold.
@@ -74,6 +75,7 @@ Public Class EditDefect
             _editDefect.defectAssignedTo = DirectCast(editDefectAssignedToComboBox.SelectedItem, ResourceItem).ResourceName
         Else
             MessageBox.Show("Project Name, Defect Reporter, Assigned To and Defect Summary Are Required Fields. Please Enter In Required Data and Retry 'Save'.", "Missing Required Fields", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
+            Exit Sub
         End If
 
         _editDefect.defectStatus = editDefectStatusComboBox.Text
@@ -81,14 +83,15 @@ Public Class EditDefect
         _editDefect.defectType = editDefectTypeComboBox.Text
         _editDefect.reproducibility = editDefectReproducibilityComboBox.Text
         _editDefect.defectOS = editDefectOSComboBox.Text
-        _editDefect.defectReportDate = editDefectReportDatePicker.SelectedDate
+        _editDefect.defectReportDate = editDefectReportDatePicker.SelectedDate.GetValueOrDefault()
         _editDefect.defectSummary = editDefectProjectSummaryTextBox.Text
         _editDefect.defectDesc = editDefectDescriptionTextBox.Text
         _editDefect.defectReproduceSteps = editDefectReproduceStepsTextBox.Text
         _editDefect.defectAdditionalInfo = editDefectAdditionalInfoTextBox.Text
         _editDefect.defectTaskID = editDefectLinkTextBox.Text
 
-        ' Only the summary check decides whether the back end is called.
+        ' A failed check above has already returned, so the summary check is the last one
+        ' before the back end is called.
         If Not String.IsNullOrEmpty(editDefectProjectSummaryTextBox.Text) Then
             Try
                 Cursor = System.Windows.Input.Cursors.Wait

@@ -73,7 +73,7 @@ Public Class EditIssue
             _editIssueItem.issueCategory = editissueCategoryComboBox.Text
             _editIssueItem.issuePriority = editissuePriorityComboBox.Text
             ' May be Nothing, since the due date is not checked above.
-            _editIssueItem.issueDueDate = editissueDueDatePicker.SelectedDate
+            _editIssueItem.issueDueDate = editissueDueDatePicker.SelectedDate.GetValueOrDefault()
             _editIssueItem.issueDiscussion = editissueDiscussionTextBox.Text
             _editIssueItem.issueResolution = editissueResolutionTextBox.Text
             _editIssueItem.issueTaskID = editissueLinkTextBox.Text

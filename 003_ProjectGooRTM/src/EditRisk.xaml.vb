@@ -130,20 +130,9 @@ Public Class EditRisk
             'RISK CATEGORY
             _editRisk.riskCategory = editRiskCategoryComboBox.Text
             'RISK DUE DATE
-            _editRisk.riskDueDate = editRiskDueDatePicker.SelectedDate
-            'RISK PROBABILITY
-            If String.IsNullOrEmpty(editRiskProbabilityTextBox.Text) = False Then
-                ' CLEARING THE BOX LEAVES THE STORED PROBABILITY UNCHANGED INSTEAD OF BLANKING IT.
-                _editRisk.riskProbability = editRiskProbabilityTextBox.Text
-            End If
+            _editRisk.riskDueDate = editRiskDueDatePicker.SelectedDate.GetValueOrDefault()
             'RISK IMPACT
             _editRisk.riskImpact = editRiskImpactComboBox.Text
-            'RISK COST (TO CONVERT TO A DOUBLE, VALIDATE THAT IT IS NOT EMPTY PRIOR TO THE CONVERSION
-            If String.IsNullOrEmpty(editRiskCostTextBox.Text) = False Then
-                ' CLEARING THE BOX KEEPS THE OLD COST. PARSING FOLLOWS THE CURRENT CULTURE, SO
-                ' "1,250.5" GIVES 1250.5 UNDER EN-US.
-                _editRisk.riskCost = Convert.ToDouble(editRiskCostTextBox.Text)
-            End If
             'RISK MITIGATION PLAN
             _editRisk.riskMitigationPlan = editRiskMitigationTextBox.Text
             'RISK CONTINGENCY PLAN
@@ -158,6 +147,20 @@ Public Class EditRisk
 
             'CATCH EXCEPTIONS
             Try
+
+                'RISK PROBABILITY
+                If String.IsNullOrEmpty(editRiskProbabilityTextBox.Text) = False Then
+                    ' CLEARING THE BOX LEAVES THE STORED PROBABILITY UNCHANGED INSTEAD OF BLANKING IT.
+                    ' TEXT THAT IS NOT A WHOLE NUMBER THROWS INTO THE CATCH BELOW.
+                    _editRisk.riskProbability = editRiskProbabilityTextBox.Text
+                End If
+                'RISK COST (TO CONVERT TO A DOUBLE, VALIDATE THAT IT IS NOT EMPTY PRIOR TO THE CONVERSION
+                If String.IsNullOrEmpty(editRiskCostTextBox.Text) = False Then
+                    ' CLEARING THE BOX KEEPS THE OLD COST. PARSING FOLLOWS THE CURRENT CULTURE, SO
+                    ' "1,250.5" GIVES 1250.5 UNDER EN-US. TEXT THAT IS NOT A NUMBER THROWS INTO
+                    ' THE CATCH BELOW.
+                    _editRisk.riskCost = Convert.ToDouble(editRiskCostTextBox.Text)
+                End If
 
                 'SET WAIT CURSOR TO WARN USER WAIT FOR COMMAND TO COMPLETE
                 Me.Cursor = Cursors.Wait

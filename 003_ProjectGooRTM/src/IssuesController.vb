@@ -27,6 +27,7 @@ Public Class IssuesController
         Try
             'Make the projects list available outside of the sub.
             _projects = projects
+            _projectIssues = New List(Of IssueItem)
 
             Dim issueMgr As New IssueManager
             Dim loggedInUser As New AuthManager
@@ -44,8 +45,7 @@ Public Class IssuesController
                     ' And evaluates both sides, so the owner lookup runs for every issue and
                     ' project pair.
                     If issue.projName = selProject And issue.issueOwner = ListSorter.findResourceItemByEmail(loggedInUser.Username, resources).ResourceName Then
-                        ' Results build up in the field, so repeated calls on one instance return
-                        ' earlier matches again. A duplicated project name adds an issue twice.
+                        ' A duplicated project name adds an issue twice.
                         _projectIssues.Add(issue)
                     End If
                 Next

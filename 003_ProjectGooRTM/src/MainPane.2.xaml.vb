@@ -144,9 +144,9 @@ Partial Public Class MainPane
             ' called. If the update returns False, they stay on the item and edit mode stays open.
             Dim _selectedAssignment As TaskItem = DirectCast(assignmentsDataGridControl.SelectedItem, TaskItem)
             ' The same formula as the selection handler. With 10 actual and 30 remaining hours
-            ' this stores 25. The percentage box is never edited directly, so this is its only
-            ' source.
-            _selectedAssignment.taskPendingPercentWorkComplete = Math.Round(100 * (CDbl(pendingActualWorkTextBox.Text) / (CDbl(pendingActualWorkTextBox.Text) + CDbl(pendingRemainingWorkTextBox.Text))), 0)
+            ' this stores 25; with no hours at all it stores 0 instead of dividing by zero. The
+            ' percentage box is never edited directly, so this is its only source.
+            _selectedAssignment.taskPendingPercentWorkComplete = If(CDbl(pendingActualWorkTextBox.Text) + CDbl(pendingRemainingWorkTextBox.Text) = 0, 0, Math.Round(100 * (CDbl(pendingActualWorkTextBox.Text) / (CDbl(pendingActualWorkTextBox.Text) + CDbl(pendingRemainingWorkTextBox.Text))), 0))
             _selectedAssignment.taskPendingActualWork = pendingActualWorkTextBox.Text
             _selectedAssignment.taskPendingRemainingWork = pendingRemainingWorkTextBox.Text
             Dim assignmentsController As New AssignmentsController
@@ -330,10 +330,11 @@ Partial Public Class MainPane
                 Dim _selectedDefect As DefectItem = DirectCast(defectsDataGridControl.SelectedItem, DefectItem)
                 ' Status, reproducibility and severity are taken from the combo box text. The
                 ' assignee comes from the selected ResourceItem.
-                _selectedDefect.defectStatus = defectStatusComboBox.Text
-                ' With no assignee selected, the cast yields Nothing and this line throws. The
-                ' Catch below then keeps edit mode open.
+                ' With no assignee selected, the cast yields Nothing and this line throws before
+                ' any field is changed. The Catch below then shows the failure and keeps edit mode
+                ' open.
                 _selectedDefect.defectAssignedTo = DirectCast(defectAssignedToComboBox.SelectedItem, ResourceItem).ResourceName
+                _selectedDefect.defectStatus = defectStatusComboBox.Text
 
                 _selectedDefect.reproducibility = defectReproducibilityComboBox.Text
                 _selectedDefect.severity = defectSeverityComboBox.Text
@@ -361,6 +362,7 @@ Partial Public Class MainPane
 
                 End If
             Catch ex As Exception
+                MessageBox.Show("Updating This Defect Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Updating Defect Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
                 ' On any exception the controls return to edit mode, so the user can retry or
                 ' cancel.
                 defectsDataGridControl.IsEnabled = False

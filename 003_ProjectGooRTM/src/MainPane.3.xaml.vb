@@ -17,10 +17,11 @@ Partial Public Class MainPane
                 ' The selected item is changed in place before UpdateIssue runs, so the grid's
                 ' object keeps the new values even when the call returns False or throws.
                 Dim _issue As IssueItem = CType(issuesDataGridControl.SelectedItem, IssueItem)
-                _issue.issueStatus = issueStatusComboBox.Text
-                ' With no owner selected this cast yields Nothing and reading ResourceName throws;
-                ' the Catch below then keeps the fields open for another try.
+                ' With no owner selected this cast yields Nothing and reading ResourceName throws
+                ' before any field is changed; the Catch below then shows the failure and keeps the
+                ' fields open for another try.
                 _issue.issueOwner = CType(issueOwnerComboBox.SelectedItem, ResourceItem).ResourceName
+                _issue.issueStatus = issueStatusComboBox.Text
                 _issue.issueDiscussion = issueDiscussionTextBox.Text
                 _issue.issueResolution = issueResolutionTextBox.Text
 
@@ -54,6 +55,7 @@ Partial Public Class MainPane
                     issuesDataGridControl.SelectedItem = _issue
                 End If
             Catch _ex As Exception
+                MessageBox.Show("Updating This Issue Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & _ex.Message, "Updating Issue Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
                 ' Any failure puts the pane back into edit mode with the grid locked, so
                 ' SelectedItem still points at the item being edited.
                 issuesDataGridControl.IsEnabled = False
@@ -240,11 +242,11 @@ Partial Public Class MainPane
 
             Try
                 ' Same flow as the issue save: the item is changed in place before UpdateRisk, a
-                ' missing owner throws into the Catch, and a False result leaves the pane in edit
-                ' mode.
+                ' missing owner throws into the Catch before any field is changed, and a False
+                ' result leaves the pane in edit mode.
                 Dim _risk As RiskItem = CType(risksDataGridControl.SelectedItem, RiskItem)
-                _risk.riskStatus = riskStatusComboBox.Text
                 _risk.riskOwner = CType(riskOwnerComboBox.SelectedItem, ResourceItem).ResourceName
+                _risk.riskStatus = riskStatusComboBox.Text
                 _risk.riskDesc = riskDescriptionTextBox.Text
                 _risk.riskMitigationPlan = riskMitigationTextBox.Text
 
@@ -272,6 +274,7 @@ Partial Public Class MainPane
                     risksDataGridControl.SelectedItem = _risk
                 End If
             Catch _ex As Exception
+                MessageBox.Show("Updating This Risk Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & _ex.Message, "Updating Risk Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
                 ' Any failure puts the pane back into edit mode with the grid locked, keeping the
                 ' edited item selected.
                 riskStatusComboBox.IsEnabled = True
@@ -412,6 +415,7 @@ Partial Public Class MainPane
             _managerStatusUpdateThread.Start()
 
         Catch _ex As Exception
+            MessageBox.Show("There Was A Problem Retrieving Assignments. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & _ex.Message, "Retrieving Assignments Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
         Finally
             Me.Cursor = Nothing
         End Try
@@ -644,7 +648,9 @@ Partial Public Class MainPane
         Dispatcher.BeginInvoke(DispatcherPriority.Normal, New ThreadStart(AddressOf ResetAssignmentGrid))
         Dim _auth As New AuthManager
 
-        _statusBarText = "Authenticated User:  " & _auth.Username & ", Total Assignment(s): " & assignmentsDataGridControl.Items.Count.ToString
+        ' This runs on the worker thread, which may not read the grid, so the total is taken from
+        ' _tasks, the list ResetAssignmentGrid binds.
+        _statusBarText = "Authenticated User:  " & _auth.Username & ", Total Assignment(s): " & _tasks.Count.ToString
         Dispatcher.BeginInvoke(DispatcherPriority.Normal, New ThreadStart(AddressOf UpdateAssignmentsStatusBar))
     End Sub
 

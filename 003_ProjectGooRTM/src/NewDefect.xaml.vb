@@ -52,7 +52,7 @@ Public Class NewDefect
             _newDefectItem.defectType = newDefectTypeComboBox.Text
             _newDefectItem.reproducibility = newDefectReproducibilityComboBox.Text
             _newDefectItem.defectOS = newDefectOSComboBox.Text
-            _newDefectItem.defectReportDate = newDefectReportDatePicker.SelectedDate
+            _newDefectItem.defectReportDate = newDefectReportDatePicker.SelectedDate.GetValueOrDefault()
             _newDefectItem.defectSummary = newDefectProjectSummaryTextBox.Text
             _newDefectItem.defectDesc = newDefectDescriptionTextBox.Text
             _newDefectItem.defectReproduceSteps = newDefectReproduceStepsTextBox.Text

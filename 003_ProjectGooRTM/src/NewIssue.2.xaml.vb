@@ -54,7 +54,7 @@ Partial Public Class NewIssue
             _newIssueItem.issueCategory = newissueCategoryComboBox.Text
             _newIssueItem.issuePriority = newissuePriorityComboBox.Text
             ' No date picked stores Nothing, since the due date is optional.
-            _newIssueItem.issueDueDate = newissueDueDatePicker.SelectedDate
+            _newIssueItem.issueDueDate = newissueDueDatePicker.SelectedDate.GetValueOrDefault()
             _newIssueItem.issueDiscussion = newissueDiscussionTextBox.Text
             _newIssueItem.issueResolution = newissueResolutionTextBox.Text
             _newIssueItem.issueTaskID = newissueLinkTextBox.Text

@@ -71,21 +71,22 @@ Partial Public Class NewRisk
             _newRisk.riskDesc = Me.newRiskDescriptionTextBox.Text
             _newRisk.riskStatus = Me.newRiskStatusComboBox.Text
             _newRisk.riskCategory = Me.newRiskCategoryComboBox.Text
-            _newRisk.riskDueDate = Me.newRiskDueDatePicker.SelectedDate
-            ' An empty probability or cost leaves the value that newRisk already had.
-            If Not String.IsNullOrEmpty(Me.newRiskProbabilityTextBox.Text) Then
-                _newRisk.riskProbability = Me.newRiskProbabilityTextBox.Text
-            End If
+            _newRisk.riskDueDate = Me.newRiskDueDatePicker.SelectedDate.GetValueOrDefault()
             _newRisk.riskImpact = Me.newRiskImpactComboBox.Text
-            If Not String.IsNullOrEmpty(Me.newRiskCostTextBox.Text) Then
-                _newRisk.riskCost = Convert.ToDouble(Me.newRiskCostTextBox.Text)
-            End If
             _newRisk.riskMitigationPlan = Me.newRiskMitigationTextBox.Text
             _newRisk.riskContingencyPlan = Me.newRiskContigencyTextBox.Text
             _newRisk.riskTrigger = Me.newRiskTriggerTextBox.Text
             _newRisk.riskTriggerDesc = Me.newRiskTriggerDescTextBox.Text
             _newRisk.riskTaskID = Me.newRiskLinkTextBox.Text
             Try
+                ' An empty probability or cost leaves the value that newRisk already had. Text
+                ' that is not a number throws here and is shown by the Catch below.
+                If Not String.IsNullOrEmpty(Me.newRiskProbabilityTextBox.Text) Then
+                    _newRisk.riskProbability = Me.newRiskProbabilityTextBox.Text
+                End If
+                If Not String.IsNullOrEmpty(Me.newRiskCostTextBox.Text) Then
+                    _newRisk.riskCost = Convert.ToDouble(Me.newRiskCostTextBox.Text)
+                End If
                 'Set Cursor
                 Me.Cursor = Input.Cursors.Wait
                 ' A new RiskManager is created for each save.

@@ -41,7 +41,7 @@ Public Class ProjectDefects
             projectDefectsDataGrid.ItemsSource = _defects
         Catch ex As Exception
             MessageBox.Show("Retrieving Project Defects Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Defects Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
-            Me.Close()
+            Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
         End Try
 
     End Sub

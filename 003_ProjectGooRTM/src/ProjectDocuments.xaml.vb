@@ -21,7 +21,7 @@ Public Class ProjectDocuments
             itms = wsManager.GetItems("")
         Catch ex As Exception
             MessageBox.Show("Retrieving Project Documents Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Documents Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
-            Me.Close()
+            Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
         End Try
 
         'just show team projects

@@ -41,8 +41,8 @@ Partial Public Class ProjectIssues
                             Environment.NewLine & Environment.NewLine & ex.Message, _
                             "Retrieving Issues Failed", MessageBoxButton.OK, MessageBoxImage.Error, _
                             MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
-            ' Close This Window
-            Me.Close()
+            ' Close This Window Once It Is Shown
+            Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
         End Try
     End Sub
     Private Sub discussIssueButton_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles discussIssueButton.Click

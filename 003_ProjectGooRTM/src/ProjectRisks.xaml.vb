@@ -59,7 +59,7 @@ Public Class ProjectRisks
             ' Any failure in loading or grid setup lands here, not only GetItems, and the
             ' exception text is shown to the user.
             MessageBox.Show("Retrieving Project Risks Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Risks Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
-            Me.Close()
+            Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
         End Try
         '============================================================================
 

@@ -26,6 +26,7 @@ Public Class RisksController
 
             'Make the projects list available outside of the sub.
             _projects = projects
+            _projectRisks = New List(Of RiskItem)
 
             Dim riskMgr As New RiskManager
             Dim loggedInUser As New AuthManager
@@ -43,8 +44,7 @@ Public Class RisksController
                     ' And evaluates both sides, so the owner lookup runs for every risk and
                     ' project pair.
                     If risk.projName = selProject And risk.riskOwner = ListSorter.findResourceItemByEmail(loggedInUser.Username, resources).ResourceName Then
-                        ' Results build up in the field across calls on one instance. A duplicated
-                        ' project name adds a risk twice.
+                        ' A duplicated project name adds a risk twice.
                         _projectRisks.Add(risk)
                     End If
                 Next
