@@ -5,29 +5,28 @@ Public Class ChartCalculator
     ''' </summary>
     ''' <returns>Returns a string value seperating each valud with a | character</returns>
     Public Function portfolioChartCalculator() As String
-        Dim actualCost As Integer
-        Dim plannedCost As Integer
+        Dim actualCost As Double
+        Dim plannedCost As Double
         Dim portfolioManager As New PortfolioManager()
         Dim listOfItems As List(Of PortfolioItem) = portfolioManager.GetItems("", True)
         For Each item As PortfolioItem In listOfItems
             If Not String.IsNullOrEmpty(item.Cost) Then
-                ' CInt rounds the running total after every item, using banker's rounding, so
-                ' fractions do not carry over. For example, costs 2.5 and 2.5 give CInt(2.5) = 2,
-                ' then CInt(4.5) = 4, not 5. A non-numeric cost throws on CDbl, and a total beyond
-                ' the Integer range throws on CInt.
-                plannedCost = CInt(CDbl(item.Cost) + plannedCost)
+                ' The running total keeps its fractions, so costs 2.5 and 2.5 add up to 5. A
+                ' non-numeric cost throws on CDbl.
+                plannedCost = CDbl(item.Cost) + plannedCost
             Else
                 plannedCost = plannedCost
             End If
             If Not String.IsNullOrEmpty(item.ActualCost) Then
-                ' Actual cost is rounded per item in the same way as planned cost.
-                actualCost = CInt(CDbl(item.ActualCost) + actualCost)
+                ' Actual cost is summed in the same way as planned cost.
+                actualCost = CDbl(item.ActualCost) + actualCost
             Else
                 actualCost = actualCost
             End If
         Next
-        ' Planned cost comes first and actual cost second, for example "1500|1200".
-        Dim returnString As String = CStr(plannedCost) & "|" & CStr(actualCost)
+        ' Planned cost comes first and actual cost second, for example "1500|1200". Each total
+        ' is rounded once, with banker's rounding, and one beyond the Integer range throws on CInt.
+        Dim returnString As String = CStr(CInt(plannedCost)) & "|" & CStr(CInt(actualCost))
         Return returnString
     End Function
     ''' <summary>

@@ -110,7 +110,7 @@ Partial Public Class EditDefect
             _editDefect.projName = CType(editDefectProjectNameComboBox.SelectedItem, PortfolioItem).ProjName
 
         Else
-            MessageBox.Show("Project Name, Defect Reporter, Assigned To and Defect Summary Are Required Fields. Please Enter In Required Data and Retry 'Save'.", _
+            MessageBox.Show("Project Name, Defect Reporter, Assigned To, Report Date and Defect Summary Are Required Fields. Please Enter In Required Data and Retry 'Save'.", _
                             "Missing Required Fields", _
                             MessageBoxButton.OK, _
                             MessageBoxImage.Error)
@@ -123,14 +123,14 @@ Partial Public Class EditDefect
         _editDefect.reproducibility = editDefectReproducibilityComboBox.Text
         _editDefect.defectOS = editDefectOSComboBox.Text
 
-        ' Reporter and assignee must both be chosen; either one empty stops the save.
-        If Not String.IsNullOrEmpty(editDefectAssignedToComboBox.Text) And Not String.IsNullOrEmpty(editDefectReporterNameComboBox.Text) Then
+        ' Reporter, assignee and report date must all be chosen; any one empty stops the save.
+        If Not String.IsNullOrEmpty(editDefectAssignedToComboBox.Text) And Not String.IsNullOrEmpty(editDefectReporterNameComboBox.Text) And editDefectReportDatePicker.SelectedDate.HasValue Then
 
             _editDefect.defectReporter = CType(editDefectReporterNameComboBox.SelectedItem, ResourceItem).ResourceName
 
             _editDefect.defectAssignedTo = CType(editDefectAssignedToComboBox.SelectedItem, ResourceItem).ResourceName
         Else
-            MessageBox.Show("Project Name, Defect Reporter, Assigned To and Defect Summary Are Required Fields. Please Enter In Required Data and Retry 'Save'.", _
+            MessageBox.Show("Project Name, Defect Reporter, Assigned To, Report Date and Defect Summary Are Required Fields. Please Enter In Required Data and Retry 'Save'.", _
                             "Missing Required Fields", _
                             MessageBoxButton.OK, _
                             MessageBoxImage.Error)
@@ -169,7 +169,7 @@ Partial Public Class EditDefect
                                 MessageBoxOptions.DefaultDesktopOnly)
             End Try
         Else
-            MessageBox.Show("Project Name, Defect Reporter, Assigned To and Defect Summary Are Required Fields. Please Enter In Required Data and Retry 'Save'.", _
+            MessageBox.Show("Project Name, Defect Reporter, Assigned To, Report Date and Defect Summary Are Required Fields. Please Enter In Required Data and Retry 'Save'.", _
                             "Missing Required Fields", _
                             MessageBoxButton.OK, _
                             MessageBoxImage.Error)

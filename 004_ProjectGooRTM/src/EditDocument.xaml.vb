@@ -39,7 +39,8 @@ Public Class EditDocument
                 resources = rm.GetItems(True)
             Catch ex As Exception
                 System.Windows.Forms.MessageBox.Show("Retrieving The Necessary Data To Create This New Document Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Data To Create Document Failed", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Hand, System.Windows.Forms.MessageBoxDefaultButton.Button1, System.Windows.Forms.MessageBoxOptions.DefaultDesktopOnly)
-                Close()
+                Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
+                Exit Sub
             End Try
             '********************************************************************
             'capture Porforlio Administrator from the list of resources
@@ -80,7 +81,8 @@ Public Class EditDocument
                 sharedWith = w.GetSharedWith(editDocument)
             Catch ex As Exception
                 System.Windows.Forms.MessageBox.Show("Retrieving The Necessary Data To Create This New Document Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Data To Create Document Failed", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Hand, System.Windows.Forms.MessageBoxDefaultButton.Button1, System.Windows.Forms.MessageBoxOptions.DefaultDesktopOnly)
-                Close()
+                Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
+                Exit Sub
             End Try
             '********************************************************************
             'select the resources this document is shared with
@@ -130,8 +132,8 @@ Public Class EditDocument
             '****************************************
             Dim am As New AuthManager
             ' The administrator is never in the list box, so adding them here cannot create a
-            ' duplicate. They are skipped when they are the current user.
-            If Not _portfolioAdministrator.ResourceEmail = am.Username Then newSharedWith.Add(_portfolioAdministrator)
+            ' duplicate. They are skipped when they are the current user or the pool has none.
+            If _portfolioAdministrator IsNot Nothing AndAlso Not _portfolioAdministrator.ResourceEmail = am.Username Then newSharedWith.Add(_portfolioAdministrator)
 
             Dim d As New WorkSpaceItem
             ' Keeps this record's ID so the save refers to the document being edited.

@@ -100,7 +100,7 @@ Partial Public Class EditIssue
             _editIssueItem.issueStatus = editissueStatusComboBox.Text
             _editIssueItem.issueCategory = editissueCategoryComboBox.Text
             _editIssueItem.issuePriority = editissuePriorityComboBox.Text
-            _editIssueItem.issueDueDate = CType(editissueDueDatePicker.SelectedDate, Date)
+            _editIssueItem.issueDueDate = editissueDueDatePicker.SelectedDate.GetValueOrDefault()
             _editIssueItem.issueDiscussion = editissueDiscussionTextBox.Text
             _editIssueItem.issueResolution = editissueResolutionTextBox.Text
             _editIssueItem.issueTaskID = editissueLinkTextBox.Text

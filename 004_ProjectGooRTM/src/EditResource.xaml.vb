@@ -55,6 +55,9 @@ Partial Public Class EditResource
         ' "@".
         If editResourceEmailTextBox.ToString.Contains("@") = False Then
             MessageBox.Show("The Full Google User Account Information (e.g. username@gmail.com) Is Required", "Use Full Google User Account", MessageBoxButton.OK, MessageBoxImage.Warning)
+        ElseIf Not Double.TryParse(editResourceSTDRateTextBox.Text, Nothing) Or Not Double.TryParse(editResourceOVTRateTextBox.Text, Nothing) Or _
+                Not Double.TryParse(editResourceCostPerUseTextBox.Text, Nothing) Then
+            MessageBox.Show("Standard Rate, Overtime Rate and Cost Per Use Must Be Numbers.", "Rate Or Cost Is Not A Number", MessageBoxButton.OK, MessageBoxImage.Warning)
         Else
             ' The passed item is changed here, before the required-field and duplicate checks, so
             ' a refused save still leaves the edits on it.
@@ -65,8 +68,7 @@ Partial Public Class EditResource
             _editResource.ResourceType = editResourceTypeComboBox.Text
             _editResource.ResourceInitials = editResourceInitialsTextBox.Text
             _editResource.ResourceGroup = editResourceGroupComboBox.Text
-            ' The rate and cost boxes must hold numbers. Empty or non-numeric text throws here,
-            ' outside the Try below.
+            ' The rate and cost boxes were checked above to hold numbers.
             _editResource.ResourceStdRate = Convert.ToDouble(editResourceSTDRateTextBox.Text)
             _editResource.ResourceOvtRate = Convert.ToDouble(editResourceOVTRateTextBox.Text)
             _editResource.CostUse = Convert.ToDouble(editResourceCostPerUseTextBox.Text)

@@ -275,6 +275,9 @@ Partial Public Class MainPane
                 'Update The Status Bar
                 Me.UpdateStatus()
 
+                'Stop The Cursor
+                Me.Cursor = Nothing
+
             Else
                 'Provide Feedback If Log In Is Not Succesful ...
 
@@ -907,14 +910,21 @@ Partial Public Class MainPane
 
     'Create Eventhandler For File Menu - Add A New Project
     Private Sub fileMenuNewProjectMenuItem_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles fileMenuNewProjectMenuItem.Click
-        Me._projectManager.NewProject()
-        'Update The Title
-        Me._titleText = "ProjectGoo v2.0: " & Me._projectManager.GetActiveProject
-        Me.UpdateTitle()
+        Try
+            Me._projectManager.NewProject()
+            'Update The Title
+            Me._titleText = "ProjectGoo v2.0: " & Me._projectManager.GetActiveProject
+            Me.UpdateTitle()
 
-        'Enable Appropriate Menus
-        Me._menuController.DetailSetting = "ProjectOpened"
-        Me._menuController.UpdateMenuController()
+            'Enable Appropriate Menus
+            Me._menuController.DetailSetting = "ProjectOpened"
+            Me._menuController.UpdateMenuController()
+
+        Catch ex As Exception
+            'Show MessageBox To The User
+            System.Windows.Forms.MessageBox.Show(ex.Message, "Cannot Create New Project Plan", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error, Windows.Forms.MessageBoxDefaultButton.Button1, Windows.Forms.MessageBoxOptions.DefaultDesktopOnly, False)
+
+        End Try
 
     End Sub
 

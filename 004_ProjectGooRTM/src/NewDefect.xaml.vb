@@ -84,12 +84,14 @@ Partial Public Class NewDefect
     Private Sub saveNewDefectButton_Click(sender As Object, e As RoutedEventArgs) Handles saveNewDefectButton.Click
 
         ' These checks read each box's displayed Text, so the DirectCast of SelectedItem below
-        ' relies on a selected item standing behind every non-empty Text. All four conditions are
-        ' always evaluated because And does not short-circuit.
+        ' relies on a selected item standing behind every non-empty Text. The report date must be
+        ' picked, since its value is read below. All five conditions are always evaluated because
+        ' And does not short-circuit.
         If Not String.IsNullOrEmpty(newDefectProjectNameComboBox.Text) And _
                 Not String.IsNullOrEmpty(newDefectAssignedToComboBox.Text) And _
                 Not String.IsNullOrEmpty(newDefectReporterNameComboBox.Text) And _
-                Not String.IsNullOrEmpty(newDefectProjectSummaryTextBox.Text) Then
+                Not String.IsNullOrEmpty(newDefectProjectSummaryTextBox.Text) And _
+                newDefectReportDatePicker.SelectedDate.HasValue Then
 
             'Need This Additional Code to Enable Saving Build Info User Only Entered When Creating This Particular Defect Item 
             _newDefectItem.projBuild = newDefectProjectBuildTextBox.Text
@@ -133,7 +135,7 @@ Partial Public Class NewDefect
             End Try
         Else
             'One Or More Required Fields Are Empty, Let User Know 
-            Dim userMessage As String = "Project Name, Defect Reporter, Assigned To and Defect Summary Are Required Fields. " + _
+            Dim userMessage As String = "Project Name, Defect Reporter, Assigned To, Report Date and Defect Summary Are Required Fields. " + _
                 "Please Enter In Required Data and Retry 'Save'."
             Dim userMessageCaption As String = "Missing Required Fields"
             MessageBox.Show(userMessage, userMessageCaption, MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)

@@ -28,7 +28,7 @@ Public Class NewDocument
                 Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Data To Create Document Failed", Forms.MessageBoxButtons.OK, Forms.MessageBoxIcon.Error, Forms.MessageBoxDefaultButton.Button1, _
                 Forms.MessageBoxOptions.DefaultDesktopOnly)
 
-            Close()
+            Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
             ' AllResources is still Nothing here, so the loops below must not run.
             Exit Sub
         End Try
@@ -73,9 +73,9 @@ Public Class NewDocument
             'Here We Are Adding The Portfolio Administrator Because We Want Them To Be Able To See Everything When Creating Reports, Etc...
             Dim AuthManager As New AuthManager()
 
-            ' The administrator is always shared with, unless the current user is the
-            ' administrator, so the creator is not added to the list.
-            If _portfolioAdministrator.ResourceEmail <> AuthManager.Username Then SharedWith.Add(_portfolioAdministrator)
+            ' The administrator, when the pool has one, is always shared with, unless the current
+            ' user is the administrator, so the creator is not added to the list.
+            If _portfolioAdministrator IsNot Nothing AndAlso _portfolioAdministrator.ResourceEmail <> AuthManager.Username Then SharedWith.Add(_portfolioAdministrator)
 
             'Set The New Document
             Dim NewDocument As New WorkSpaceItem

@@ -75,6 +75,16 @@ Partial Public Class NewResource
             Exit Sub
         End If
 
+        Dim invalidNumber As Boolean
+        ' A rate or cost box may be left blank, but any text in it must be a number.
+        invalidNumber = (Not String.IsNullOrEmpty(newResourceSTDRateTextBox.Text) AndAlso Not Double.TryParse(newResourceSTDRateTextBox.Text, Nothing)) Or _
+            (Not String.IsNullOrEmpty(newResourceOVTRateTextBox.Text) AndAlso Not Double.TryParse(newResourceOVTRateTextBox.Text, Nothing)) Or _
+            (Not String.IsNullOrEmpty(newResourceCostPerUseTextBox.Text) AndAlso Not Double.TryParse(newResourceCostPerUseTextBox.Text, Nothing))
+        If invalidNumber Then
+            MessageBox.Show("Standard Rate, Overtime Rate and Cost Per Use Must Be Numbers.", "Rate Or Cost Is Not A Number", MessageBoxButton.OK, MessageBoxImage.Exclamation, MessageBoxResult.OK, MessageBoxOptions.None)
+            Exit Sub
+        End If
+
         Dim resManager As New ProjectGooManager.ResourceManager
         _newResource.ResourceName = newResourceNameTextBox.Text
         _newResource.ResourceEmail = newResourceEmailTextBox.Text.Trim

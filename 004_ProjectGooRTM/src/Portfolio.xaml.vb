@@ -18,7 +18,7 @@ Partial Public Class Portfolio
             ' On failure the user is told to reopen the portfolio to retry.
             MessageBox.Show("Retrieving Portfolio Projects Has Failed. Please Select 'View Portfolio ...' Again To Retry." & _
                             Environment.NewLine & ex.Message, "Portfolio Projects Not Retrieved", MessageBoxButton.OK, MessageBoxImage.Error)
-            Me.Close()
+            Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
         End Try
     End Sub
 

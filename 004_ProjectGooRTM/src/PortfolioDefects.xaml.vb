@@ -38,7 +38,7 @@ Public Class PortfolioDefects
             MessageBox.Show("Retrieving Portfolio Defects Has Failed. Please Review The Message Below And Try Again." & System.Environment.NewLine & System.Environment.NewLine & ex.Message, "Retrieving Defects Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
             ' Exit Sub skips the grid setup, so no grouping, sorting or ItemsSource is applied
             ' when loading fails.
-            Me.Close()
+            Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
             Exit Sub
         End Try
 
@@ -112,13 +112,17 @@ Public Class PortfolioDefects
             Dim objDefectManager As New DefectManager
             ' The defect is deleted as soon as the button is clicked. The list is then reloaded
             ' from DefectManager rather than removing the row from the grid.
-            objDefectManager.DeleteItem(objDefect)
-            'Refresh the datagrid
+            Try
+                objDefectManager.DeleteItem(objDefect)
+                'Refresh the datagrid
 
-            Dim refreshedList As New List(Of DefectItem)
-            refreshedList = objDefectManager.GetItems("")
+                Dim refreshedList As New List(Of DefectItem)
+                refreshedList = objDefectManager.GetItems("")
 
-            portfolioDataGrid.ItemsSource = refreshedList
+                portfolioDataGrid.ItemsSource = refreshedList
+            Catch ex As Exception
+                MessageBox.Show("Deleting This Defect Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Deleting Defect Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
+            End Try
         Else
             MessageBox.Show("Please Select A Defect To Delete Before Selecting 'Delete'.", "No Defect Selected", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
 
@@ -158,7 +162,11 @@ Public Class PortfolioDefects
 
         Dim objDefectManager As New DefectManager
         Dim refreshedList As New List(Of DefectItem)
-        refreshedList = objDefectManager.GetItems("")
+        Try
+            refreshedList = objDefectManager.GetItems("")
+        Catch ex As Exception
+            MessageBox.Show("Retrieving Portfolio Defects Has Failed. Please Review The Message Below And Try Again." & System.Environment.NewLine & System.Environment.NewLine & ex.Message, "Retrieving Defects Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
+        End Try
 
         portfolioDataGrid.ItemsSource = refreshedList
     End Sub

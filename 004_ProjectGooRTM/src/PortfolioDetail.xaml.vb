@@ -235,7 +235,7 @@ Partial Public Class PortfolioDetail
                 "Project Detail Not Retrieved", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
 
             ' The window closes after the message instead of showing partial health.
-            Me.Close()
+            Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
 
         End Try
 

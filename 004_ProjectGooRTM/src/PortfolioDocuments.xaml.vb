@@ -23,7 +23,7 @@ Public Class PortfolioDocuments
             _portfolioDocuments = _workSpaceManager.GetItems("")
         Catch ex As Exception
             MessageBox.Show("Retrieving Project Documents Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Documents Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
-            Me.Close()
+            Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
             Exit Sub
         End Try
         ' Grouping by Project
@@ -61,7 +61,11 @@ Public Class PortfolioDocuments
             documentLink = selectedDocument.DocumentLink
             psi.FileName = documentLink
 
-            Process.Start(psi)
+            Try
+                Process.Start(psi)
+            Catch ex As Exception
+                MessageBox.Show("Opening This Document Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Opening Document Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
+            End Try
         Else
             MessageBox.Show("Please Select A Document To Open Before Selecting 'Open'.", "No Document Selected", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
         End If

@@ -34,7 +34,7 @@ Public Class PortfolioIssues
 
             ' Exit right after closing so the grouping and binding below never run without issue
             ' data.
-            Close()
+            Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
 
             Exit Sub
         End Try
@@ -97,11 +97,15 @@ Public Class PortfolioIssues
 
         If i IsNot Nothing Then
             Dim issueManager As New IssueManager()
-            issueManager.DeleteItem(i)
-            Dim newCurrentIssueList As New List(Of IssueItem)()
-            ' Delete opens no dialog, so the list is reloaded here directly.
-            newCurrentIssueList = issueManager.GetItems("")
-            portfolioIssuesDataGrid.ItemsSource = newCurrentIssueList
+            Try
+                issueManager.DeleteItem(i)
+                Dim newCurrentIssueList As New List(Of IssueItem)()
+                ' Delete opens no dialog, so the list is reloaded here directly.
+                newCurrentIssueList = issueManager.GetItems("")
+                portfolioIssuesDataGrid.ItemsSource = newCurrentIssueList
+            Catch ex As Exception
+                MessageBox.Show("Deleting This Issue Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Deleting Issue Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
+            End Try
         Else
             MessageBox.Show("Please Select An Issue To Delete Before Selecting 'Delete'.", "No Issue Selected", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
         End If
@@ -115,7 +119,16 @@ Public Class PortfolioIssues
         portfolioIssuesDataGrid.ItemsSource = Nothing
         Dim issueManager As New IssueManager()
         Dim newCurrentIssueList As New List(Of IssueItem)()
-        newCurrentIssueList = issueManager.GetItems("")
+        Try
+            newCurrentIssueList = issueManager.GetItems("")
+        Catch ex As Exception
+            MessageBox.Show("Retrieving Portfolio Issues Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message,
+                "Retrieving Issues Failed",
+                MessageBoxButton.OK,
+                MessageBoxImage.Error,
+                MessageBoxResult.OK,
+                MessageBoxOptions.DefaultDesktopOnly)
+        End Try
         portfolioIssuesDataGrid.ItemsSource = newCurrentIssueList
 
     End Sub

@@ -39,8 +39,8 @@ Public Class PortfolioResources
         Catch ex As Exception
             MessageBox.Show("Retrieving Portfolio Resources Has Failed. Please Select 'Portfolio Resources' Again To Retry." & Environment.NewLine & ex.Message, "Portfolio Resources Not Retrieved", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
             ' Exit Sub stops the grid setup and the open-plan check from running on a window
-            ' that has already been closed.
-            Me.Close()
+            ' that is about to close.
+            Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
             Exit Sub
         End Try
 
@@ -107,7 +107,11 @@ Public Class PortfolioResources
         'Refresh datagrid
         portfolioResourcesDataGrid.ItemsSource = Nothing
         Dim itemManager As New ProjectGooManager.ResourceManager
-        _portfolioResources = itemManager.GetItems(False)
+        Try
+            _portfolioResources = itemManager.GetItems(False)
+        Catch ex As Exception
+            MessageBox.Show("Retrieving Portfolio Resources Has Failed. Please Select 'Portfolio Resources' Again To Retry." & Environment.NewLine & ex.Message, "Portfolio Resources Not Retrieved", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
+        End Try
         portfolioResourcesDataGrid.ItemsSource = _portfolioResources
     End Sub
 
@@ -121,12 +125,16 @@ Public Class PortfolioResources
             'Delete the resource
             If (tResource.ResourceGroup <> "Portfolio Administrator") Then
                 Dim resourceManager As New ProjectGooManager.ResourceManager
-                resourceManager.DeleteItem(tResource)
+                Try
+                    resourceManager.DeleteItem(tResource)
 
-                'Refresh datagrid
-                portfolioResourcesDataGrid.ItemsSource = Nothing
-                _portfolioResources = resourceManager.GetItems(False)
-                portfolioResourcesDataGrid.ItemsSource = _portfolioResources
+                    'Refresh datagrid
+                    portfolioResourcesDataGrid.ItemsSource = Nothing
+                    _portfolioResources = resourceManager.GetItems(False)
+                    portfolioResourcesDataGrid.ItemsSource = _portfolioResources
+                Catch ex As Exception
+                    MessageBox.Show("Deleting The Resource Has Failed. Please Select 'Delete' Again To Retry." & Environment.NewLine & ex.Message, "Resource Not Deleted", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
+                End Try
             Else
                 MessageBox.Show("The Portfolio Administrator Cannot Be Deleted.", "Not Allowed", MessageBoxButton.OK, MessageBoxImage.Warning, MessageBoxResult.OK, MessageBoxOptions.None)
             End If

@@ -50,7 +50,7 @@ Public Class PortfolioRisks
             MessageBox.Show("Retrieving Project Risks Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Risks Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
 
             'Close the form.
-            Close()
+            Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
 
             'Leave this part of code.
             Exit Sub
@@ -145,7 +145,11 @@ Public Class PortfolioRisks
         ' This uses the same empty filter as the constructor, so the refreshed list holds the same
         ' set of risks.
         Dim risks As New List(Of RiskItem)
-        risks = rskmgr.GetItems("")
+        Try
+            risks = rskmgr.GetItems("")
+        Catch ex As Exception
+            MessageBox.Show("Retrieving Project Risks Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Risks Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
+        End Try
         portfolioRisksDataGrid.ItemsSource = risks
 
 
@@ -187,19 +191,23 @@ Public Class PortfolioRisks
             'Create a new risk manager.
             Dim toBeDeletedMgr As New RiskManager
             'Delete the item specified.
-            toBeDeletedMgr.DeleteItem(toBeDeleted)
+            Try
+                toBeDeletedMgr.DeleteItem(toBeDeleted)
 
-            'Set the dgControl to nothing.
-            portfolioRisksDataGrid.ItemsSource = Nothing
+                'Set the dgControl to nothing.
+                portfolioRisksDataGrid.ItemsSource = Nothing
 
-            'Retrieve the list from the manager.
-            Dim items As List(Of RiskItem)
-            ' The list is fetched again after deleting rather than the row being removed locally,
-            ' so the grid shows what the store holds.
-            items = toBeDeletedMgr.GetItems("")
+                'Retrieve the list from the manager.
+                Dim items As List(Of RiskItem)
+                ' The list is fetched again after deleting rather than the row being removed locally,
+                ' so the grid shows what the store holds.
+                items = toBeDeletedMgr.GetItems("")
 
-            'Reconnect the list to the datagrid.
-            portfolioRisksDataGrid.ItemsSource = items
+                'Reconnect the list to the datagrid.
+                portfolioRisksDataGrid.ItemsSource = items
+            Catch ex As Exception
+                MessageBox.Show("Deleting This Risk Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Deleting Risk Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
+            End Try
 
         Else
 

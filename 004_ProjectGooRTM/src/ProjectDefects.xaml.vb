@@ -35,7 +35,7 @@ Public Class ProjectDefects
             MessageBox.Show("Retrieving Project Defects Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Defects Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
             ' Returning here leaves _defects as Nothing, which the Closing handler checks before
             ' it clears any highlighting.
-            Me.Close()
+            Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
             Return
         End Try
 
@@ -99,7 +99,11 @@ Public Class ProjectDefects
         projectDefectsDataGrid.ItemsSource = Nothing 'clear active data
         Dim myDefectManager As New DefectManager
         Dim myProjectManager As New ProjectManager
-        _defects = myDefectManager.GetItems(myProjectManager.GetActiveProject()) 'Update defects stored in window
+        Try
+            _defects = myDefectManager.GetItems(myProjectManager.GetActiveProject()) 'Update defects stored in window
+        Catch ex As Exception
+            MessageBox.Show("Retrieving Project Defects Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Defects Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
+        End Try
         projectDefectsDataGrid.ItemsSource = _defects 'update data grid
     End Sub
 
@@ -108,12 +112,16 @@ Public Class ProjectDefects
         Dim selectedDefect As DefectItem = projectDefectsDataGrid.SelectedItem
         If selectedDefect Is Nothing = False Then
             Dim myDefectManager As New DefectManager
-            myDefectManager.DeleteItem(selectedDefect)
-            Dim myProjectManager As New ProjectManager
-            ' Reloading keeps _defects in step with the store, because the highlight loops read
-            ' it.
-            _defects = myDefectManager.GetItems(myProjectManager.GetActiveProject())
-            projectDefectsDataGrid.ItemsSource = _defects
+            Try
+                myDefectManager.DeleteItem(selectedDefect)
+                Dim myProjectManager As New ProjectManager
+                ' Reloading keeps _defects in step with the store, because the highlight loops read
+                ' it.
+                _defects = myDefectManager.GetItems(myProjectManager.GetActiveProject())
+                projectDefectsDataGrid.ItemsSource = _defects
+            Catch ex As Exception
+                MessageBox.Show("Deleting This Defect Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Deleting Defect Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
+            End Try
         Else
             MessageBox.Show("Please Select A Defect To Delete Before Selecting 'Delete'.", "No Defect Selected", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
         End If

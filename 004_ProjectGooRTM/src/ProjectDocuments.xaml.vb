@@ -23,7 +23,7 @@ Public Class ProjectDocuments
             _projectDocuments = _workSpaceManager.GetItems(_projectManager.GetActiveProject())
         Catch ex As Exception
             MessageBox.Show("Retrieving Project Documents Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Documents Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
-            Me.Close()
+            Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
             Exit Sub
         End Try
 
@@ -49,14 +49,18 @@ Public Class ProjectDocuments
 
         If Not selectedDocument Is Nothing Then
             Dim _workSpaceManager As New WorkSpaceManager
-            _workSpaceManager.DeleteItem(selectedDocument)
+            Try
+                _workSpaceManager.DeleteItem(selectedDocument)
 
-            ' Update Display Of Project Documents
-            Dim _projectManager As New ProjectManager
-            ' Reassigning ItemsSource with a freshly fetched list makes the grid drop the deleted
-            ' row.
-            _projectDocuments = _workSpaceManager.GetItems(_projectManager.GetActiveProject())
-            projectDocumentsDataGrid.ItemsSource = _projectDocuments
+                ' Update Display Of Project Documents
+                Dim _projectManager As New ProjectManager
+                ' Reassigning ItemsSource with a freshly fetched list makes the grid drop the deleted
+                ' row.
+                _projectDocuments = _workSpaceManager.GetItems(_projectManager.GetActiveProject())
+                projectDocumentsDataGrid.ItemsSource = _projectDocuments
+            Catch ex As Exception
+                MessageBox.Show("Deleting This Document Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Deleting Document Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
+            End Try
         Else
             MessageBox.Show("Please Select A Document To Delete Before Selecting 'Delete'.", "No Document Selected", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
         End If
@@ -73,7 +77,11 @@ Public Class ProjectDocuments
 
         Dim _workSpaceManager As New WorkSpaceManager
         Dim _projectManager As New ProjectManager
-        _projectDocuments = _workSpaceManager.GetItems(_projectManager.GetActiveProject())
+        Try
+            _projectDocuments = _workSpaceManager.GetItems(_projectManager.GetActiveProject())
+        Catch ex As Exception
+            MessageBox.Show("Retrieving Project Documents Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Documents Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
+        End Try
         projectDocumentsDataGrid.ItemsSource = _projectDocuments
     End Sub
 
@@ -109,7 +117,11 @@ Public Class ProjectDocuments
             documentLink = selectedDocument.DocumentLink
             psi.FileName = documentLink
 
-            Process.Start(psi)
+            Try
+                Process.Start(psi)
+            Catch ex As Exception
+                MessageBox.Show("Opening This Document Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Opening Document Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
+            End Try
         Else
             MessageBox.Show("Please Select A Document To Open Before Selecting 'Open'.", "No Document Selected", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
         End If

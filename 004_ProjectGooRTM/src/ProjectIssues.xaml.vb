@@ -37,7 +37,7 @@ Public Class ProjectIssues
                             MessageBoxButton.OK, MessageBoxImage.Error, _
                             MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
 
-            Me.Close()
+            Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
 
             ' Skips grid setup, so no grouping, sorting or ItemsSource is applied and
             ' _projectIssues stays Nothing.
@@ -128,14 +128,18 @@ Public Class ProjectIssues
 
             Dim issuesManager As New IssueManager
 
-            issuesManager.DeleteItem(selectedIssue)
+            Try
+                issuesManager.DeleteItem(selectedIssue)
 
-            Dim projManager As New ProjectManager
-            ' Rebinds to a freshly loaded list because a plain List raises no change notification
-            ' when an item is removed.
-            _projectIssues = issuesManager.GetItems(projManager.GetActiveProject)
+                Dim projManager As New ProjectManager
+                ' Rebinds to a freshly loaded list because a plain List raises no change notification
+                ' when an item is removed.
+                _projectIssues = issuesManager.GetItems(projManager.GetActiveProject)
 
-            projectIssuesDataGrid.ItemsSource = _projectIssues
+                projectIssuesDataGrid.ItemsSource = _projectIssues
+            Catch ex As Exception
+                MessageBox.Show("Deleting This Issue Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Deleting Issue Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
+            End Try
 
         Else
 
@@ -156,7 +160,16 @@ Public Class ProjectIssues
         Dim issuesManager As New IssueManager
         Dim projManager As New ProjectManager
 
-        _projectIssues = issuesManager.GetItems(projManager.GetActiveProject)
+        Try
+            _projectIssues = issuesManager.GetItems(projManager.GetActiveProject)
+        Catch ex As Exception
+            MessageBox.Show("Retrieving Project Issues Has Failed. Please Review" & _
+                " The Message Below And Try Again." & System.Environment.NewLine & _
+                System.Environment.NewLine & ex.Message, _
+                "Retrieving Issues Failed", _
+                MessageBoxButton.OK, MessageBoxImage.Error, _
+                MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
+        End Try
 
         projectIssuesDataGrid.ItemsSource = _projectIssues
 
@@ -215,6 +228,9 @@ Public Class ProjectIssues
     End Sub
 
     Private Sub ProjectIssues_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+
+        ' Nothing is loaded when the constructor's load failed, so nothing is highlighted.
+        If _projectIssues Is Nothing Then Return
 
         Dim projManager As New ProjectManager
         Dim taskItems As New List(Of TaskItem)

@@ -26,7 +26,7 @@ Public Class ProjectRisks
             _projectRisks = riskManager.GetItems(projectManager.GetActiveProject)
         Catch ex As Exception
             MessageBox.Show("Retrieving Project Risks Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Risks Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
-            Close()
+            Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
             ' Exit Sub skips grouping, sorting and binding, so the grid is left empty.
             Exit Sub
         End Try
@@ -61,15 +61,19 @@ Public Class ProjectRisks
             Dim riskManager = New RiskManager
             ' The grid is not edited locally. The list is re-fetched so it matches the server
             ' after the delete.
-            riskManager.DeleteItem(risk)
+            Try
+                riskManager.DeleteItem(risk)
 
-            ' Reload the Risks into the DataGrid 
-            projectRisksDataGrid.ItemsSource = Nothing
-            Dim projectManager = New ProjectGooManager.ProjectManager
-            _projectRisks = riskManager.GetItems(projectManager.GetActiveProject)
-            ' A List raises no change events, so the grid only shows new data when ItemsSource is
-            ' reassigned.
-            projectRisksDataGrid.ItemsSource = _projectRisks
+                ' Reload the Risks into the DataGrid 
+                projectRisksDataGrid.ItemsSource = Nothing
+                Dim projectManager = New ProjectGooManager.ProjectManager
+                _projectRisks = riskManager.GetItems(projectManager.GetActiveProject)
+                ' A List raises no change events, so the grid only shows new data when ItemsSource is
+                ' reassigned.
+                projectRisksDataGrid.ItemsSource = _projectRisks
+            Catch ex As Exception
+                MessageBox.Show("Deleting This Risk Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Deleting Risk Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
+            End Try
         Else MessageBox.Show("Please Select A Risk To Delete Before Selecting 'Delete'.", "No Risk Selected", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
         End If
     End Sub
@@ -121,7 +125,11 @@ Public Class ProjectRisks
         projectRisksDataGrid.ItemsSource = Nothing
         Dim riskManager = New RiskManager
         Dim projectManager = New ProjectGooManager.ProjectManager
-        _projectRisks = riskManager.GetItems(projectManager.GetActiveProject)
+        Try
+            _projectRisks = riskManager.GetItems(projectManager.GetActiveProject)
+        Catch ex As Exception
+            MessageBox.Show("Retrieving Project Risks Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Risks Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
+        End Try
         projectRisksDataGrid.ItemsSource = _projectRisks
 
     End Sub
@@ -131,6 +139,9 @@ Public Class ProjectRisks
     ''' the window is gone.
     ''' </summary>
     Private Sub ProjectRisks_Closing(sender As System.Object, e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+
+        ' Nothing is loaded when the constructor's load failed, so nothing is highlighted.
+        If _projectRisks Is Nothing Then Return
 
         Dim projectManager = New ProjectGooManager.ProjectManager
 

@@ -19,6 +19,12 @@ Public Class ResourceAvailability
         workingDayStartTimeComboBox.Text = "8:00"
     End Sub
     Private Sub startResourceAvailabilityAnalysisButton_Click(sender As Object, e As RoutedEventArgs) Handles startResourceAvailabilityAnalysisButton.Click
+        ' Both dates must be picked, and a working day length, when given, must be a number.
+        If Not resourceAvailabilityStartDatePicker.SelectedDate.HasValue Or Not resourceAvailabilityEndDatePicker.SelectedDate.HasValue Or _
+                (Not String.IsNullOrEmpty(workingDayLengthTextBox.Text) AndAlso Not Double.TryParse(workingDayLengthTextBox.Text, Nothing)) Then
+            MessageBox.Show("Start Date And End Date Are Required, And Working Day Length Must Be A Number. Please Enter In Required Data and Retry.", "Missing Required Fields", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
+            Exit Sub
+        End If
         Dim availabilityManager As New AnalysisManager
         Dim assignments As List(Of Assignee)
         Dim startDate As Date = resourceAvailabilityStartDatePicker.SelectedDate

@@ -16,7 +16,7 @@ Public Class ResourcePicker
             MessageBox.Show("Retrieving Portfolio Resources Has Failed. Please Select 'Add Portfolio Resources To Project Plan' Again To Retry." & Environment.NewLine & ex.Message, "Portfolio Resources Not Retrieved", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
             ' resources starts as an empty list, so on failure the loop below finds nothing and
             ' the list box is bound to an empty list.
-            Me.Close()
+            Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
         End Try
 
         Dim activeResources As New List(Of ProjectGooManager.ResourceItem)

@@ -22,9 +22,9 @@ Partial Public Class ScheduleChanges : Inherits System.Windows.Window
             ScheduleChangeList = ScheduleChange.GetItems(ProjectManager.GetActiveProject)
         Catch ex As Exception
             MessageBox.Show("Retrieving Schedule Changes Has Failed. Please Review The Message Below And Try Again." & System.Environment.NewLine & System.Environment.NewLine & ex.Message, "Retrieving Schedule Changes Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
-            Me.Close()
+            Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
             ' Leaving here is required because the list was never assigned, so the loop below
-            ' would fail after the window closes.
+            ' would fail.
             Exit Sub
         End Try
 
@@ -93,7 +93,11 @@ Partial Public Class ScheduleChanges : Inherits System.Windows.Window
         Dim ProjectManager As New ProjectManager
         Dim ScheduleChange As New ScheduleChangeManager
         Dim ScheduleChangeList As New List(Of ScheduleChangeItem)
-        ScheduleChangeList = ScheduleChange.GetItems(ProjectManager.GetActiveProject)
+        Try
+            ScheduleChangeList = ScheduleChange.GetItems(ProjectManager.GetActiveProject)
+        Catch ex As Exception
+            MessageBox.Show("Retrieving Schedule Changes Has Failed. Please Review The Message Below And Try Again." & System.Environment.NewLine & System.Environment.NewLine & ex.Message, "Retrieving Schedule Changes Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
+        End Try
 
         For Each schedulechangeitem As ScheduleChangeItem In ScheduleChangeList
             Dim taskitem As TaskItem = ProjectManager.GetTaskByGuid(schedulechangeitem.TaskID)

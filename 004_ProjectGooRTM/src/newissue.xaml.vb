@@ -71,7 +71,8 @@ Public Class NewIssue
             _newIssueItem.issueStatus = newissueStatusComboBox.Text
             _newIssueItem.issueCategory = newissueCategoryComboBox.Text
             _newIssueItem.issuePriority = newissuePriorityComboBox.Text
-            _newIssueItem.issueDueDate = newissueDueDatePicker.SelectedDate
+            ' No date picked stores Nothing, since the due date is optional.
+            _newIssueItem.issueDueDate = newissueDueDatePicker.SelectedDate.GetValueOrDefault()
 
             _newIssueItem.issueDiscussion = newissueDiscussionTextBox.Text
             _newIssueItem.issueResolution = newissueResolutionTextBox.Text
