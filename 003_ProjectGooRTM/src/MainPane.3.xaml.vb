@@ -467,7 +467,8 @@ Partial Public Class MainPane
             Dim _auth As New AuthManager
             ' Counted after binding, so the total matches the rows the grid shows.
             defectsStatusBarTextBlock.Text = "Authenticated User:  " & _auth.Username & ", Total Defect(s): " & defectsDataGridControl.Items.Count.ToString
-        Catch
+        Catch _ex As Exception
+            MessageBox.Show("Unable To Retrieve Defects: " & _ex.Message, "Defect Retrieval Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
         Finally
             Me.Cursor = Nothing
         End Try
@@ -503,7 +504,8 @@ Partial Public Class MainPane
 
             Dim _auth As New AuthManager
             issuesStatusBarTextBlock.Text = "Authenticated User:  " & _auth.Username & ", Total Issue(s): " & issuesDataGridControl.Items.Count.ToString
-        Catch
+        Catch _ex As Exception
+            MessageBox.Show("Retrieving Project Issues Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & _ex.Message, "Retrieving Issues Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
         Finally
             Me.Cursor = Nothing
         End Try
@@ -539,7 +541,8 @@ Partial Public Class MainPane
 
             Dim _auth As New AuthManager
             risksStatusBarTextBlock.Text = "Authenticated User:  " & _auth.Username & ", Total Risk(s): " & risksDataGridControl.Items.Count.ToString
-        Catch
+        Catch _ex As Exception
+            MessageBox.Show("Retrieving Project Risks Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & _ex.Message, "Retrieving Risks Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
         Finally
             Me.Cursor = Nothing
         End Try
@@ -575,7 +578,8 @@ Partial Public Class MainPane
 
             Dim _auth As New AuthManager
             documentsStatusBarTextBlock.Text = "Authenticated User:  " & _auth.Username & ", Total Document(s): " & documentsDataGridControl.Items.Count.ToString
-        Catch
+        Catch _ex As Exception
+            MessageBox.Show("Retrieving Project Documents Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & _ex.Message, "Retrieving Documents Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
         Finally
             Me.Cursor = Nothing
         End Try
