@@ -10,13 +10,12 @@ Imports System.IO
 ''' uploads those spreadsheets into the system folder named by the ProjectGooName setting.
 ''' </summary>
 Public Class GoogleConfigurationManager
-    Inherits Object
 
     Private _authManager As New AuthManager
     Public _resourceItem As ResourceItem
     Public _resourceDeleted As Boolean
 
-    Public _recourceCurrentEmail As String
+    Public _resourceCurrentEmail As String
 
     Public Sub New()
 
@@ -45,9 +44,9 @@ Public Class GoogleConfigurationManager
 
             ' delete permissions on all files
             For Each doc As gDocument In systemFiles
-                ' Permissions are removed for _recourceCurrentEmail, which can differ from the
+                ' Permissions are removed for _resourceCurrentEmail, which can differ from the
                 ' ResourceEmail granted below.
-                httpClient.DeleteDocumentPermissions(doc.Acl, _recourceCurrentEmail)
+                httpClient.DeleteDocumentPermissions(doc.Acl, _resourceCurrentEmail)
             Next
             ' Every file loses its permissions before any grant starts. The calling thread
             ' then blocks for 15 seconds between the two passes.
@@ -170,10 +169,10 @@ Public Class GoogleConfigurationManager
                 Thread.Sleep(1000)
             End If
 
-            For Each htp As String In FileEntries
+            For Each documentId As String In FileEntries
 
                 ' Moves both reused and newly uploaded documents into the system folder.
-                httpClient.MoveDocumentToFolder(htp, systemFolderId)
+                httpClient.MoveDocumentToFolder(documentId, systemFolderId)
 
             Next
 

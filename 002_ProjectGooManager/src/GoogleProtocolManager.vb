@@ -9,7 +9,6 @@ Imports System.Xml
 ''' methods log failures and then rethrow them to the caller.
 ''' </summary>
 Public Class GoogleProtocolManager
-    Inherits Object
 
     Private _authManager As New AuthManager
 
@@ -52,27 +51,27 @@ Public Class GoogleProtocolManager
 
                 Dim _gdoc As New gDocument
 
-                Dim _docToSave As New XmlDocument
+                Dim _entryDoc As New XmlDocument
                 ' Each entry is reloaded into its own document so the "//" queries below only
                 ' search this entry. Run against the whole feed, "//top:title" would return the
                 ' feed's own title and every entry would get the same name.
-                _docToSave.LoadXml(_node.OuterXml)
+                _entryDoc.LoadXml(_node.OuterXml)
 
                 ' Use a namespace manager to get the correct answer
-                Dim _nsmgrInner As New XmlNamespaceManager(_docToSave.NameTable)
+                Dim _nsmgrInner As New XmlNamespaceManager(_entryDoc.NameTable)
                 _nsmgrInner.AddNamespace("top", "http://www.w3.org/2005/Atom")
 
-                Dim _gdNsmgr As New XmlNamespaceManager(_docToSave.NameTable)
+                Dim _gdNsmgr As New XmlNamespaceManager(_entryDoc.NameTable)
                 _gdNsmgr.AddNamespace("gd", "http://schemas.google.com/g/2005")
 
                 ' Every entry must have a title. If one is missing, the exception ends the loop,
                 ' and the entries collected so far are returned.
-                _gdoc.Name = _docToSave.SelectSingleNode("//top:title", _nsmgrInner).InnerText
+                _gdoc.Name = _entryDoc.SelectSingleNode("//top:title", _nsmgrInner).InnerText
 
                 ' Acl is set only when the entry has a feedLink; otherwise it keeps its default.
                 ' The first feedLink in the entry is the one used.
-                If Not _docToSave.SelectSingleNode("//gd:feedLink", _gdNsmgr) Is Nothing Then
-                    _gdoc.Acl = _docToSave.SelectSingleNode("//gd:feedLink", _gdNsmgr).Attributes("href").Value
+                If Not _entryDoc.SelectSingleNode("//gd:feedLink", _gdNsmgr) Is Nothing Then
+                    _gdoc.Acl = _entryDoc.SelectSingleNode("//gd:feedLink", _gdNsmgr).Attributes("href").Value
                 End If
 
                 _returnList.Add(_gdoc)
@@ -119,19 +118,19 @@ Public Class GoogleProtocolManager
 
             For Each _node As XmlNode In _xmlNodeList
 
-                Dim _docToSave As New XmlDocument
-                _docToSave.LoadXml(_node.OuterXml)
+                Dim _entryDoc As New XmlDocument
+                _entryDoc.LoadXml(_node.OuterXml)
 
                 ' Use a namespace manager to get the correct answer
-                Dim _nsmgrInner As New XmlNamespaceManager(_docToSave.NameTable)
+                Dim _nsmgrInner As New XmlNamespaceManager(_entryDoc.NameTable)
                 _nsmgrInner.AddNamespace("top", "http://www.w3.org/2005/Atom")
 
                 ' Titles are compared exactly, and the first match wins. If no folder has this
                 ' title, the method returns "".
-                If _docToSave.SelectSingleNode("//top:title", _nsmgrInner).InnerText = folderName Then
+                If _entryDoc.SelectSingleNode("//top:title", _nsmgrInner).InnerText = folderName Then
                     ' The folder's "id" is the src URL of its content element. That URL is the
                     ' feed that GetDocumentsInFolderId reads and MoveDocumentToFolder posts to.
-                    _returnValue = _docToSave.SelectSingleNode("//top:content", _nsmgrInner).Attributes("src").Value
+                    _returnValue = _entryDoc.SelectSingleNode("//top:content", _nsmgrInner).Attributes("src").Value
                     Exit For
                 End If
 
@@ -243,7 +242,7 @@ Public Class GoogleProtocolManager
 
             Dim _response As HttpWebResponse = _httpwebrequest.GetResponse()
             Dim _sr As New StreamReader(_response.GetResponseStream)
-            Dim _metaDoc As String = _sr.ReadToEnd
+            _sr.ReadToEnd()
 
             _sr.Close()
             _response.Close()
@@ -296,7 +295,7 @@ Public Class GoogleProtocolManager
 
             Dim _response As HttpWebResponse = _httpwebrequest.GetResponse()
             Dim _sr As New StreamReader(_response.GetResponseStream)
-            Dim _metaDoc As String = _sr.ReadToEnd
+            _sr.ReadToEnd()
 
             _sr.Close()
             _response.Close()
@@ -334,16 +333,16 @@ Public Class GoogleProtocolManager
                 _httpwebrequest.Headers.Add("GData-Version", "2")
 
                 'create an empty body to be posted
-                Dim _sb As Byte() = Encoding.UTF8.GetBytes("")
+                Dim _emptyBody As Byte() = Encoding.UTF8.GetBytes("")
 
                 'write the data 
                 Dim _postStream As Stream = _httpwebrequest.GetRequestStream()
-                _postStream.Write(_sb, 0, _sb.Length)
+                _postStream.Write(_emptyBody, 0, _emptyBody.Length)
                 _postStream.Close()
 
                 Dim _response As HttpWebResponse = _httpwebrequest.GetResponse()
                 Dim _sr As New StreamReader(_response.GetResponseStream)
-                Dim _metaDoc As String = _sr.ReadToEnd
+                _sr.ReadToEnd()
 
                 _sr.Close()
                 _response.Close()
@@ -382,16 +381,16 @@ Public Class GoogleProtocolManager
                 _httpwebrequest.Headers.Add("GData-Version", "2")
 
                 'create an empty body to be posted
-                Dim _sb As Byte() = Encoding.UTF8.GetBytes("")
+                Dim _emptyBody As Byte() = Encoding.UTF8.GetBytes("")
 
                 'write the data 
                 Dim _postStream As Stream = _httpwebrequest.GetRequestStream()
-                _postStream.Write(_sb, 0, _sb.Length)
+                _postStream.Write(_emptyBody, 0, _emptyBody.Length)
                 _postStream.Close()
 
                 Dim _response As HttpWebResponse = _httpwebrequest.GetResponse()
                 Dim _sr As New StreamReader(_response.GetResponseStream)
-                Dim _metaDoc As String = _sr.ReadToEnd
+                _sr.ReadToEnd()
 
                 _sr.Close()
                 _response.Close()
@@ -437,27 +436,27 @@ Public Class GoogleProtocolManager
 
             For Each _node As XmlNode In _xmlNodeList
 
-                Dim _docToSave As New XmlDocument
-                _docToSave.LoadXml(_node.OuterXml)
+                Dim _entryDoc As New XmlDocument
+                _entryDoc.LoadXml(_node.OuterXml)
 
                 ' Use a namespace manager to get the correct answer
-                Dim _nsmgrInner As New XmlNamespaceManager(_docToSave.NameTable)
+                Dim _nsmgrInner As New XmlNamespaceManager(_entryDoc.NameTable)
                 _nsmgrInner.AddNamespace("top", "http://www.w3.org/2005/Atom")
 
-                Dim _nsmgrDoc As New XmlNamespaceManager(_docToSave.NameTable)
+                Dim _nsmgrDoc As New XmlNamespaceManager(_entryDoc.NameTable)
                 _nsmgrDoc.AddNamespace("gAcl", "http://schemas.google.com/acl/2007")
 
                 ' Every entry must have gAcl:role and gAcl:scope with a value attribute. If either
                 ' is missing, the exception is logged and rethrown.
-                Dim _role As String = _docToSave.SelectSingleNode("//gAcl:role", _nsmgrDoc).Attributes("value").Value
-                Dim _scope As String = _docToSave.SelectSingleNode("//gAcl:scope", _nsmgrDoc).Attributes("value").Value
+                Dim _role As String = _entryDoc.SelectSingleNode("//gAcl:role", _nsmgrDoc).Attributes("value").Value
+                Dim _scope As String = _entryDoc.SelectSingleNode("//gAcl:scope", _nsmgrDoc).Attributes("value").Value
 
                 ' Not binds tighter than And here, so this reads (role is not owner) And (scope =
                 ' email). The owner rule is never returned, so the owner cannot be revoked this
                 ' way. If several entries match, only the first edit link is returned.
                 If Not _role = "owner" And _scope = email Then
 
-                    Dim _links As XmlNodeList = _docToSave.SelectNodes("//top:link", _nsmgrInner)
+                    Dim _links As XmlNodeList = _entryDoc.SelectNodes("//top:link", _nsmgrInner)
 
                     For Each _linkNode As XmlNode In _links
                         ' Only the link with rel="edit" can be used to delete the rule. If a link
@@ -512,21 +511,21 @@ Public Class GoogleProtocolManager
 
             For Each _node As XmlNode In _xmlNodeList
 
-                Dim _docToSave As New XmlDocument
-                _docToSave.LoadXml(_node.OuterXml)
+                Dim _entryDoc As New XmlDocument
+                _entryDoc.LoadXml(_node.OuterXml)
 
                 ' Use a namespace manager to get the correct answer
-                Dim _nsmgrInner As New XmlNamespaceManager(_docToSave.NameTable)
+                Dim _nsmgrInner As New XmlNamespaceManager(_entryDoc.NameTable)
                 _nsmgrInner.AddNamespace("top", "http://www.w3.org/2005/Atom")
 
-                Dim _nsmgrDoc As New XmlNamespaceManager(_docToSave.NameTable)
+                Dim _nsmgrDoc As New XmlNamespaceManager(_entryDoc.NameTable)
                 _nsmgrDoc.AddNamespace("gAcl", "http://schemas.google.com/acl/2007")
 
-                Dim _role As String = _docToSave.SelectSingleNode("//gAcl:role", _nsmgrDoc).Attributes("value").Value
+                Dim _role As String = _entryDoc.SelectSingleNode("//gAcl:role", _nsmgrDoc).Attributes("value").Value
 
                 If Not _role = "owner" Then
 
-                    Dim _links As XmlNodeList = _docToSave.SelectNodes("//top:link", _nsmgrInner)
+                    Dim _links As XmlNodeList = _entryDoc.SelectNodes("//top:link", _nsmgrInner)
 
                     For Each _linkNode As XmlNode In _links
                         If _linkNode.Attributes("rel").Value = "edit" Then
@@ -583,18 +582,18 @@ Public Class GoogleProtocolManager
 
             For Each _node As XmlNode In _xmlNodeList
 
-                Dim _docToSave As New XmlDocument
-                _docToSave.LoadXml(_node.OuterXml)
+                Dim _entryDoc As New XmlDocument
+                _entryDoc.LoadXml(_node.OuterXml)
 
                 ' Use a namespace manager to get the correct answer
-                Dim _nsmgrInner As New XmlNamespaceManager(_docToSave.NameTable)
+                Dim _nsmgrInner As New XmlNamespaceManager(_entryDoc.NameTable)
                 _nsmgrInner.AddNamespace("top", "http://www.w3.org/2005/Atom")
 
-                Dim _nsmgrDoc As New XmlNamespaceManager(_docToSave.NameTable)
+                Dim _nsmgrDoc As New XmlNamespaceManager(_entryDoc.NameTable)
                 _nsmgrDoc.AddNamespace("gAcl", "http://schemas.google.com/acl/2007")
 
-                Dim _role As String = _docToSave.SelectSingleNode("//gAcl:role", _nsmgrDoc).Attributes("value").Value
-                Dim _scope As String = _docToSave.SelectSingleNode("//gAcl:scope", _nsmgrDoc).Attributes("value").Value
+                Dim _role As String = _entryDoc.SelectSingleNode("//gAcl:role", _nsmgrDoc).Attributes("value").Value
+                Dim _scope As String = _entryDoc.SelectSingleNode("//gAcl:scope", _nsmgrDoc).Attributes("value").Value
 
                 If Not _role = "owner" Then
                     _returnList.Add(_scope)

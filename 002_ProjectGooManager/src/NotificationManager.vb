@@ -15,37 +15,32 @@ Public Class NotificationManager
     Public Function notifyNewEnterpriseResource(ByVal newResource As ResourceItem,
                                        ByVal mailObject As MailItem) As Boolean
 
-        Dim newResourceObject As ResourceItem = newResource
-
-        Dim mailObj As MailItem = mailObject
-
         ' Fetched for every group. An empty list can also mean the lookup failed, since
         ' GetPMsAndAdmins logs and swallows its errors.
         Dim activePMsAdmins As List(Of ResourceItem) = GetPMsAndAdmins()
 
         Dim mail As New MailMessage()
         Dim authMan As New AuthManager
-        ' The sender is the AuthManager username, while the SMTP login comes from mailObj.
+        ' The sender is the AuthManager username, while the SMTP login comes from mailObject.
         mail.From = New MailAddress(authMan.Username)
-        mail.To.Add(newResourceObject.ResourceEmail)
+        mail.To.Add(newResource.ResourceEmail)
         mail.Subject = "ProjecGoo Account Activation"
 
         Dim msg As New StringBuilder
-        Dim mBody As String
 
         ' Only the exact group text "Team Member" gets the team-client message. Every other group
         ' is treated as a manager.
-        If newResourceObject.ResourceGroup = "Team Member" Then
-            msg.AppendLine(newResourceObject.ResourceName & ": You Have Been Added As A ProjectGoo Resource " & _
-                           "With " & newResourceObject.ResourceGroup & " Privileges By: " & authMan.Username & ".")
+        If newResource.ResourceGroup = "Team Member" Then
+            msg.AppendLine(newResource.ResourceName & ": You Have Been Added As A ProjectGoo Resource " & _
+                           "With " & newResource.ResourceGroup & " Privileges By: " & authMan.Username & ".")
             msg.AppendLine("")
             msg.AppendLine("Please Ensure That The ProjectGoo Team Client Is Installed On The Local Computer And " & _
                            "Then LogIn To Verify Access To Project Information.")
             msg.AppendLine("")
             msg.AppendLine("Download The ProjectGoo Team Client At: http://www.vendor-downloads.example/projectgoo-center/download-projectgoo")
         Else
-            msg.AppendLine(newResourceObject.ResourceName & ": You Have Been Added As A ProjectGoo Resource " & _
-                           "With " & newResourceObject.ResourceGroup & " Privileges By: " & authMan.Username & ".")
+            msg.AppendLine(newResource.ResourceName & ": You Have Been Added As A ProjectGoo Resource " & _
+                           "With " & newResource.ResourceGroup & " Privileges By: " & authMan.Username & ".")
             msg.AppendLine("")
             msg.AppendLine("Please Ensure That The ProjectGoo ProjectManager Client Is Installed On The Local Computer And " & _
                            "Then LogIn To Verify Access To Portfolio And Project Information.")
@@ -58,19 +53,18 @@ Public Class NotificationManager
                 For Each ri As ResourceItem In activePMsAdmins
                     ' The new resource may already be in the active list, so it is skipped to
                     ' avoid listing itself.
-                    If Not ri.ResourceEmail = newResourceObject.ResourceEmail Then msg.AppendLine(ri.ResourceName & " ( " & ri.ResourceEmail & " )")
+                    If Not ri.ResourceEmail = newResource.ResourceEmail Then msg.AppendLine(ri.ResourceName & " ( " & ri.ResourceEmail & " )")
                 Next
             End If
         End If
-        mBody = msg.ToString
-        mail.Body = mBody
+        mail.Body = msg.ToString
 
         Dim smtpMail As New SmtpClient
 
-        smtpMail.Credentials = New System.Net.NetworkCredential(mailObj.smtpUsername, mailObj.smtpPassword)
-        smtpMail.Host = mailObj.smtpHost
-        smtpMail.Port = mailObj.smtpPort
-        smtpMail.EnableSsl = mailObj.smtpEnableSSL
+        smtpMail.Credentials = New System.Net.NetworkCredential(mailObject.smtpUsername, mailObject.smtpPassword)
+        smtpMail.Host = mailObject.smtpHost
+        smtpMail.Port = mailObject.smtpPort
+        smtpMail.EnableSsl = mailObject.smtpEnableSSL
 
         ' A failed send is logged and reported through the return value instead of being thrown.
         Try
@@ -83,12 +77,12 @@ Public Class NotificationManager
         mail.Dispose()
         smtpMail.Dispose()
 
-        If newResourceObject.ResourceGroup <> "Team Member" Then
+        If newResource.ResourceGroup <> "Team Member" Then
 
             For Each pmr As ResourceItem In activePMsAdmins
                 ' Each other active manager or administrator gets a separate request to share with
                 ' the new resource. Team members trigger none.
-                If Not pmr.ResourceEmail = newResourceObject.ResourceEmail Then Call notifyPM(newResourceObject, pmr, mailObj)
+                If Not pmr.ResourceEmail = newResource.ResourceEmail Then Call notifyPM(newResource, pmr, mailObject)
             Next
 
         End If
@@ -97,8 +91,6 @@ Public Class NotificationManager
 
     Private Sub notifyPM(ByVal _newResource As ResourceItem, _pmResource As ResourceItem, ByVal mailObject As MailItem)
 
-        Dim mailObj As MailItem = mailObject
-
         Dim mail As New MailMessage()
         Dim authMan As New AuthManager
         mail.From = New MailAddress(authMan.Username)
@@ -106,18 +98,16 @@ Public Class NotificationManager
         mail.Subject = "New ProjectGoo PM Added To Your Portfolio. Please Share Your Calendar"
 
         Dim msg As New StringBuilder
-        Dim mBody As String
 
         msg.AppendLine("Share Your Calendar With: " & _newResource.ResourceName & " ( " & _newResource.ResourceEmail & " )")
-        mBody = msg.ToString
-        mail.Body = mBody
+        mail.Body = msg.ToString
 
         Dim smtpMail As New SmtpClient
 
-        smtpMail.Credentials = New System.Net.NetworkCredential(mailObj.smtpUsername, mailObj.smtpPassword)
-        smtpMail.Host = mailObj.smtpHost
-        smtpMail.Port = mailObj.smtpPort
-        smtpMail.EnableSsl = mailObj.smtpEnableSSL
+        smtpMail.Credentials = New System.Net.NetworkCredential(mailObject.smtpUsername, mailObject.smtpPassword)
+        smtpMail.Host = mailObject.smtpHost
+        smtpMail.Port = mailObject.smtpPort
+        smtpMail.EnableSsl = mailObject.smtpEnableSSL
 
         Try
             smtpMail.Send(mail)
@@ -167,20 +157,18 @@ Public Class NotificationManager
                          ByVal _toSubject As String,
                          ByVal _toBody As String)
 
-        Dim mailObj As MailItem = mailObject
-
         Dim mail As New MailMessage
-        mail.From = New MailAddress(mailObj.smtpUsername)
+        mail.From = New MailAddress(mailObject.smtpUsername)
         mail.To.Add(_toAddress)
         mail.Subject = _toSubject
         mail.Body = _toBody
 
         Dim smtpMail As New SmtpClient
 
-        smtpMail.Credentials = New System.Net.NetworkCredential(mailObj.smtpUsername, mailObj.smtpPassword)
-        smtpMail.Host = mailObj.smtpHost
-        smtpMail.Port = mailObj.smtpPort
-        smtpMail.EnableSsl = mailObj.smtpEnableSSL
+        smtpMail.Credentials = New System.Net.NetworkCredential(mailObject.smtpUsername, mailObject.smtpPassword)
+        smtpMail.Host = mailObject.smtpHost
+        smtpMail.Port = mailObject.smtpPort
+        smtpMail.EnableSsl = mailObject.smtpEnableSSL
 
         Try
             smtpMail.Send(mail)

@@ -135,13 +135,13 @@ Public Class ProjectManager
             Thread.Sleep(500)
             newResource.Group = resourceItem.ResourceGroup.ToString()
             Thread.Sleep(500)
-            newResource.StandardRate = (resourceItem.ResourceStdRate)
+            newResource.StandardRate = resourceItem.ResourceStdRate
             Thread.Sleep(500)
-            newResource.OvertimeRate = (resourceItem.ResourceOvtRate)
+            newResource.OvertimeRate = resourceItem.ResourceOvtRate
             Thread.Sleep(500)
-            newResource.CostPerUse = (resourceItem.CostUse)
+            newResource.CostPerUse = resourceItem.CostUse
             Thread.Sleep(500)
-            newResource.BaseCalendar = (resourceItem.BaseCalendar.ToString())
+            newResource.BaseCalendar = resourceItem.BaseCalendar.ToString()
 
         Catch ex As Exception
             LogManager.LogIt(MethodInfo.GetCurrentMethod().Name, ex.Message, ex.StackTrace)
@@ -154,8 +154,8 @@ Public Class ProjectManager
 
 
     Public Sub HighlightTasks(ByVal _taskItems As List(Of TaskItem), ByVal _color As String)
-        ' A colour name that no case matches keeps this initial value 2.
-        Dim col As Integer = 2
+        ' A colour name that no case matches keeps this initial value, yellow.
+        Dim col As Integer = MSProject.PjColor.pjYellow
 
         Select Case _color
             Case "Aqua"
@@ -204,8 +204,8 @@ Public Class ProjectManager
                 Case ("P12")
                     _activeApplication.FontEx(, , , , , , , col)
                 Case ("P11")
-                    ' On P11 the text is made bold for every colour except the value 16.
-                    If col <> 16 Then
+                    ' On P11 the text is made bold for every colour except automatic.
+                    If col <> MSProject.PjColor.pjColorAutomatic Then
                         _activeApplication.Font(Bold:=True, Color:=col)
                     Else
                         _activeApplication.Font(Bold:=False, Color:=col)

@@ -139,7 +139,7 @@ Public Class ResourceManager
             Dim conMan As New GoogleConfigurationManager
             conMan._resourceItem = _resourceItem
             conMan._resourceDeleted = False
-            conMan._recourceCurrentEmail = _currentEmail
+            conMan._resourceCurrentEmail = _currentEmail
             ' A new thread is a foreground thread by default, so the process waits for it on exit.
             ' SaveItem returns before permissions change, and any exception on that thread escapes
             ' this Try.
@@ -181,7 +181,7 @@ Public Class ResourceManager
             Dim conMan As New GoogleConfigurationManager
             conMan._resourceItem = _resourceItem
             conMan._resourceDeleted = True
-            conMan._recourceCurrentEmail = _resourceItem.ResourceEmail
+            conMan._resourceCurrentEmail = _resourceItem.ResourceEmail
             ' Unlike SaveItem, this runs on the calling thread; the deleted resource's email is the
             ' one whose grants are revoked. If it fails, the row is already gone when the exception
             ' is rethrown.

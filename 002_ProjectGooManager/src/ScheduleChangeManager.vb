@@ -19,26 +19,26 @@ Public Class ScheduleChangeManager
             Dim lFeed As ListFeed = gm.GetListFeed(wsFeed, ConfigurationManager.AppSettings("ScheduleChangesWorksheetList"), CStr(IIf(String.IsNullOrEmpty(_projectName), "", _projectName)))
 
             For Each entry As ListEntry In lFeed.Entries
-                Dim rowfound As ScheduleChangeItem = New ScheduleChangeItem
+                Dim scheduleChangeItem As New ScheduleChangeItem
                 ' If the row lacks this column, IndexOf returns -1 and the lookup throws. The
                 ' whole list is then lost, not just this row.
-                rowfound.ID = entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("id", ""))).Value
+                scheduleChangeItem.ID = entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("id", ""))).Value
                 ' Dates are stored as UTC text written with CStr and read back with
                 ' Convert.ToDateTime. Both use the current culture, so writer and reader must
                 ' share it. The parsed value has no kind, and ToLocalTime treats it as UTC. For
                 ' example, 14:00 stored reads back as 16:00 on a UTC+2 machine.
-                rowfound.EnteredDate = Convert.ToDateTime(entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("entereddate", ""))).Value).ToLocalTime()
-                rowfound.projName = entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("projectname", ""))).Value
-                rowfound.Owner = entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("owner", ""))).Value
-                rowfound.TaskID = entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("taskid", ""))).Value
+                scheduleChangeItem.EnteredDate = Convert.ToDateTime(entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("entereddate", ""))).Value).ToLocalTime()
+                scheduleChangeItem.projName = entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("projectname", ""))).Value
+                scheduleChangeItem.Owner = entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("owner", ""))).Value
+                scheduleChangeItem.TaskID = entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("taskid", ""))).Value
 
-                rowfound.NewStartDate = Convert.ToDateTime(entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("newstartdate", ""))).Value).ToLocalTime()
-                rowfound.NewEndDate = Convert.ToDateTime(entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("newenddate", ""))).Value).ToLocalTime()
-                rowfound.Reason = entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("reason", ""))).Value
-                rowfound.Status = entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("status", ""))).Value
+                scheduleChangeItem.NewStartDate = Convert.ToDateTime(entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("newstartdate", ""))).Value).ToLocalTime()
+                scheduleChangeItem.NewEndDate = Convert.ToDateTime(entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("newenddate", ""))).Value).ToLocalTime()
+                scheduleChangeItem.Reason = entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("reason", ""))).Value
+                scheduleChangeItem.Status = entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("status", ""))).Value
 
-                rowfound.StatusReason = entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("statusreason", ""))).Value
-                returnItem.Add(rowfound)
+                scheduleChangeItem.StatusReason = entry.Elements(entry.Elements.IndexOf(Helpers.CreateListEntry("statusreason", ""))).Value
+                returnItem.Add(scheduleChangeItem)
             Next
         Catch ex As Exception
             ' Failures are logged and then rethrown, so callers still see them.

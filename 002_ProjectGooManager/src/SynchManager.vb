@@ -64,7 +64,7 @@ Public Class SynchManager
                 ' DoneWithUpdate(False).
                 taskXMLExisting.LoadXml(eventEntryExisting.Content.Content)
                 ' Loop through each task in the MS Project plan
-                For Each taskob As Task In CType(projMgr.ActiveProject, _IProjectDoc).Tasks
+                For Each taskob As Task In projMgr.ActiveProject.Tasks
                     ' A blank row of the plan is Nothing in the Tasks collection.
                     If taskob Is Nothing Then Continue For
                     Dim taskRetrieved As Boolean = False
@@ -110,7 +110,7 @@ Public Class SynchManager
                                             'The comment was entered after the last Calendar update
                                             'Find the assignment that the update applies to
                                             For Each a As Assignment In taskob.Assignments
-                                                For Each r As Resource In CType(projMgr.ActiveProject, _IProjectDoc).Resources
+                                                For Each r As Resource In projMgr.ActiveProject.Resources
                                                     ' Only the first author of the comment is matched.
                                                     ' The update is applied to the assignment whose
                                                     ' resource has that e-mail address.
@@ -316,7 +316,7 @@ Public Class SynchManager
             'Loop through each task in the MS Project plan
             For i As Integer = 1 To mpTaskCnt
                 ' The Tasks collection is indexed from 1.
-                Dim taskob As Task = CType(projMgr.ActiveProject, _IProjectDoc).Tasks(i)
+                Dim taskob As Task = projMgr.ActiveProject.Tasks(i)
                 'Skip over the task if it is a blank row or a Summary Task - we want work packages
                 If taskob IsNot Nothing AndAlso Not (Convert.ToBoolean(taskob.Summary)) Then
                     'Add the task id to the list
@@ -396,7 +396,7 @@ Public Class SynchManager
                             ' on. Otherwise the Resources element stays empty.
                             If Me.notify Then
                                 For Each a As Assignment In taskob.Assignments
-                                    For Each r As Resource In CType(projMgr.ActiveProject, _IProjectDoc).Resources
+                                    For Each r As Resource In projMgr.ActiveProject.Resources
                                         If (a.ResourceName = r.Name) Then
                                             'Add each of the resource assigned to the task
                                             taskEvent.Participants.Add(CreateAssignee(r.Name, r.EMailAddress))
@@ -460,7 +460,7 @@ Public Class SynchManager
                             _eventEntry.Participants.Clear()
                             If Me.notify Then
                                 For Each a As Assignment In taskob.Assignments
-                                    For Each r As Resource In CType(projMgr.ActiveProject, _IProjectDoc).Resources
+                                    For Each r As Resource In projMgr.ActiveProject.Resources
                                         If (a.ResourceName = r.Name) Then
                                             _eventEntry.Participants.Add(CreateAssignee(r.Name, r.EMailAddress))
                                             stbTaskXML.Append("<Resource Units=""" & a.Units * 100 & _
@@ -659,23 +659,23 @@ Public Class SynchManager
 
     End Sub
 
-    Private Function CreateAssignee(ByVal assignment As String, ByVal email As String) As Who
-        Dim provider As New Who()
-        provider.Rel = assignment
-        provider.Email = email
-        Return provider
+    Private Function CreateAssignee(ByVal resourceName As String, ByVal email As String) As Who
+        Dim participant As New Who()
+        participant.Rel = resourceName
+        participant.Email = email
+        Return participant
     End Function
     Private Function CreateTime(ByVal starttime As DateTime, ByVal finishtime As DateTime) As [When]
-        Dim provider As New [When]
-        provider.StartTime = starttime
-        provider.EndTime = finishtime
-        Return provider
+        Dim eventTime As New [When]
+        eventTime.StartTime = starttime
+        eventTime.EndTime = finishtime
+        Return eventTime
     End Function
     Private Function CreateLocation(ByVal name As String) As Where
-        Dim provider As New Where
-        provider.Rel = name
-        provider.ValueString = name
-        Return provider
+        Dim location As New Where
+        location.Rel = name
+        location.ValueString = name
+        Return location
     End Function
 
     ''' <summary>
@@ -683,18 +683,18 @@ Public Class SynchManager
     ''' set, Method is left unset and only Minutes is written. rTime is in minutes.
     ''' </summary>
     Private Function CreateReminder(ByVal SMS As Boolean, ByVal Email As Boolean, ByVal rTime As Integer) As Reminder
-        Dim provider As New Reminder
+        Dim eventReminder As New Reminder
         If SMS And Not Email Then
-            provider.Method = Reminder.ReminderMethod.sms
+            eventReminder.Method = Reminder.ReminderMethod.sms
         End If
         If SMS And Email Then
-            provider.Method = Reminder.ReminderMethod.alert
+            eventReminder.Method = Reminder.ReminderMethod.alert
         End If
         If Not SMS And Email Then
-            provider.Method = Reminder.ReminderMethod.email
+            eventReminder.Method = Reminder.ReminderMethod.email
         End If
-        provider.Minutes = rTime
-        Return provider
+        eventReminder.Minutes = rTime
+        Return eventReminder
     End Function
 
 End Class

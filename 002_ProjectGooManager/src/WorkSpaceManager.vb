@@ -70,13 +70,13 @@ Public Class WorkSpaceManager
                 End If
             Next
 
-            Dim docsVar As New DocumentsService(My.Application.Info.AssemblyName)
-            docsVar.SetAuthenticationToken(_am.DocAuthToken)
+            Dim docService As New DocumentsService(My.Application.Info.AssemblyName)
+            docService.SetAuthenticationToken(_am.DocAuthToken)
 
             Dim docAcl As String = ""
             If workspaceItemToUpdate Is Nothing Then
                 'We don't have this item yet, so upload the document and add the spreadsheet entry
-                Dim de As DocumentEntry = docsVar.UploadDocument(_workspaceItem.LocalPath.ToString, _workspaceItem.DocumentName.ToString & " | " & _workspaceItem.projName)
+                Dim de As DocumentEntry = docService.UploadDocument(_workspaceItem.LocalPath.ToString, _workspaceItem.DocumentName.ToString & " | " & _workspaceItem.projName)
 
                 'Document is added, so now add spreadsheet entry to hold it together
                 Dim newEntry As New ListEntry
@@ -109,7 +109,7 @@ Public Class WorkSpaceManager
                 query.Title = storedTitle
                 query.TitleExact = True
                 query.UseSSL = True
-                Dim dlf As DocumentsFeed = docsVar.Query(query)
+                Dim dlf As DocumentsFeed = docService.Query(query)
                 If dlf.Entries.Count > 0 Then
                     Dim de As DocumentEntry = dlf.Entries.Item(0)
                     de.Title.Text = _workspaceItem.DocumentName.ToString & " | " & _workspaceItem.projName.ToString
@@ -163,14 +163,14 @@ Public Class WorkSpaceManager
             ' throws, the row stays.
             If Not workspaceItemToDelete Is Nothing Then
                 'Delete the Document!
-                Dim docsVar As New DocumentsService(My.Application.Info.AssemblyName)
-                docsVar.SetAuthenticationToken(_am.DocAuthToken)
+                Dim docService As New DocumentsService(My.Application.Info.AssemblyName)
+                docService.SetAuthenticationToken(_am.DocAuthToken)
 
                 Dim query As New DocumentsListQuery()
                 query.Title = _workspaceItem.DocumentName.ToString & " | " & _workspaceItem.projName.ToString
                 query.TitleExact = True
                 query.UseSSL = True
-                Dim dlf As DocumentsFeed = docsVar.Query(query)
+                Dim dlf As DocumentsFeed = docService.Query(query)
                 If dlf.Entries.Count > 0 Then
                     Dim de As DocumentEntry = dlf.Entries.Item(0)
                     de.Delete()
@@ -198,8 +198,8 @@ Public Class WorkSpaceManager
                 Dim _am As New AuthManager
                 Dim docAcl As String
                 'Build the document service
-                Dim docsVar As New DocumentsService(My.Application.Info.AssemblyName)
-                docsVar.SetAuthenticationToken(_am.DocAuthToken)
+                Dim docService As New DocumentsService(My.Application.Info.AssemblyName)
+                docService.SetAuthenticationToken(_am.DocAuthToken)
 
                 'Find all documents matching the title
                 Dim query As New DocumentsListQuery()
@@ -208,7 +208,7 @@ Public Class WorkSpaceManager
                 query.UseSSL = True
 
                 docAcl = ""
-                Dim dlf As DocumentsFeed = docsVar.Query(query)
+                Dim dlf As DocumentsFeed = docService.Query(query)
                 If dlf.Entries.Count > 0 Then
                     Dim de As DocumentEntry = dlf.Entries.Item(0)
                     docAcl = de.Id.AbsoluteUri.Replace("/documents/", "/acl/")

@@ -5,20 +5,14 @@ Imports <xmlns:p="http://schemas.microsoft.com/project">
 
 Namespace Microsoft.Office.Interop.MSProject
 
-    Public Interface _IProjectDoc
-        ReadOnly Property Tasks As Tasks
-        ReadOnly Property Resources As Resources
-    End Interface
-
     Public Class Project
-        Implements _IProjectDoc
 
         Private Shared _lastUniqueID As Integer
 
         Public ReadOnly Property Name As String
         Public ReadOnly Property UniqueID As Integer
-        Public ReadOnly Property Tasks As New Tasks Implements _IProjectDoc.Tasks
-        Public ReadOnly Property Resources As New Resources Implements _IProjectDoc.Resources
+        Public ReadOnly Property Tasks As New Tasks
+        Public ReadOnly Property Resources As New Resources
         ''' <summary>
         ''' Task 0 of the plan; a new plan gets one that starts today.
         ''' </summary>
