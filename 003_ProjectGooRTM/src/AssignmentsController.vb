@@ -57,11 +57,11 @@ Public Class AssignmentsController
     '   Method name     : UpdateAssignment(assignmentUpdated As TaskItem)
     '   Purpose         : Update assignment details with actual hours and remaining hours. 
     '*********************************************************************************************
-    Public Function UpdateAssignment(ByVal assigmentUpdated As TaskItem) As Boolean
+    Public Function UpdateAssignment(ByVal assignmentUpdated As TaskItem) As Boolean
         Try
             Dim taskMgr As New TaskManager
             ' Failures are shown here and reported as False; nothing is rethrown.
-            taskMgr.SaveItem(assigmentUpdated, "ActualAndRemainingWork")
+            taskMgr.SaveItem(assignmentUpdated, "ActualAndRemainingWork")
             Return True
         Catch ex As Exception
             MessageBox.Show("Unable to Update This Assignment. Please Try Again By Selecting 'Save' Again." & ex.Message, "Assignment Update Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
@@ -85,13 +85,11 @@ Public Class AssignmentsController
     '   Purpose         : Get all schedule changes.
     '*********************************************************************************************
     Public Function ViewAllScheduleChanges() As List(Of ScheduleChangeItem)
-        Dim scMgr As New ScheduleChangeManager
+        Dim scheduleChangeMgr As New ScheduleChangeManager
         ' Try to retrieve the schedule changes and if something goes wrong, display the message box with
         ' the error message
         Try
-            Dim scheduleChanges As List(Of ScheduleChangeItem)
-            scheduleChanges = scMgr.GetItems("")
-            Return scheduleChanges
+            Return scheduleChangeMgr.GetItems("")
         Catch ex As Exception
             ' Callers get Nothing, not an empty list, on failure.
             MessageBox.Show("Unable to Retrieve Schedule Changes: " & ex.Message, "Schedule Changes Retrieval Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)

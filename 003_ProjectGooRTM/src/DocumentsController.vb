@@ -60,19 +60,17 @@ Public Class DocumentsController
     '*********************************************************************************************
     Public Sub OpenDocument(ByVal documentLink As String)
 
-        Dim documentFileAddress As String
-        Dim myProcess As New ProcessStartInfo
+        Dim startInfo As New ProcessStartInfo
 
         ' Shell execute opens the target with its registered handler instead of launching it as a
         ' program directly.
-        myProcess.UseShellExecute = True
+        startInfo.UseShellExecute = True
 
         ' Only Nothing counts as no selection. Exceptions from Process.Start are not caught here
         ' and reach the caller.
         If documentLink IsNot Nothing Then
-            documentFileAddress = documentLink
-            myProcess.FileName = documentFileAddress
-            Process.Start(myProcess)
+            startInfo.FileName = documentLink
+            Process.Start(startInfo)
         Else
             MessageBox.Show("Please Select A Document To Open Before Selecting 'Open'.", "No Document Selected", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
         End If

@@ -28,9 +28,9 @@ Public Class ListSorter
 
     Public Shared Function findTaskItemPosition(ByVal taskItems As List(Of ProjectGooManager.TaskItem)) As List(Of ProjectGooManager.TaskItem)
 
-        Dim tManager As New ProjectGooManager.ProjectManager
+        Dim projectManager As New ProjectGooManager.ProjectManager
         Dim taskItemListWithPosition As New List(Of ProjectGooManager.TaskItem)
-        Dim fullTaskItemList As List(Of ProjectGooManager.TaskItem) = tManager.GetAllTasks
+        Dim fullTaskItemList As List(Of ProjectGooManager.TaskItem) = projectManager.GetAllTasks
 
         For Each item In taskItems
             For Each task In fullTaskItemList

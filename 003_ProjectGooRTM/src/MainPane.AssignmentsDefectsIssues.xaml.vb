@@ -23,13 +23,12 @@ Partial Public Class MainPane
             ' assignment.
             For Each teamMember In selectedAssignment.TaskDetailItems
                 If teamMember.Email = auth.Username Then
-                    Dim myAssignmentDetails As TaskDetailItem = teamMember
                     ' ToLocalTime treats the stored time as UTC unless its Kind is already Local.
                     lastPublishDateLabel.Content = "Last Published By PM: " & selectedAssignment.taskLastUpdated.ToLocalTime
-                    estTotalWorkAssignmentTextBox.Text = myAssignmentDetails.Work
-                    actTotalWorkAssignmentTextBox.Text = myAssignmentDetails.ActualWork
-                    latestPercentCompleteTextBox.Text = myAssignmentDetails.PercentWorkComplete
-                    latestRemainingWorkTextBox.Text = myAssignmentDetails.RemainingWork
+                    estTotalWorkAssignmentTextBox.Text = teamMember.Work
+                    actTotalWorkAssignmentTextBox.Text = teamMember.ActualWork
+                    latestPercentCompleteTextBox.Text = teamMember.PercentWorkComplete
+                    latestRemainingWorkTextBox.Text = teamMember.RemainingWork
 
                     'apply pending values if they exist
                     If selectedAssignment.taskPendingPercentWorkComplete <> 0.0 OrElse selectedAssignment.taskPendingActualWork <> 0.0 OrElse selectedAssignment.taskPendingRemainingWork <> 0.0 Then
@@ -41,9 +40,9 @@ Partial Public Class MainPane
                         pendingActualWorkTextBox.Text = selectedAssignment.taskPendingActualWork
                         pendingRemainingWorkTextBox.Text = selectedAssignment.taskPendingRemainingWork
                     Else
-                        pendingPercentCompleteTextBox.Text = myAssignmentDetails.PercentWorkComplete
-                        pendingActualWorkTextBox.Text = myAssignmentDetails.ActualWork
-                        pendingRemainingWorkTextBox.Text = myAssignmentDetails.RemainingWork
+                        pendingPercentCompleteTextBox.Text = teamMember.PercentWorkComplete
+                        pendingActualWorkTextBox.Text = teamMember.ActualWork
+                        pendingRemainingWorkTextBox.Text = teamMember.RemainingWork
                     End If
                     Exit For
                 End If
@@ -126,14 +125,14 @@ Partial Public Class MainPane
     Private Sub saveAssignmentButton_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles saveAssignmentButton.Click
         If Not assignmentsDataGridControl.SelectedItem Is Nothing Then
 
-            Dim myCustomException As Exception
+            Dim parseException As Exception
             Try
                 ' This is a parse check only, and it uses the current culture. An empty box or a
                 ' value like "abc" throws here. Exit Sub then leaves edit mode open so the hours
                 ' can be corrected.
                 Convert.ToDouble(pendingActualWorkTextBox.Text)
                 Convert.ToDouble(pendingRemainingWorkTextBox.Text)
-            Catch myCustomException
+            Catch parseException
                 MessageBox.Show("Please Enter In Numeric Values Only When Updating Your Assignment.", "Non-Numeric Values Entered", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
                 pendingActualWorkTextBox.BorderBrush = Brushes.Red
                 pendingRemainingWorkTextBox.BorderBrush = Brushes.Red

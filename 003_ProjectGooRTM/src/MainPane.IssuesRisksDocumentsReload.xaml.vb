@@ -25,14 +25,14 @@ Partial Public Class MainPane
                 _issue.issueDiscussion = issueDiscussionTextBox.Text
                 _issue.issueResolution = issueResolutionTextBox.Text
 
-                Dim c As New IssuesController
+                Dim _issuesController As New IssuesController
 
                 ' Set after the fields are copied; Finally sets Cursor back to Nothing, which
                 ' restores the default cursor.
                 Me.Cursor = Cursors.Wait
 
                 'Save Issue
-                If c.UpdateIssue(_issue) Then
+                If _issuesController.UpdateIssue(_issue) Then
                     'Toggle Button And Fields
                     issuesDataGridControl.IsEnabled = True
                     issueStatusComboBox.IsEnabled = False
@@ -44,12 +44,12 @@ Partial Public Class MainPane
                     editIssueButton.IsEnabled = True
 
                     'Refresh Grid
-                    Dim _i As List(Of IssueItem) = CType(issuesDataGridControl.ItemsSource, List(Of IssueItem))
+                    Dim _issueItems As List(Of IssueItem) = CType(issuesDataGridControl.ItemsSource, List(Of IssueItem))
                     ' Setting ItemsSource to the same List again would not change the property,
                     ' and List(Of T) raises no change events, so it is cleared first to make the
                     ' grid rebuild its rows.
                     issuesDataGridControl.ItemsSource = Nothing
-                    issuesDataGridControl.ItemsSource = _i
+                    issuesDataGridControl.ItemsSource = _issueItems
 
                     'Select Issue
                     issuesDataGridControl.SelectedItem = _issue
@@ -132,18 +132,18 @@ Partial Public Class MainPane
             _helper.SetAuthenticatedUserResourceGroup(_resourceManager.GetItems(True))
         End If
 
-        Dim _list As List(Of RiskItem) = CType(risksDataGridControl.ItemsSource, List(Of RiskItem))
-        Dim _riskItem As New RiskItem
-        _riskItem.riskReporter = _auth.ResourceName
+        Dim _riskItems As List(Of RiskItem) = CType(risksDataGridControl.ItemsSource, List(Of RiskItem))
+        Dim _newRisk As New RiskItem
+        _newRisk.riskReporter = _auth.ResourceName
 
         ' NewRisk receives the grid's own list, and the grid is rebound to that list below, so
         ' only risks added to this instance show up.
-        Dim _createFrame As New NewRisk(_list, _resources, _riskItem, _projects)
-        _createFrame.ShowDialog()
+        Dim _newRiskForm As New NewRisk(_riskItems, _resources, _newRisk, _projects)
+        _newRiskForm.ShowDialog()
 
         'Renew Grid With New Items
         risksDataGridControl.ItemsSource = Nothing
-        risksDataGridControl.ItemsSource = _list
+        risksDataGridControl.ItemsSource = _riskItems
         ' After the reload the first row is selected, not necessarily the new risk.
         If risksDataGridControl.Items.Count > 0 Then
             risksDataGridControl.SelectedIndex = 0
@@ -161,15 +161,15 @@ Partial Public Class MainPane
             Dim _risk = risksDataGridControl.SelectedItem
 
             'Create Edit Frame
-            Dim _currentFrame As New EditRisk(CType(_risk, RiskItem), _projects)
+            Dim _editRiskForm As New EditRisk(CType(_risk, RiskItem), _projects)
 
             'Open Dialog
-            _currentFrame.ShowDialog()
+            _editRiskForm.ShowDialog()
 
             'Renew Grid With New Items
-            Dim _list As List(Of RiskItem) = CType(risksDataGridControl.ItemsSource, List(Of RiskItem))
+            Dim _riskItems As List(Of RiskItem) = CType(risksDataGridControl.ItemsSource, List(Of RiskItem))
             risksDataGridControl.ItemsSource = Nothing
-            risksDataGridControl.ItemsSource = _list
+            risksDataGridControl.ItemsSource = _riskItems
             risksDataGridControl.SelectedItem = _risk
 
         Else
@@ -250,12 +250,12 @@ Partial Public Class MainPane
                 _risk.riskDesc = riskDescriptionTextBox.Text
                 _risk.riskMitigationPlan = riskMitigationTextBox.Text
 
-                Dim c As New RisksController
+                Dim _risksController As New RisksController
 
                 Me.Cursor = Cursors.Wait
 
                 'Save Risk
-                If c.UpdateRisk(_risk) Then
+                If _risksController.UpdateRisk(_risk) Then
                     riskStatusComboBox.IsEnabled = False
                     riskOwnerComboBox.IsEnabled = False
                     riskDescriptionTextBox.IsEnabled = False
@@ -266,9 +266,9 @@ Partial Public Class MainPane
                     editRiskButton.IsEnabled = True
 
                     'Refresh Grid
-                    Dim _r As List(Of RiskItem) = CType(risksDataGridControl.ItemsSource, List(Of RiskItem))
+                    Dim _riskItems As List(Of RiskItem) = CType(risksDataGridControl.ItemsSource, List(Of RiskItem))
                     risksDataGridControl.ItemsSource = Nothing
-                    risksDataGridControl.ItemsSource = _r
+                    risksDataGridControl.ItemsSource = _riskItems
 
                     'Select Risk
                     risksDataGridControl.SelectedItem = _risk
@@ -680,13 +680,13 @@ Partial Public Class MainPane
 #Region "Screen Position"
 
     Private Sub RepositionScreen()
-        Dim _h As Double = SystemParameters.WorkArea.Size.Height
-        Dim _w As Double = SystemParameters.WorkArea.Size.Width
+        Dim _workAreaHeight As Double = SystemParameters.WorkArea.Size.Height
+        Dim _workAreaWidth As Double = SystemParameters.WorkArea.Size.Width
         ' Places the window at the bottom right of the work area, which excludes the taskbar, with
         ' a gap of 10 units on the right. Example: a 1920 x 1040 work area and a 300 x 500 window
         ' give Left 1610 and Top 540.
-        Me.Left = CDbl(_w - (Me.Width + CDbl(10)))
-        Me.Top = CDbl(_h - Me.Height)
+        Me.Left = _workAreaWidth - (Me.Width + 10)
+        Me.Top = _workAreaHeight - Me.Height
 
     End Sub
 

@@ -16,7 +16,7 @@ Partial Public Class MainPane
                 ' (actual + remaining) * 100, so 6 actual and 2 remaining gives 75, and no hours
                 ' at all give 0, as Save stores. Math.Round rounds halves to even, so 62.5 shows
                 ' as 62.
-                pendingPercentCompleteTextBox.Text = CStr(If(Convert.ToDouble(pendingActualWorkTextBox.Text) + Convert.ToDouble(pendingRemainingWorkTextBox.Text) = 0, 0, Math.Round((CDbl(Convert.ToDouble(pendingActualWorkTextBox.Text) / (Convert.ToDouble(pendingActualWorkTextBox.Text) + Convert.ToDouble(pendingRemainingWorkTextBox.Text)))) * 100, 0)))
+                pendingPercentCompleteTextBox.Text = CStr(If(Convert.ToDouble(pendingActualWorkTextBox.Text) + Convert.ToDouble(pendingRemainingWorkTextBox.Text) = 0, 0, Math.Round((Convert.ToDouble(pendingActualWorkTextBox.Text) / (Convert.ToDouble(pendingActualWorkTextBox.Text) + Convert.ToDouble(pendingRemainingWorkTextBox.Text))) * 100, 0)))
             End If
         Catch ex As Exception
             MessageBox.Show("Please Enter In Numeric Values Only When Updating Your Assignment.", "Non-Numeric Values Entered", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
@@ -32,7 +32,7 @@ Partial Public Class MainPane
             If Not editAssignmentButton.IsEnabled Then
                 ' Same formula as in the actual-work handler. Change both together so the result
                 ' does not depend on which box was edited last.
-                pendingPercentCompleteTextBox.Text = CStr(If(Convert.ToDouble(pendingActualWorkTextBox.Text) + Convert.ToDouble(pendingRemainingWorkTextBox.Text) = 0, 0, Math.Round((CDbl(Convert.ToDouble(pendingActualWorkTextBox.Text) / (Convert.ToDouble(pendingActualWorkTextBox.Text) + Convert.ToDouble(pendingRemainingWorkTextBox.Text)))) * 100, 0)))
+                pendingPercentCompleteTextBox.Text = CStr(If(Convert.ToDouble(pendingActualWorkTextBox.Text) + Convert.ToDouble(pendingRemainingWorkTextBox.Text) = 0, 0, Math.Round((Convert.ToDouble(pendingActualWorkTextBox.Text) / (Convert.ToDouble(pendingActualWorkTextBox.Text) + Convert.ToDouble(pendingRemainingWorkTextBox.Text))) * 100, 0)))
             End If
         Catch ex As Exception
             MessageBox.Show("Please Enter In Numeric Values Only When Updating Your Assignment.", "Non-Numeric Values Entered", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)

@@ -34,27 +34,27 @@ Partial Public Class MainPane
         grouping.PropertyName = "ProjectName"
 
         'create a new data group description for the defect, issue, risk, and Document data grids
-        Dim groupingTwo As New DataGridGroupDescription()
+        Dim projNameGrouping As New DataGridGroupDescription()
 
         'specify the group by in this case Name regardless of the column header
-        groupingTwo.PropertyName = "projName"
+        projNameGrouping.PropertyName = "projName"
 
-        ' The same groupingTwo instance is also added to the defects, issues, risks and documents
+        ' The same projNameGrouping instance is also added to the defects, issues, risks and documents
         ' grids below, so those four share one group description while the assignments grid has
         ' its own.
         assignmentsDataGridControl.Items.GroupDescriptions.Add(grouping)
 
         'add grouping descriptions for the defects, issues, risk, and documents data grids based on projName
-        defectsDataGridControl.Items.GroupDescriptions.Add(groupingTwo)
+        defectsDataGridControl.Items.GroupDescriptions.Add(projNameGrouping)
 
         ' Grouping matches on the property name only, so the items bound to these grids must
         ' expose "projName" while assignment items must expose "ProjectName"; a mismatch in either
         ' spelling leaves that grid without project groups.
-        issuesDataGridControl.Items.GroupDescriptions.Add(groupingTwo)
+        issuesDataGridControl.Items.GroupDescriptions.Add(projNameGrouping)
 
-        risksDataGridControl.Items.GroupDescriptions.Add(groupingTwo)
+        risksDataGridControl.Items.GroupDescriptions.Add(projNameGrouping)
 
-        documentsDataGridControl.Items.GroupDescriptions.Add(groupingTwo)
+        documentsDataGridControl.Items.GroupDescriptions.Add(projNameGrouping)
 
         'add a sorting description for the assignment data grid
         Dim sortDescriptionAssignment As New System.ComponentModel.SortDescription()
@@ -197,9 +197,7 @@ Partial Public Class MainPane
         startInfo.UseShellExecute = True
 
         'get the url from application settings
-        Dim pgUserDoc = My.Settings.projectGooOnlineHelpURL
-
-        startInfo.FileName = pgUserDoc
+        startInfo.FileName = My.Settings.projectGooOnlineHelpURL
 
         ' There is no error handling here, so a setting that the shell cannot open raises its
         ' exception out of this click handler.
@@ -216,9 +214,7 @@ Partial Public Class MainPane
         startInfo.UseShellExecute = True
 
         'get the url from application settings
-        Dim pgUserDoc = My.Settings.projectGooCheckForUpdatesURL
-
-        startInfo.FileName = pgUserDoc
+        startInfo.FileName = My.Settings.projectGooCheckForUpdatesURL
 
         ' As with the online help, a failure to start propagates out of the click handler.
         Process.Start(startInfo)

@@ -11,10 +11,9 @@ Public Class ProjectDefects
         ' This call is required by the designer.
         InitializeComponent()
 
-        Dim dfctMngr As New DefectManager
+        Dim defectManager As New DefectManager
         Try
-            Dim dfcts As List(Of DefectItem) = dfctMngr.GetItems("")
-            _defects = dfcts
+            _defects = defectManager.GetItems("")
 
             'Add grouping by project name
             Dim projectGroup As New DataGridGroupDescription()
@@ -32,11 +31,11 @@ Public Class ProjectDefects
             projectDefectsDataGrid.Items.GroupDescriptions.Add(statusGroup)
 
             'Add sorting
-            Dim descending As New ComponentModel.SortDescription
-            descending.PropertyName = "severity"
-            descending.Direction = ComponentModel.ListSortDirection.Ascending
+            Dim severitySort As New ComponentModel.SortDescription
+            severitySort.PropertyName = "severity"
+            severitySort.Direction = ComponentModel.ListSortDirection.Ascending
 
-            projectDefectsDataGrid.Items.SortDescriptions.Add(descending)
+            projectDefectsDataGrid.Items.SortDescriptions.Add(severitySort)
 
             projectDefectsDataGrid.ItemsSource = _defects
         Catch ex As Exception

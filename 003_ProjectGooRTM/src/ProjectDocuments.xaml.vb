@@ -15,18 +15,18 @@ Public Class ProjectDocuments
         Dim prjMngr As New ProjectManager
         Dim authMngr As New AuthManager
 
-        Dim itms As List(Of WorkSpaceItem) = Nothing
+        Dim workSpaceItems As List(Of WorkSpaceItem) = Nothing
 
         Try
-            itms = wsManager.GetItems("")
+            workSpaceItems = wsManager.GetItems("")
         Catch ex As Exception
             MessageBox.Show("Retrieving Project Documents Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Documents Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
             Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
         End Try
 
         'just show team projects
-        If itms IsNot Nothing Then
-            For Each item In itms
+        If workSpaceItems IsNot Nothing Then
+            For Each item In workSpaceItems
                 For Each project In projects
                     If item.projName = project Then
                         _projectDocuments.Add(item)
@@ -35,11 +35,11 @@ Public Class ProjectDocuments
             Next
         End If
 
-        Dim descending As New ComponentModel.SortDescription
-        descending.PropertyName = "DocumentName"
-        descending.Direction = ComponentModel.ListSortDirection.Ascending
+        Dim documentNameSort As New ComponentModel.SortDescription
+        documentNameSort.PropertyName = "DocumentName"
+        documentNameSort.Direction = ComponentModel.ListSortDirection.Ascending
 
-        projectDocumentsDataGrid.Items.SortDescriptions.Add(descending)
+        projectDocumentsDataGrid.Items.SortDescriptions.Add(documentNameSort)
         projectDocumentsDataGrid.ItemsSource = _projectDocuments
 
     End Sub
@@ -52,8 +52,7 @@ Public Class ProjectDocuments
 
         If selectedDocument IsNot Nothing Then
 
-            Dim path As String = selectedDocument.DocumentLink
-            info.FileName = path
+            info.FileName = selectedDocument.DocumentLink
             System.Diagnostics.Process.Start(info)
 
         Else
@@ -71,8 +70,7 @@ Public Class ProjectDocuments
 
         If selectedDocument IsNot Nothing Then
 
-            Dim path As String = selectedDocument.DocumentLink
-            info.FileName = path
+            info.FileName = selectedDocument.DocumentLink
             System.Diagnostics.Process.Start(info)
 
         Else

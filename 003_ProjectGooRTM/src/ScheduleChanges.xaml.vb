@@ -23,7 +23,7 @@ Public Class ScheduleChanges
         Dim scheduleChangesController As New ScheduleChangesController
 
         ' This is Nothing if retrieval failed, after the controller has already shown the error.
-        scheduleChangeItems = scheduleChangesController.GetScheduleSchanges(projects, tasks)
+        scheduleChangeItems = scheduleChangesController.GetScheduleChanges(projects, tasks)
 
         'Add the desired PropertyName as a GroupDescription
         Dim projGroup As Xceed.Wpf.DataGrid.DataGridGroupDescription = New Xceed.Wpf.DataGrid.DataGridGroupDescription()
@@ -31,31 +31,31 @@ Public Class ScheduleChanges
         ' those properties breaks grouping without a compile error.
         projGroup.PropertyName = "projName"
         scheduleChangesDataGrid.Items.GroupDescriptions.Add(projGroup)
-        Dim PropertyGroupDescription As Xceed.Wpf.DataGrid.DataGridGroupDescription = New Xceed.Wpf.DataGrid.DataGridGroupDescription()
-        PropertyGroupDescription.PropertyName = "Status"
+        Dim statusGroup As Xceed.Wpf.DataGrid.DataGridGroupDescription = New Xceed.Wpf.DataGrid.DataGridGroupDescription()
+        statusGroup.PropertyName = "Status"
         ' Added after the project group, so Status groups sit inside each project group.
-        scheduleChangesDataGrid.Items.GroupDescriptions.Add(PropertyGroupDescription)
+        scheduleChangesDataGrid.Items.GroupDescriptions.Add(statusGroup)
 
         'Add a default GroupConfiguration for the defined GroupDescription
         Dim defaultGroupConfiguration As Xceed.Wpf.DataGrid.GroupConfiguration = New Xceed.Wpf.DataGrid.GroupConfiguration()
         defaultGroupConfiguration.InitiallyExpanded = True
         ' Only the Status level gets this configuration; the project level keeps the grid's
         ' default.
-        PropertyGroupDescription.GroupConfiguration = defaultGroupConfiguration
+        statusGroup.GroupConfiguration = defaultGroupConfiguration
 
         'Create and add a SortDescription for the Property
-        Dim PropertySortDescription As System.ComponentModel.SortDescription = New System.ComponentModel.SortDescription()
-        PropertySortDescription.PropertyName = "Status"
-        PropertySortDescription.Direction = System.ComponentModel.ListSortDirection.Ascending
+        Dim scheduleChangeSort As System.ComponentModel.SortDescription = New System.ComponentModel.SortDescription()
+        scheduleChangeSort.PropertyName = "Status"
+        scheduleChangeSort.Direction = System.ComponentModel.ListSortDirection.Ascending
         ' Status is the first sort key, so the Status groups appear in ascending order.
-        scheduleChangesDataGrid.Items.SortDescriptions.Add(PropertySortDescription)
+        scheduleChangesDataGrid.Items.SortDescriptions.Add(scheduleChangeSort)
 
         'Create and add a SortDescription for the New Date Property
-        PropertySortDescription = New System.ComponentModel.SortDescription()
-        PropertySortDescription.PropertyName = "EnteredDate"
-        PropertySortDescription.Direction = System.ComponentModel.ListSortDirection.Descending
+        scheduleChangeSort = New System.ComponentModel.SortDescription()
+        scheduleChangeSort.PropertyName = "EnteredDate"
+        scheduleChangeSort.Direction = System.ComponentModel.ListSortDirection.Descending
         ' Second key: within one Status, the newest EnteredDate comes first.
-        scheduleChangesDataGrid.Items.SortDescriptions.Add(PropertySortDescription)
+        scheduleChangesDataGrid.Items.SortDescriptions.Add(scheduleChangeSort)
 
         ' Grouping and sorting are set up before the source is assigned.
         scheduleChangesDataGrid.ItemsSource = scheduleChangeItems

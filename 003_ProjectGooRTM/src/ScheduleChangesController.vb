@@ -12,10 +12,10 @@ Imports ProjectGooManager
 Public Class ScheduleChangesController
 
     '*********************************************************************************************
-    '   Method name     : GetScheduleSchanges()
+    '   Method name     : GetScheduleChanges()
     '   Purpose         : Get the logged-in user's schedule changes for the projects and tasks passed.
     '*********************************************************************************************
-    Public Function GetScheduleSchanges(ByVal projects As List(Of String), ByVal tasks As List(Of TaskItem)) As List(Of ScheduleChangeItem)
+    Public Function GetScheduleChanges(ByVal projects As List(Of String), ByVal tasks As List(Of TaskItem)) As List(Of ScheduleChangeItem)
 
         Dim scheduleChangeMgr As New ScheduleChangeManager
         Dim userScheduleChanges As New List(Of ScheduleChangeItem)

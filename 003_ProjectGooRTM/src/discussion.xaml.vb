@@ -62,9 +62,9 @@ Public Class Discussion
             ' When no resource name is known yet, resource group setup runs before ResourceName is
             ' read for Author.
             If String.IsNullOrEmpty(authMgr.ResourceName) Then
-                Dim userInfo = New ResourceManager
-                Dim devUserHelper = New Helpers
-                devUserHelper.SetAuthenticatedUserResourceGroup(userInfo.GetItems(True))
+                Dim resources = New ResourceManager
+                Dim resourcesHelper = New Helpers
+                resourcesHelper.SetAuthenticatedUserResourceGroup(resources.GetItems(True))
             End If
 
             discussionEntry.EntityID = _entityID

@@ -26,7 +26,7 @@ Public Class NewScheduleChange
         newEndDateDatePicker.SelectedDate = taskEnd
     End Sub
 
-    Private Sub saveEditScheduleChangeButton_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles saveNewScheduleChangeButton.Click
+    Private Sub saveNewScheduleChangeButton_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles saveNewScheduleChangeButton.Click
         ' Only null or empty text is rejected; a reason made only of spaces passes.
         If String.IsNullOrEmpty(newReasonTextBox.Text) Then
             MessageBox.Show("You Must Enter A Reason For The Proposed Schedule Change.", "Missing Data", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
@@ -37,28 +37,28 @@ Public Class NewScheduleChange
             Me.Cursor = Cursors.Wait
 
             Dim authMgr As New AuthManager
-            Dim schedNewChanges As New ScheduleChangeItem
+            Dim scheduleChange As New ScheduleChangeItem
 
             ' When no resource name is known yet, resource group setup runs before ResourceName is
             ' read for Owner.
             If String.IsNullOrEmpty(authMgr.ResourceName) Then
-                Dim userInfo = New ResourceManager
-                Dim devUserHelper = New Helpers
-                devUserHelper.SetAuthenticatedUserResourceGroup(userInfo.GetItems(True))
+                Dim resources = New ResourceManager
+                Dim resourcesHelper = New Helpers
+                resourcesHelper.SetAuthenticatedUserResourceGroup(resources.GetItems(True))
             End If
 
-            schedNewChanges.EnteredDate = enteredDateTextBox.Text
-            schedNewChanges.projName = _projName
-            schedNewChanges.Owner = authMgr.ResourceName
-            schedNewChanges.TaskID = _taskGuid
-            schedNewChanges.NewStartDate = newStartDateDatePicker.SelectedDate
-            schedNewChanges.NewEndDate = newEndDateDatePicker.SelectedDate
-            schedNewChanges.Reason = newReasonTextBox.Text
+            scheduleChange.EnteredDate = enteredDateTextBox.Text
+            scheduleChange.projName = _projName
+            scheduleChange.Owner = authMgr.ResourceName
+            scheduleChange.TaskID = _taskGuid
+            scheduleChange.NewStartDate = newStartDateDatePicker.SelectedDate
+            scheduleChange.NewEndDate = newEndDateDatePicker.SelectedDate
+            scheduleChange.Reason = newReasonTextBox.Text
             ' Every change saved from this window starts as pending.
-            schedNewChanges.Status = "1 - Pending"
+            scheduleChange.Status = "1 - Pending"
 
             Dim schedChangeMgr = New ScheduleChangeManager
-            schedChangeMgr.SaveItem(schedNewChanges)
+            schedChangeMgr.SaveItem(scheduleChange)
 
             ' Reached only when SaveItem returns; on an exception the window stays open with its
             ' inputs.
