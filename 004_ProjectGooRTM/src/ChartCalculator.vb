@@ -36,7 +36,7 @@ Public Class ChartCalculator
     Public Function defectsChartCalculator() As String
         Dim blockerCount As Integer = 0
         Dim crashCount As Integer = 0
-        Dim highCount As Integer = 0
+        Dim majorCount As Integer = 0
         Dim normalCount As Integer = 0
         Dim lowCount As Integer = 0
         Dim minorCount As Integer = 0
@@ -55,7 +55,7 @@ Public Class ChartCalculator
                         crashCount += 1
                     Case "Major"
                         ' The third field of the result counts "Major" severity.
-                        highCount += 1
+                        majorCount += 1
                     Case "Normal"
                         normalCount += 1
                     Case "Low"
@@ -71,7 +71,7 @@ Public Class ChartCalculator
         Next
         ' Fields are Blocker, Crash, Major, Normal, Low, Minor, Minimal and None, in that order.
         ' Any reader splitting on "|" depends on this order.
-        Dim returnString As String = CStr(blockerCount) & "|" & CStr(crashCount) & "|" & CStr(highCount) & "|" & CStr(normalCount) & "|" & CStr(lowCount) & "|" & CStr(minorCount) & "|" & CStr(minimalCount) & "|" & CStr(noneCount)
+        Dim returnString As String = CStr(blockerCount) & "|" & CStr(crashCount) & "|" & CStr(majorCount) & "|" & CStr(normalCount) & "|" & CStr(lowCount) & "|" & CStr(minorCount) & "|" & CStr(minimalCount) & "|" & CStr(noneCount)
         Return returnString
     End Function
     ''' <summary>
@@ -171,15 +171,15 @@ Public Class ChartCalculator
     ''' </summary>
     ''' <returns>Returns a List of WorkSpaceCounters. Used to produce all the data required for the chart</returns>
     Public Function documentsChartCalculator() As List(Of WorkSpaceCounter)
-        Dim workSpaceMangaer As New WorkSpaceManager()
+        Dim workSpaceManager As New WorkSpaceManager()
         ' Counters are kept in the order each project is first seen. No documents gives an empty
         ' list.
         Dim listOfWorkSpaceCounters As New List(Of WorkSpaceCounter)
-        Dim listOfItems As List(Of WorkSpaceItem) = workSpaceMangaer.GetItems("")
+        Dim listOfItems As List(Of WorkSpaceItem) = workSpaceManager.GetItems("")
         For Each item As WorkSpaceItem In listOfItems
             ' This does a linear search per document, so the time grows with documents times
             ' projects.
-            Dim workSpaceCounter As WorkSpaceCounter = findProjectName(item.projName, listOfWorkSpaceCounters)
+            Dim workSpaceCounter As WorkSpaceCounter = findWorkSpaceCounter(item.projName, listOfWorkSpaceCounters)
             If Not workSpaceCounter Is Nothing Then
                 workSpaceCounter.documentCount += 1
             Else
@@ -197,7 +197,7 @@ Public Class ChartCalculator
     ''' <param name="projectname">The Project Name of the Document</param>
     ''' <param name="workSpaceCounters">List of WorkSpaceCounters</param>
     ''' <returns>Returns a WorkSpaceCounter</returns>
-    Private Function findProjectName(projectname As String, workSpaceCounters As List(Of WorkSpaceCounter)) As WorkSpaceCounter
+    Private Function findWorkSpaceCounter(projectname As String, workSpaceCounters As List(Of WorkSpaceCounter)) As WorkSpaceCounter
         For Each counter As WorkSpaceCounter In workSpaceCounters
             ' VB string equality treats Nothing and "" as equal, so documents with no project name
             ' share one counter.

@@ -25,41 +25,41 @@ Public Class ChartController
                 If _detailSetting = "Open" Then
                     Try
                         _mainPane.portfolioControlStackPanel.Children.Clear()
-                        Dim pieChart As New Chart()
-                        Dim highestValue As Integer = 0
-                        Dim lowestValue As Integer = 0
+                        Dim barChart As New Chart()
+                        Dim actualCost As Integer = 0
+                        Dim plannedCost As Integer = 0
 
-                        pieChart.Width = 260
-                        pieChart.Height = 320
+                        barChart.Width = 260
+                        barChart.Height = 320
 
                         Dim myChartCalculator As New ChartCalculator
                         Dim combinedValues As String = myChartCalculator.portfolioChartCalculator
 
-                        lowestValue = CInt(Split(combinedValues, "|")(0))
-                        highestValue = CInt(Split(combinedValues, "|")(1))
+                        plannedCost = CInt(Split(combinedValues, "|")(0))
+                        actualCost = CInt(Split(combinedValues, "|")(1))
 
                         Dim dataSeries As New DataSeries
                         Dim dataPointOne As New DataPoint
-                        dataPointOne.YValue = lowestValue
+                        dataPointOne.YValue = plannedCost
                         dataPointOne.LabelText = "Budgeted"
                         dataPointOne.AxisXLabel = "Budgeted ($)"
                         dataSeries.DataPoints.Add(dataPointOne)
                         Dim dataPointTwo As New DataPoint
-                        dataPointTwo.YValue = highestValue
+                        dataPointTwo.YValue = actualCost
                         dataPointTwo.LabelText = "Actuals"
                         dataPointTwo.AxisXLabel = "Actuals ($)"
                         dataSeries.DataPoints.Add(dataPointTwo)
                         Dim chartTitle As New Title
                         chartTitle.Text = "Portfolio Metric"
-                        pieChart.Titles.Add(chartTitle)
+                        barChart.Titles.Add(chartTitle)
                         Dim axisLine As New Axis
                         axisLine.Title = "Budget vs. Actual Costs"
-                        pieChart.AxesX.Add(axisLine)
+                        barChart.AxesX.Add(axisLine)
                         dataSeries.LabelEnabled = True
-                        pieChart.Series.Add(dataSeries)
-                        pieChart.View3D = True
+                        barChart.Series.Add(dataSeries)
+                        barChart.View3D = True
 
-                        _mainPane.portfolioControlStackPanel.Children.Add(pieChart)
+                        _mainPane.portfolioControlStackPanel.Children.Add(barChart)
 
                     Catch ex As Exception
                         MessageBox.Show("There Has Been An Error Creating This Chart. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Chart Creation Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
@@ -101,26 +101,26 @@ Public Class ChartController
                     dataPointThree.LabelText = "Major"
                     dataPointThree.AxisXLabel = "Major"
                     dataSeries.DataPoints.Add(dataPointThree)
-                    Dim dataPointSeven As New DataPoint
-                    dataPointSeven.YValue = normalCount
-                    dataPointSeven.LabelText = "Normal"
-                    dataPointSeven.AxisXLabel = "Normal"
-                    dataSeries.DataPoints.Add(dataPointSeven)
                     Dim dataPointFour As New DataPoint
-                    dataPointFour.YValue = lowCount
-                    dataPointFour.LabelText = "Low"
-                    dataPointFour.AxisXLabel = "Low"
+                    dataPointFour.YValue = normalCount
+                    dataPointFour.LabelText = "Normal"
+                    dataPointFour.AxisXLabel = "Normal"
                     dataSeries.DataPoints.Add(dataPointFour)
                     Dim dataPointFive As New DataPoint
-                    dataPointFive.YValue = minorCount
-                    dataPointFive.LabelText = "Minor"
-                    dataPointFive.AxisXLabel = "Minor"
+                    dataPointFive.YValue = lowCount
+                    dataPointFive.LabelText = "Low"
+                    dataPointFive.AxisXLabel = "Low"
                     dataSeries.DataPoints.Add(dataPointFive)
                     Dim dataPointSix As New DataPoint
-                    dataPointSix.YValue = minimalCount
-                    dataPointSix.LabelText = "Minimal"
-                    dataPointSix.AxisXLabel = "Minimal"
+                    dataPointSix.YValue = minorCount
+                    dataPointSix.LabelText = "Minor"
+                    dataPointSix.AxisXLabel = "Minor"
                     dataSeries.DataPoints.Add(dataPointSix)
+                    Dim dataPointSeven As New DataPoint
+                    dataPointSeven.YValue = minimalCount
+                    dataPointSeven.LabelText = "Minimal"
+                    dataPointSeven.AxisXLabel = "Minimal"
+                    dataSeries.DataPoints.Add(dataPointSeven)
                     Dim dataPointEight As New DataPoint
                     dataPointEight.YValue = noneCount
                     dataPointEight.LabelText = "None"
@@ -322,11 +322,11 @@ Public Class ChartController
                         theListBox.Height = 320
                         theListBox.Width = 260
                         theListBox.IsEnabled = False
-                        Dim othersideMargin As New Thickness
-                        othersideMargin.Bottom = 2
-                        othersideMargin.Top = 2
-                        othersideMargin.Left = 5
-                        othersideMargin.Right = 5
+                        Dim textPadding As New Thickness
+                        textPadding.Bottom = 2
+                        textPadding.Top = 2
+                        textPadding.Left = 5
+                        textPadding.Right = 5
 
                         Dim myChartCalculator As New ChartCalculator
                         Dim projectList As List(Of WorkSpaceCounter) = myChartCalculator.documentsChartCalculator
@@ -335,14 +335,14 @@ Public Class ChartController
                             Dim stackControl As New StackPanel()
                             stackControl.Orientation = Orientation.Horizontal
                             Dim newTextProjectBlock As New TextBlock()
-                            newTextProjectBlock.Padding = othersideMargin
+                            newTextProjectBlock.Padding = textPadding
                             newTextProjectBlock.FontSize = 9
                             newTextProjectBlock.FontWeight = FontWeights.Bold
                             newTextProjectBlock.Text = item.projectName
                             newTextProjectBlock.TextWrapping = TextWrapping.Wrap
                             newTextProjectBlock.Width = 160
                             Dim newTextCountBlock As New TextBlock()
-                            newTextCountBlock.Padding = othersideMargin
+                            newTextCountBlock.Padding = textPadding
                             newTextCountBlock.FontSize = 9
                             newTextCountBlock.Text = item.documentCount & " Document(s)"
 

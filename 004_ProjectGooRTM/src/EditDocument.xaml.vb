@@ -45,24 +45,24 @@ Public Class EditDocument
             '********************************************************************
             'capture Porforlio Administrator from the list of resources
             '********************************************************************
-            For Each i As ResourceItem In resources
+            For Each resource As ResourceItem In resources
                 ' If several resources are in the administrator group, the last one in the list is
                 ' kept.
-                If i.ResourceGroup = "Portfolio Administrator" Then _portfolioAdministrator = i
+                If resource.ResourceGroup = "Portfolio Administrator" Then _portfolioAdministrator = resource
             Next
 
             '********************************************************************
             'do a manual join of the previous resultset and the resource manager result set
             '********************************************************************
-            Dim projResouces As List(Of ResourceItem) = (New ProjectManager).GetProjectResources()
+            Dim projectResources As List(Of ResourceItem) = (New ProjectManager).GetProjectResources()
             Dim combinedResourceList As List(Of ResourceItem) = New List(Of ResourceItem)
-            For Each pj In projResouces
-                For Each r In resources
+            For Each projectResource In projectResources
+                For Each resource In resources
                     ' Resources are matched on both name and email. The administrator is left out
                     ' because the save adds them back, and inactive members and the current user
                     ' are never offered. Each matching pair adds one entry.
-                    If pj.ResourceName = r.ResourceName And pj.ResourceEmail = r.ResourceEmail And Not r.ResourceGroup = "Portfolio Administrator" And Not r.ResourceStatus = "Inactive" And Not r.ResourceEmail = am.Username Then
-                        combinedResourceList.Add(r)
+                    If projectResource.ResourceName = resource.ResourceName And projectResource.ResourceEmail = resource.ResourceEmail And Not resource.ResourceGroup = "Portfolio Administrator" And Not resource.ResourceStatus = "Inactive" And Not resource.ResourceEmail = am.Username Then
+                        combinedResourceList.Add(resource)
                     End If
                 Next
             Next
@@ -75,10 +75,10 @@ Public Class EditDocument
             '********************************************************************
             'get resources tied to this document
             '********************************************************************
-            Dim w As New WorkSpaceManager
+            Dim workSpaceManager As New WorkSpaceManager
             Dim sharedWith As List(Of String) = Nothing
             Try
-                sharedWith = w.GetSharedWith(editDocument)
+                sharedWith = workSpaceManager.GetSharedWith(editDocument)
             Catch ex As Exception
                 System.Windows.Forms.MessageBox.Show("Retrieving The Necessary Data To Create This New Document Has Failed. Please Review The Message Below And Try Again." & Environment.NewLine & Environment.NewLine & ex.Message, "Retrieving Data To Create Document Failed", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Hand, System.Windows.Forms.MessageBoxDefaultButton.Button1, System.Windows.Forms.MessageBoxOptions.DefaultDesktopOnly)
                 Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
@@ -88,11 +88,11 @@ Public Class EditDocument
             'select the resources this document is shared with
             '********************************************************************
 
-            For Each i As String In sharedWith
-                Dim sr As ResourceItem = ListSorter.findResourceItemByEmail(i, combinedResourceList)
+            For Each sharedEmail As String In sharedWith
+                Dim sharedResource As ResourceItem = ListSorter.findResourceItemByEmail(sharedEmail, combinedResourceList)
                 ' Emails with no entry in the offered list, such as the administrator's, stay
                 ' unselected and are not part of the list that gets saved.
-                If Not sr Is Nothing Then editDocumentSharedWithListBox.SelectedItems.Add(ListSorter.findResourceItemByEmail(i, combinedResourceList))
+                If Not sharedResource Is Nothing Then editDocumentSharedWithListBox.SelectedItems.Add(ListSorter.findResourceItemByEmail(sharedEmail, combinedResourceList))
             Next
 
             '********************************************************************
@@ -135,20 +135,20 @@ Public Class EditDocument
             ' duplicate. They are skipped when they are the current user or the pool has none.
             If _portfolioAdministrator IsNot Nothing AndAlso Not _portfolioAdministrator.ResourceEmail = am.Username Then newSharedWith.Add(_portfolioAdministrator)
 
-            Dim d As New WorkSpaceItem
+            Dim editedDocument As New WorkSpaceItem
             ' Keeps this record's ID so the save refers to the document being edited.
-            d.ID = _editDocument.ID
+            editedDocument.ID = _editDocument.ID
             ' The project name box is read-only, so this is the name loaded when the dialog
             ' opened.
-            d.projName = editDocumentProjectNameTextBox.Text
-            d.DocumentName = editDocumentNameTextBox.Text
-            d.DocumentLink = editDocumentURLTextBox.Text
-            d.Description = editDocumentDescriptionTextBox.Text
-            d.LocalPath = editDocumentLocalPathTextBox.Text
-            Dim w As New WorkSpaceManager
+            editedDocument.projName = editDocumentProjectNameTextBox.Text
+            editedDocument.DocumentName = editDocumentNameTextBox.Text
+            editedDocument.DocumentLink = editDocumentURLTextBox.Text
+            editedDocument.Description = editDocumentDescriptionTextBox.Text
+            editedDocument.LocalPath = editDocumentLocalPathTextBox.Text
+            Dim workSpaceManager As New WorkSpaceManager
             Try
 
-                w.SaveItem(d, newSharedWith)
+                workSpaceManager.SaveItem(editedDocument, newSharedWith)
                 ' The dialog closes only after a successful save. On failure it stays open with
                 ' the user's edits.
                 Close()

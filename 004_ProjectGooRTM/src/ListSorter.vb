@@ -41,11 +41,11 @@ Public Class ListSorter
     Public Shared Function findTaskItemPosition(ByVal taskItems As System.Collections.Generic.List(Of TaskItem)) As List(Of TaskItem)
         Dim pm As New ProjectManager
         Dim taskItemsWithPosition As New List(Of TaskItem)
-        Dim tempTaskItemList As List(Of TaskItem) = pm.GetAllTasks()
+        Dim allTasks As List(Of TaskItem) = pm.GetAllTasks()
         For Each item As TaskItem In taskItems
-            For Each tempitem As TaskItem In tempTaskItemList
-                If item.taskGuid = tempitem.taskGuid Then
-                    item.taskPosition = tempitem.taskPosition
+            For Each planTask As TaskItem In allTasks
+                If item.taskGuid = planTask.taskGuid Then
+                    item.taskPosition = planTask.taskPosition
                     ' A guid that appears twice in the full task list adds the same item twice.
                     taskItemsWithPosition.Add(item)
                 End If

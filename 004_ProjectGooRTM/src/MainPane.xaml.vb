@@ -225,15 +225,15 @@ Partial Public Class MainPane
                         System.Windows.Forms.MessageBox.Show("Please Enter In Your Resource Information Into The New Resource Form. Since You Are The First Resource, You Will Be The Portfolio Administrator. It Is Extremely Critical To Establish Your Portfolio Administrator Account Now.", "Resource Information Required", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Warning, Windows.Forms.MessageBoxDefaultButton.Button1, Windows.Forms.MessageBoxOptions.DefaultDesktopOnly, False)
 
                         'Make Sure This Resource Gets Set As Portfolio Administrator
-                        Dim tempResourceItem As New ProjectGooManager.ResourceItem()
+                        Dim administratorResource As New ProjectGooManager.ResourceItem()
                         ' These values are preset so the NewResource form opens as an active work
                         ' resource in the Portfolio Administrator group.
-                        tempResourceItem.ResourceStatus = "Active"
-                        tempResourceItem.ResourceType = "Work"
-                        tempResourceItem.ResourceGroup = "Portfolio Administrator"
+                        administratorResource.ResourceStatus = "Active"
+                        administratorResource.ResourceType = "Work"
+                        administratorResource.ResourceGroup = "Portfolio Administrator"
 
                         'Show The Pop Up For The Resource
-                        Dim newResourcePopUp As New NewResource(tempResourceItem, New List(Of ProjectGooManager.ResourceItem))
+                        Dim newResourcePopUp As New NewResource(administratorResource, New List(Of ProjectGooManager.ResourceItem))
                         ' ShowDialog blocks until the form closes, and the list is fetched again
                         ' afterwards. If the user cancels, the list can still be empty.
                         newResourcePopUp.ShowDialog()
@@ -255,10 +255,10 @@ Partial Public Class MainPane
                 End Try
 
                 'Set The Resource Group For The Relevant Menu Items
-                Dim soleResource As New ProjectGooManager.Helpers
+                Dim resourceHelpers As New ProjectGooManager.Helpers
                 ' This also runs when the list is still empty after the new-resource form was
                 ' cancelled.
-                soleResource.SetAuthenticatedUserResourceGroup(resourceCollection)
+                resourceHelpers.SetAuthenticatedUserResourceGroup(resourceCollection)
 
                 'Enable Relevant Menu Items
                 Me._menuController.DetailSetting = "Authenticated"
@@ -1063,7 +1063,7 @@ Partial Public Class MainPane
         UserSettingsForm.ShowDialog()
 
         'If WorkWithProjectServer Is True Then Enable The Project Server Button On The FileMenu Else Disable
-        If My.Settings.workWithProjectServer = CBool("True") Then
+        If My.Settings.workWithProjectServer = True Then
             Me.fileMenuOpenProjectServerProjectMenuItem.IsEnabled = True
         Else
             Me.fileMenuOpenProjectServerProjectMenuItem.IsEnabled = False
@@ -1106,10 +1106,10 @@ Partial Public Class MainPane
         LoadFile.UseShellExecute = True
 
         'Set To The Check For Updates Page
-        Dim onlineHelpURL As String = My.Settings.projectGooCheckForUpdatesURL
+        Dim checkForUpdatesURL As String = My.Settings.projectGooCheckForUpdatesURL
 
         'Assign The Check For Updates URL To Load As A File Path
-        LoadFile.FileName = onlineHelpURL
+        LoadFile.FileName = checkForUpdatesURL
 
         'Start The Link
         Process.Start(LoadFile)
@@ -1181,9 +1181,9 @@ Partial Public Class MainPane
         AddHandler syncManager.DeleteCountUpdate, AddressOf Me.SyncManagerCountUpdate
         ' The delete runs on its own foreground thread. Progress reaches the status bar through
         ' DeleteCountUpdate and the result through DoneWithDelete.
-        Dim updateProjectThread As New System.Threading.Thread(AddressOf syncManager.DeleteProject)
+        Dim deleteProjectThread As New System.Threading.Thread(AddressOf syncManager.DeleteProject)
         Me._backgroundProcessRunning = True
-        updateProjectThread.Start()
+        deleteProjectThread.Start()
 
     End Sub
 

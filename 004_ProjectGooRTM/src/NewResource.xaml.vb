@@ -25,11 +25,11 @@ Partial Public Class NewResource
         _newResource = newResource
         _allResources = allResources
 
-        Dim blankTextRemove As Boolean
+        Dim removeFirstGroup As Boolean
         ' allResources must not be Nothing; its count alone decides both this removal and the
         ' first-user prompt below.
-        blankTextRemove = allResources.Count > 0
-        If blankTextRemove = True Then
+        removeFirstGroup = allResources.Count > 0
+        If removeFirstGroup = True Then
             ' Each time the dialog opens for a non-empty pool, the first entry of the
             ' resourceGroup setting is removed before it becomes the group list's source.
             My.Settings.resourceGroup.RemoveAt(0)
@@ -114,11 +114,11 @@ Partial Public Class NewResource
 
         _newResource.BaseCalendar = newResourceBaseCalendarTextBox.Text
         _newResource.ResourceStatus = newResourceStatusComboBox.Text
-        Dim requiredFieldsEmpty As Boolean
-        ' Despite its name, this is True only when name, group and email are all non-empty.
+        Dim requiredFieldsFilled As Boolean
+        ' This is True only when name, group and email are all non-empty.
         ' Whitespace-only text counts as filled.
-        requiredFieldsEmpty = String.IsNullOrEmpty(newResourceNameTextBox.Text) = False And String.IsNullOrEmpty(newResourceGroupComboBox.Text) = False And String.IsNullOrEmpty(newResourceEmailTextBox.Text) = False
-        If requiredFieldsEmpty Then
+        requiredFieldsFilled = String.IsNullOrEmpty(newResourceNameTextBox.Text) = False And String.IsNullOrEmpty(newResourceGroupComboBox.Text) = False And String.IsNullOrEmpty(newResourceEmailTextBox.Text) = False
+        If requiredFieldsFilled Then
             Try
                 ' A stored resource with a Nothing email throws here. The Catch below reports it
                 ' as a failed save.

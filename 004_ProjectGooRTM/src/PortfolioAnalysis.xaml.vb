@@ -62,7 +62,7 @@ Public Class PortfolioAnalysis
         createdOnOpenChart.analysisName = "Portfolio Defects Reported Per Day (Last 30 days)"
 
         Dim createdOnOpenDataPoints As DataPoint
-        Dim createdOnOpenDataPrevious As Double
+        Dim createdOnOpenDayCount As Double
 
         Dim createdOnOpenChartControl As Chart = New Chart()
         createdOnOpenChartControl.Height = 200
@@ -70,17 +70,17 @@ Public Class PortfolioAnalysis
 
         Dim createdOnOpenDateList As List(Of DateTime) = New List(Of DateTime)
 
-        ' The loop bound re-reads DateTime.Now on every pass, so after 30 steps tempDate equals
+        ' The loop bound re-reads DateTime.Now on every pass, so after 30 steps currentDate equals
         ' the first read and still passes the test. The list therefore always holds 31 dates, from
         ' 30 days ago through today, each carrying the current time of day.
-        Dim tempDate As DateTime = DateAdd(DateInterval.Day, -30, DateTime.Now)
+        Dim currentDate As DateTime = DateAdd(DateInterval.Day, -30, DateTime.Now)
 
         'For every 30 days, from 30 days ago, enter each date into a new
         '   collection of DateTimes that we will use to iterate through for
         '   the axis label of each data point being added to the chart.
-        Do While tempDate <= DateTime.Now
-            createdOnOpenDateList.Add(tempDate)
-            tempDate = tempDate.AddDays(1)
+        Do While currentDate <= DateTime.Now
+            createdOnOpenDateList.Add(currentDate)
+            currentDate = currentDate.AddDays(1)
         Loop
 
         Dim createdOnOpenDataSeries As DataSeries = New DataSeries()
@@ -92,7 +92,7 @@ Public Class PortfolioAnalysis
 
             createdOnOpenDataPoints = New DataPoint()
             ' Reset for each date so a point counts only the defects reported on its own day.
-            createdOnOpenDataPrevious = 0
+            createdOnOpenDayCount = 0
 
             createdOnOpenDataPoints.AxisXLabel = value.ToShortDateString()
 
@@ -106,7 +106,7 @@ Public Class PortfolioAnalysis
                     ' holds under any short date format. Every date is checked against every
                     ' defect, so the work is 31 times the number of defects.
                     If .defectReportDate.ToShortDateString() = value.ToShortDateString() Then
-                        createdOnOpenDataPrevious = createdOnOpenDataPrevious + 1
+                        createdOnOpenDayCount = createdOnOpenDayCount + 1
                     End If
                 End With
 
@@ -114,7 +114,7 @@ Public Class PortfolioAnalysis
 
             ' Points are added in list order, oldest date first, so the area runs left to right in
             ' time.
-            createdOnOpenDataPoints.YValue = createdOnOpenDataPrevious
+            createdOnOpenDataPoints.YValue = createdOnOpenDayCount
 
             createdOnOpenDataSeries.DataPoints.Add(createdOnOpenDataPoints)
 
@@ -149,14 +149,14 @@ Public Class PortfolioAnalysis
         Dim createdClosedMinimalCount As Integer = 0
         Dim createdClosedNoneCount As Integer = 0
 
-        Dim createdClosedBlockerPrevious As Integer = 0
-        Dim createdClosedCrashPrevious As Integer = 0
-        Dim createdClosedMajorPrevious As Integer = 0
-        Dim createdClosedNormalPrevious As Integer = 0
-        Dim createdClosedLowPrevious As Integer = 0
-        Dim createdClosedMinorPrevious As Integer = 0
-        Dim createdClosedMinimalPrevious As Integer = 0
-        Dim createdClosedNonePrevious As Integer = 0
+        Dim createdClosedBlockerDays As Integer = 0
+        Dim createdClosedCrashDays As Integer = 0
+        Dim createdClosedMajorDays As Integer = 0
+        Dim createdClosedNormalDays As Integer = 0
+        Dim createdClosedLowDays As Integer = 0
+        Dim createdClosedMinorDays As Integer = 0
+        Dim createdClosedMinimalDays As Integer = 0
+        Dim createdClosedNoneDays As Integer = 0
 
         'For this chart, iterate through the rows of data returned from the database,
         '   calculating the aging distance (days between reported date and today) and
@@ -175,28 +175,28 @@ Public Class PortfolioAnalysis
                         ' DateDiff returns a Long day count, which is added into an Integer sum,
                         ' so each severity's total must stay within Integer range. A defect
                         ' reported today adds 0; one reported 5 days ago adds 5.
-                        createdClosedBlockerPrevious = createdClosedBlockerPrevious + DateDiff(DateInterval.Day, dItem.defectReportDate, DateTime.Now)
+                        createdClosedBlockerDays = createdClosedBlockerDays + DateDiff(DateInterval.Day, dItem.defectReportDate, DateTime.Now)
                         createdClosedBlockerCount = createdClosedBlockerCount + 1
                     Case "Crash"
-                        createdClosedCrashPrevious = createdClosedCrashPrevious + DateDiff(DateInterval.Day, dItem.defectReportDate, DateTime.Now)
+                        createdClosedCrashDays = createdClosedCrashDays + DateDiff(DateInterval.Day, dItem.defectReportDate, DateTime.Now)
                         createdClosedCrashCount = createdClosedCrashCount + 1
                     Case "Major"
-                        createdClosedMajorPrevious = createdClosedMajorPrevious + DateDiff(DateInterval.Day, dItem.defectReportDate, DateTime.Now)
+                        createdClosedMajorDays = createdClosedMajorDays + DateDiff(DateInterval.Day, dItem.defectReportDate, DateTime.Now)
                         createdClosedMajorCount = createdClosedMajorCount + 1
                     Case "Normal"
-                        createdClosedNormalPrevious = createdClosedNormalPrevious + DateDiff(DateInterval.Day, dItem.defectReportDate, DateTime.Now)
+                        createdClosedNormalDays = createdClosedNormalDays + DateDiff(DateInterval.Day, dItem.defectReportDate, DateTime.Now)
                         createdClosedNormalCount = createdClosedNormalCount + 1
                     Case "Low"
-                        createdClosedLowPrevious = createdClosedLowPrevious + DateDiff(DateInterval.Day, dItem.defectReportDate, DateTime.Now)
+                        createdClosedLowDays = createdClosedLowDays + DateDiff(DateInterval.Day, dItem.defectReportDate, DateTime.Now)
                         createdClosedLowCount = createdClosedLowCount + 1
                     Case "Minor"
-                        createdClosedMinorPrevious = createdClosedMinorPrevious + DateDiff(DateInterval.Day, dItem.defectReportDate, DateTime.Now)
+                        createdClosedMinorDays = createdClosedMinorDays + DateDiff(DateInterval.Day, dItem.defectReportDate, DateTime.Now)
                         createdClosedMinorCount = createdClosedMinorCount + 1
                     Case "Minimal"
-                        createdClosedMinimalPrevious = createdClosedMinimalPrevious + DateDiff(DateInterval.Day, dItem.defectReportDate, DateTime.Now)
+                        createdClosedMinimalDays = createdClosedMinimalDays + DateDiff(DateInterval.Day, dItem.defectReportDate, DateTime.Now)
                         createdClosedMinimalCount = createdClosedMinimalCount + 1
                     Case "None"
-                        createdClosedNonePrevious = createdClosedNonePrevious + DateDiff(DateInterval.Day, dItem.defectReportDate, DateTime.Now)
+                        createdClosedNoneDays = createdClosedNoneDays + DateDiff(DateInterval.Day, dItem.defectReportDate, DateTime.Now)
                         createdClosedNoneCount = createdClosedNoneCount + 1
                 End Select
             End If
@@ -212,7 +212,7 @@ Public Class PortfolioAnalysis
         If createdClosedBlockerCount <> 0 Then
             ' The / operator on two Integers yields a Double, so 7 days over 2 defects plots 3.5
             ' rather than 3.
-            createdClosedDataPoints.YValue = createdClosedBlockerPrevious / createdClosedBlockerCount
+            createdClosedDataPoints.YValue = createdClosedBlockerDays / createdClosedBlockerCount
             createdClosedDataSeries.DataPoints.Add(createdClosedDataPoints)
         Else
             createdClosedDataPoints.YValue = 0
@@ -222,7 +222,7 @@ Public Class PortfolioAnalysis
         createdClosedDataPoints = New DataPoint()
         createdClosedDataPoints.AxisXLabel = "Crash"
         If createdClosedCrashCount <> 0 Then
-            createdClosedDataPoints.YValue = createdClosedCrashPrevious / createdClosedCrashCount
+            createdClosedDataPoints.YValue = createdClosedCrashDays / createdClosedCrashCount
             createdClosedDataSeries.DataPoints.Add(createdClosedDataPoints)
         Else
             createdClosedDataPoints.YValue = 0
@@ -232,7 +232,7 @@ Public Class PortfolioAnalysis
         createdClosedDataPoints = New DataPoint()
         createdClosedDataPoints.AxisXLabel = "Major"
         If createdClosedMajorCount <> 0 Then
-            createdClosedDataPoints.YValue = createdClosedMajorPrevious / createdClosedMajorCount
+            createdClosedDataPoints.YValue = createdClosedMajorDays / createdClosedMajorCount
             createdClosedDataSeries.DataPoints.Add(createdClosedDataPoints)
         Else
             createdClosedDataPoints.YValue = 0
@@ -242,7 +242,7 @@ Public Class PortfolioAnalysis
         createdClosedDataPoints = New DataPoint()
         createdClosedDataPoints.AxisXLabel = "Normal"
         If createdClosedNormalCount <> 0 Then
-            createdClosedDataPoints.YValue = createdClosedNormalPrevious / createdClosedNormalCount
+            createdClosedDataPoints.YValue = createdClosedNormalDays / createdClosedNormalCount
             createdClosedDataSeries.DataPoints.Add(createdClosedDataPoints)
         Else
             createdClosedDataPoints.YValue = 0
@@ -252,7 +252,7 @@ Public Class PortfolioAnalysis
         createdClosedDataPoints = New DataPoint()
         createdClosedDataPoints.AxisXLabel = "Low"
         If createdClosedLowCount <> 0 Then
-            createdClosedDataPoints.YValue = createdClosedLowPrevious / createdClosedLowCount
+            createdClosedDataPoints.YValue = createdClosedLowDays / createdClosedLowCount
             createdClosedDataSeries.DataPoints.Add(createdClosedDataPoints)
         Else
             createdClosedDataPoints.YValue = 0
@@ -262,7 +262,7 @@ Public Class PortfolioAnalysis
         createdClosedDataPoints = New DataPoint()
         createdClosedDataPoints.AxisXLabel = "Minor"
         If createdClosedMinorCount <> 0 Then
-            createdClosedDataPoints.YValue = createdClosedMinorPrevious / createdClosedMinorCount
+            createdClosedDataPoints.YValue = createdClosedMinorDays / createdClosedMinorCount
             createdClosedDataSeries.DataPoints.Add(createdClosedDataPoints)
         Else
             createdClosedDataPoints.YValue = 0
@@ -272,7 +272,7 @@ Public Class PortfolioAnalysis
         createdClosedDataPoints = New DataPoint()
         createdClosedDataPoints.AxisXLabel = "Minimal"
         If createdClosedMinimalCount <> 0 Then
-            createdClosedDataPoints.YValue = createdClosedMinimalPrevious / createdClosedMinimalCount
+            createdClosedDataPoints.YValue = createdClosedMinimalDays / createdClosedMinimalCount
             createdClosedDataSeries.DataPoints.Add(createdClosedDataPoints)
         Else
             createdClosedDataPoints.YValue = 0
@@ -282,7 +282,7 @@ Public Class PortfolioAnalysis
         createdClosedDataPoints = New DataPoint()
         createdClosedDataPoints.AxisXLabel = "None"
         If createdClosedNoneCount <> 0 Then
-            createdClosedDataPoints.YValue = createdClosedNonePrevious / createdClosedNoneCount
+            createdClosedDataPoints.YValue = createdClosedNoneDays / createdClosedNoneCount
             createdClosedDataSeries.DataPoints.Add(createdClosedDataPoints)
         Else
             createdClosedDataPoints.YValue = 0
@@ -449,7 +449,7 @@ Public Class PortfolioAnalysis
         dueThirtyDaysChart.analysisName = "Portfolio Issues Due Per Day (Next 30 days)"
 
         Dim dueThirtyDaysDataPoints As DataPoint
-        Dim dueThirtyDaysDataPrevious As Double
+        Dim dueThirtyDaysDayCount As Double
 
         Dim dueThirtyDaysChartControl As Chart = New Chart()
         dueThirtyDaysChartControl.Height = 200
@@ -480,7 +480,7 @@ Public Class PortfolioAnalysis
 
             dueThirtyDaysDataPoints = New DataPoint()
             ' Reset for each date so a point counts only the issues due on its own day.
-            dueThirtyDaysDataPrevious = 0
+            dueThirtyDaysDayCount = 0
 
             dueThirtyDaysDataPoints.AxisXLabel = value.ToShortDateString()
 
@@ -492,13 +492,13 @@ Public Class PortfolioAnalysis
                     ' Only due dates from today through the last listed day are counted. Issues
                     ' that are already overdue, or due later, add to no point.
                     If .issueDueDate.ToShortDateString() = value.ToShortDateString() Then
-                        dueThirtyDaysDataPrevious = dueThirtyDaysDataPrevious + 1
+                        dueThirtyDaysDayCount = dueThirtyDaysDayCount + 1
                     End If
                 End With
 
             Next
 
-            dueThirtyDaysDataPoints.YValue = dueThirtyDaysDataPrevious
+            dueThirtyDaysDataPoints.YValue = dueThirtyDaysDayCount
 
             dueThirtyDaysDataSeries.DataPoints.Add(dueThirtyDaysDataPoints)
 
@@ -532,11 +532,11 @@ Public Class PortfolioAnalysis
         Dim closedOnTimeMinorCount As Integer = 0
         Dim closedOnTimeWarningCount As Integer = 0
 
-        Dim closedOnTimeCritPrevious As Integer = 0
-        Dim closedOnTimeMajorPrevious As Integer = 0
-        Dim closedOnTimeNormalPrevious As Integer = 0
-        Dim closedOnTimeMinorPrevious As Integer = 0
-        Dim closedOnTimeWarningPrevious As Integer = 0
+        Dim closedOnTimeCritDays As Integer = 0
+        Dim closedOnTimeMajorDays As Integer = 0
+        Dim closedOnTimeNormalDays As Integer = 0
+        Dim closedOnTimeMinorDays As Integer = 0
+        Dim closedOnTimeWarningDays As Integer = 0
 
         'For each row of data returned from the database, show the difference between
         '   today and the issue due date for each category of iusse. Add the value to a
@@ -558,27 +558,27 @@ Public Class PortfolioAnalysis
                         ' The difference runs from now to the due date, so it is negative once an
                         ' issue is overdue. A category's average can therefore fall below zero.
                         ' For example, due dates of +4 and -2 days average to 1.
-                        closedOnTimeCritPrevious = closedOnTimeCritPrevious + DateDiff(DateInterval.Day, DateTime.Now(), iItem.issueDueDate)
+                        closedOnTimeCritDays = closedOnTimeCritDays + DateDiff(DateInterval.Day, DateTime.Now(), iItem.issueDueDate)
                         closedOnTimeCritCount = closedOnTimeCritCount + 1
 
                     Case "Major Issue"
 
-                        closedOnTimeMajorPrevious = closedOnTimeMajorPrevious + DateDiff(DateInterval.Day, DateTime.Now(), iItem.issueDueDate)
+                        closedOnTimeMajorDays = closedOnTimeMajorDays + DateDiff(DateInterval.Day, DateTime.Now(), iItem.issueDueDate)
                         closedOnTimeMajorCount = closedOnTimeMajorCount + 1
 
                     Case "Normal Issue"
 
-                        closedOnTimeNormalPrevious = closedOnTimeNormalPrevious + DateDiff(DateInterval.Day, DateTime.Now(), iItem.issueDueDate)
+                        closedOnTimeNormalDays = closedOnTimeNormalDays + DateDiff(DateInterval.Day, DateTime.Now(), iItem.issueDueDate)
                         closedOnTimeNormalCount = closedOnTimeNormalCount + 1
 
                     Case "Minor Issue"
 
-                        closedOnTimeMinorPrevious = closedOnTimeMinorPrevious + DateDiff(DateInterval.Day, DateTime.Now(), iItem.issueDueDate)
+                        closedOnTimeMinorDays = closedOnTimeMinorDays + DateDiff(DateInterval.Day, DateTime.Now(), iItem.issueDueDate)
                         closedOnTimeMinorCount = closedOnTimeMinorCount + 1
 
                     Case "Warning Issue"
 
-                        closedOnTimeWarningPrevious = closedOnTimeWarningPrevious + DateDiff(DateInterval.Day, DateTime.Now(), iItem.issueDueDate)
+                        closedOnTimeWarningDays = closedOnTimeWarningDays + DateDiff(DateInterval.Day, DateTime.Now(), iItem.issueDueDate)
                         closedOnTimeWarningCount = closedOnTimeWarningCount + 1
 
                 End Select
@@ -594,7 +594,7 @@ Public Class PortfolioAnalysis
         ' always appear and the division only runs when the count is not zero.
         If closedOnTimeCritCount <> 0 Then
             ' Integer / Integer yields a Double here, so fractional averages are kept.
-            closedOnTimeDataPoints.YValue = closedOnTimeCritPrevious / closedOnTimeCritCount
+            closedOnTimeDataPoints.YValue = closedOnTimeCritDays / closedOnTimeCritCount
             closedOnTimeDataSeries.DataPoints.Add(closedOnTimeDataPoints)
         Else
             closedOnTimeDataPoints.YValue = 0
@@ -604,7 +604,7 @@ Public Class PortfolioAnalysis
         closedOnTimeDataPoints = New DataPoint()
         closedOnTimeDataPoints.AxisXLabel = "Major Issue"
         If closedOnTimeMajorCount <> 0 Then
-            closedOnTimeDataPoints.YValue = closedOnTimeMajorPrevious / closedOnTimeMajorCount
+            closedOnTimeDataPoints.YValue = closedOnTimeMajorDays / closedOnTimeMajorCount
             closedOnTimeDataSeries.DataPoints.Add(closedOnTimeDataPoints)
         Else
             closedOnTimeDataPoints.YValue = 0
@@ -614,7 +614,7 @@ Public Class PortfolioAnalysis
         closedOnTimeDataPoints = New DataPoint()
         closedOnTimeDataPoints.AxisXLabel = "Normal Issue"
         If closedOnTimeNormalCount <> 0 Then
-            closedOnTimeDataPoints.YValue = closedOnTimeNormalPrevious / closedOnTimeNormalCount
+            closedOnTimeDataPoints.YValue = closedOnTimeNormalDays / closedOnTimeNormalCount
             closedOnTimeDataSeries.DataPoints.Add(closedOnTimeDataPoints)
         Else
             closedOnTimeDataPoints.YValue = 0
@@ -624,7 +624,7 @@ Public Class PortfolioAnalysis
         closedOnTimeDataPoints = New DataPoint()
         closedOnTimeDataPoints.AxisXLabel = "Minor Issue"
         If closedOnTimeMinorCount <> 0 Then
-            closedOnTimeDataPoints.YValue = closedOnTimeMinorPrevious / closedOnTimeMinorCount
+            closedOnTimeDataPoints.YValue = closedOnTimeMinorDays / closedOnTimeMinorCount
             closedOnTimeDataSeries.DataPoints.Add(closedOnTimeDataPoints)
         Else
             closedOnTimeDataPoints.YValue = 0
@@ -634,7 +634,7 @@ Public Class PortfolioAnalysis
         closedOnTimeDataPoints = New DataPoint()
         closedOnTimeDataPoints.AxisXLabel = "Warning Issue"
         If closedOnTimeWarningCount <> 0 Then
-            closedOnTimeDataPoints.YValue = closedOnTimeWarningPrevious / closedOnTimeWarningCount
+            closedOnTimeDataPoints.YValue = closedOnTimeWarningDays / closedOnTimeWarningCount
             closedOnTimeDataSeries.DataPoints.Add(closedOnTimeDataPoints)
         Else
             closedOnTimeDataPoints.YValue = 0
@@ -782,7 +782,7 @@ Public Class PortfolioAnalysis
         Dim dateStart As DateTime = DateTime.Now
         Dim riskDateCollection As List(Of DateTime) = New List(Of DateTime)
 
-        Dim dueThirtyDaysDataPrevious As Double
+        Dim dueThirtyDaysDayCount As Double
 
         Do While dateStart <= dateStop
             riskDateCollection.Add(dateStart)
@@ -795,14 +795,14 @@ Public Class PortfolioAnalysis
 
             dueThirtyDaysDataPoint = New DataPoint()
             ' Reset for each day so a point counts only the risks due on that day.
-            dueThirtyDaysDataPrevious = 0
+            dueThirtyDaysDayCount = 0
 
             dueThirtyDaysDataPoint.AxisXLabel = day.ToShortDateString()
 
             ' Matching on the short date string counts a risk on its due day whatever its time.
             ' Risks due before today or after the last listed day add to no point.
-            For Each iItem As ProjectGooManager.RiskItem In riskItems
-                Dim issueDueDate As DateTime = iItem.riskDueDate
+            For Each rItem As ProjectGooManager.RiskItem In riskItems
+                Dim riskDueDate As DateTime = rItem.riskDueDate
                 'For every item in the collection of risk items, if the due date of the
                 '   risk is equal to the day being pointed to by this iteration thorugh
                 '   the risk date collections, add 1 to the count, otherwise
@@ -810,12 +810,12 @@ Public Class PortfolioAnalysis
                 '   risk items have been checked for the current day,
                 '   add a new data point that has the value of the count and add the
                 '   day to the axis X label.
-                If issueDueDate.ToShortDateString() = day.ToShortDateString() Then
-                    dueThirtyDaysDataPrevious = dueThirtyDaysDataPrevious + 1
+                If riskDueDate.ToShortDateString() = day.ToShortDateString() Then
+                    dueThirtyDaysDayCount = dueThirtyDaysDayCount + 1
                 End If
 
             Next
-            dueThirtyDaysDataPoint.YValue = dueThirtyDaysDataPrevious
+            dueThirtyDaysDataPoint.YValue = dueThirtyDaysDayCount
             dueThirtyDaysDataSeries.DataPoints.Add(dueThirtyDaysDataPoint)
         Next
 
@@ -842,10 +842,10 @@ Public Class PortfolioAnalysis
         Dim closedOnTimeStaffingCount As Integer = 0
         Dim closedOnTimeImplementationCount As Integer = 0
 
-        Dim closedOnTimeSchedulePrevious As Integer = 0
-        Dim closedOnTimeCostPrevious As Integer = 0
-        Dim closedOnTimeStaffingPrevious As Integer = 0
-        Dim closedOnTimeImplementationPrevious As Integer = 0
+        Dim closedOnTimeScheduleDays As Integer = 0
+        Dim closedOnTimeCostDays As Integer = 0
+        Dim closedOnTimeStaffingDays As Integer = 0
+        Dim closedOnTimeImplementationDays As Integer = 0
 
         Dim closedOnTimeDataPoint As DataPoint
 
@@ -868,22 +868,22 @@ Public Class PortfolioAnalysis
                         ' This is negative for a risk past its due date, so a category's average
                         ' can be below zero. For example, due dates of +10 and -4 days average to
                         ' 3.
-                        closedOnTimeSchedulePrevious = closedOnTimeSchedulePrevious + DateDiff(DateInterval.Day, DateTime.Now, riskItem.riskDueDate)
+                        closedOnTimeScheduleDays = closedOnTimeScheduleDays + DateDiff(DateInterval.Day, DateTime.Now, riskItem.riskDueDate)
                         closedOnTimeScheduleCount = closedOnTimeScheduleCount + 1
 
                     Case "Cost Risk"
 
-                        closedOnTimeCostPrevious = closedOnTimeCostPrevious + DateDiff(DateInterval.Day, DateTime.Now, riskItem.riskDueDate)
+                        closedOnTimeCostDays = closedOnTimeCostDays + DateDiff(DateInterval.Day, DateTime.Now, riskItem.riskDueDate)
                         closedOnTimeCostCount = closedOnTimeCostCount + 1
 
                     Case "Staffing Risk"
 
-                        closedOnTimeStaffingPrevious = closedOnTimeStaffingPrevious + DateDiff(DateInterval.Day, DateTime.Now, riskItem.riskDueDate)
+                        closedOnTimeStaffingDays = closedOnTimeStaffingDays + DateDiff(DateInterval.Day, DateTime.Now, riskItem.riskDueDate)
                         closedOnTimeStaffingCount = closedOnTimeStaffingCount + 1
 
                     Case "Implementation Risk"
 
-                        closedOnTimeImplementationPrevious = closedOnTimeImplementationPrevious + DateDiff(DateInterval.Day, DateTime.Now, riskItem.riskDueDate)
+                        closedOnTimeImplementationDays = closedOnTimeImplementationDays + DateDiff(DateInterval.Day, DateTime.Now, riskItem.riskDueDate)
                         closedOnTimeImplementationCount = closedOnTimeImplementationCount + 1
 
                 End Select
@@ -899,7 +899,7 @@ Public Class PortfolioAnalysis
         ' A category with no open risks still gets a bar with value 0, so all four categories
         ' always appear in this order.
         If closedOnTimeScheduleCount <> 0 Then
-            closedOnTimeDataPoint.YValue = closedOnTimeSchedulePrevious / closedOnTimeScheduleCount
+            closedOnTimeDataPoint.YValue = closedOnTimeScheduleDays / closedOnTimeScheduleCount
             closedOnTimeDataSeries.DataPoints.Add(closedOnTimeDataPoint)
         Else
             closedOnTimeDataPoint.YValue = 0
@@ -909,7 +909,7 @@ Public Class PortfolioAnalysis
         closedOnTimeDataPoint = New DataPoint()
         closedOnTimeDataPoint.AxisXLabel = "Cost Risk"
         If closedOnTimeCostCount <> 0 Then
-            closedOnTimeDataPoint.YValue = closedOnTimeCostPrevious / closedOnTimeCostCount
+            closedOnTimeDataPoint.YValue = closedOnTimeCostDays / closedOnTimeCostCount
             closedOnTimeDataSeries.DataPoints.Add(closedOnTimeDataPoint)
         Else
             closedOnTimeDataPoint.YValue = 0
@@ -919,7 +919,7 @@ Public Class PortfolioAnalysis
         closedOnTimeDataPoint = New DataPoint()
         closedOnTimeDataPoint.AxisXLabel = "Staffing Risk"
         If closedOnTimeStaffingCount <> 0 Then
-            closedOnTimeDataPoint.YValue = closedOnTimeStaffingPrevious / closedOnTimeStaffingCount
+            closedOnTimeDataPoint.YValue = closedOnTimeStaffingDays / closedOnTimeStaffingCount
             closedOnTimeDataSeries.DataPoints.Add(closedOnTimeDataPoint)
         Else
             closedOnTimeDataPoint.YValue = 0
@@ -929,7 +929,7 @@ Public Class PortfolioAnalysis
         closedOnTimeDataPoint = New DataPoint()
         closedOnTimeDataPoint.AxisXLabel = "Implementation Risk"
         If closedOnTimeImplementationCount <> 0 Then
-            closedOnTimeDataPoint.YValue = closedOnTimeImplementationPrevious / closedOnTimeImplementationCount
+            closedOnTimeDataPoint.YValue = closedOnTimeImplementationDays / closedOnTimeImplementationCount
             closedOnTimeDataSeries.DataPoints.Add(closedOnTimeDataPoint)
         Else
             closedOnTimeDataPoint.YValue = 0

@@ -40,14 +40,14 @@ Partial Public Class PortfolioDetail
             _spacing.Right = 5
 
             'Calculate Cost Variance
-            Dim _cv As New StackPanel
+            Dim _costVarianceRow As New StackPanel
 
-            _cv.Orientation = Orientation.Horizontal
+            _costVarianceRow.Orientation = Orientation.Horizontal
 
-            Dim _cvIcon As New System.Windows.Shapes.Ellipse
-            _cvIcon.Height = 20
-            _cvIcon.Width = 20
-            _cvIcon.Margin = _spacing
+            Dim _costVarianceIcon As New System.Windows.Shapes.Ellipse
+            _costVarianceIcon.Height = 20
+            _costVarianceIcon.Width = 20
+            _costVarianceIcon.Margin = _spacing
 
             Dim _costOverrun As Double
             ' This is the excess of actual over planned cost as a whole percent of planned cost. For
@@ -57,24 +57,24 @@ Partial Public Class PortfolioDetail
 
             ' Green at 10 or below, orange above 10 up to 20, red for anything else.
             If _costOverrun <= 10.0 Then
-                _cvIcon.Fill = Brushes.Green
+                _costVarianceIcon.Fill = Brushes.Green
             ElseIf _costOverrun > 10 And _costOverrun <= 20 Then
-                _cvIcon.Fill = Brushes.Orange
+                _costVarianceIcon.Fill = Brushes.Orange
             Else
-                _cvIcon.Fill = Brushes.Red
+                _costVarianceIcon.Fill = Brushes.Red
 
             End If
 
-            Dim _cvLabel As New Label
-            _cvLabel.FontSize = 10
-            _cvLabel.FontWeight = FontWeights.DemiBold
-            _cvLabel.Content = _costOverrun & "% Project Cost Variance"
-            _cvLabel.Margin = _spacing
+            Dim _costVarianceLabel As New Label
+            _costVarianceLabel.FontSize = 10
+            _costVarianceLabel.FontWeight = FontWeights.DemiBold
+            _costVarianceLabel.Content = _costOverrun & "% Project Cost Variance"
+            _costVarianceLabel.Margin = _spacing
 
-            _cv.Children.Add(_cvIcon)
-            _cv.Children.Add(_cvLabel)
+            _costVarianceRow.Children.Add(_costVarianceIcon)
+            _costVarianceRow.Children.Add(_costVarianceLabel)
 
-            projectDetailStackPanel.Children.Add(_cv)
+            projectDetailStackPanel.Children.Add(_costVarianceRow)
 
             'Get Project Defects Count
             Dim _defectManager As New DefectManager
@@ -97,36 +97,36 @@ Partial Public Class PortfolioDetail
 
             Next _defect
 
-            Dim _dc As New StackPanel
-            _dc.Orientation = Orientation.Horizontal
+            Dim _defectRow As New StackPanel
+            _defectRow.Orientation = Orientation.Horizontal
 
-            Dim _dcIcon As New System.Windows.Shapes.Ellipse
-            _dcIcon.Height = 20
-            _dcIcon.Width = 20
+            Dim _defectIcon As New System.Windows.Shapes.Ellipse
+            _defectIcon.Height = 20
+            _defectIcon.Width = 20
 
             ' OrElse skips the division when there are no defects, so an empty list shows green.
             ' The / operator divides as Double, so 1 open of 8 gives 12.5, which is orange.
             If _defects.Count = 0 OrElse _openDefects / _defects.Count * 100 <= 10 Then
-                _dcIcon.Fill = Brushes.Green
+                _defectIcon.Fill = Brushes.Green
             ElseIf _openDefects / _defects.Count * 100 > 10 And _openDefects / _defects.Count * 100 <= 20 Then
-                _dcIcon.Fill = Brushes.Orange
+                _defectIcon.Fill = Brushes.Orange
             Else
-                _dcIcon.Fill = Brushes.Red
+                _defectIcon.Fill = Brushes.Red
 
             End If
 
-            _dcIcon.Margin = _spacing
+            _defectIcon.Margin = _spacing
 
-            Dim _dcLabel As New Label
-            _dcLabel.FontSize = 10
-            _dcLabel.FontWeight = FontWeights.DemiBold
-            _dcLabel.Content = _openDefects & " Defects Open With " & _defects.Count & " Project Defects Reported"
-            _dcLabel.Margin = _spacing
+            Dim _defectLabel As New Label
+            _defectLabel.FontSize = 10
+            _defectLabel.FontWeight = FontWeights.DemiBold
+            _defectLabel.Content = _openDefects & " Defects Open With " & _defects.Count & " Project Defects Reported"
+            _defectLabel.Margin = _spacing
 
-            _dc.Children.Add(_dcIcon)
-            _dc.Children.Add(_dcLabel)
+            _defectRow.Children.Add(_defectIcon)
+            _defectRow.Children.Add(_defectLabel)
 
-            projectDetailStackPanel.Children.Add(_dc)
+            projectDetailStackPanel.Children.Add(_defectRow)
 
             'Get Project Issue Count
             Dim _issueManager As New IssueManager
@@ -146,36 +146,36 @@ Partial Public Class PortfolioDetail
 
             Next _issue
 
-            Dim _ic As New StackPanel
-            _ic.Orientation = Orientation.Horizontal
+            Dim _issueRow As New StackPanel
+            _issueRow.Orientation = Orientation.Horizontal
 
-            Dim _icIcon As New System.Windows.Shapes.Ellipse
-            _icIcon.Height = 20
-            _icIcon.Width = 20
+            Dim _issueIcon As New System.Windows.Shapes.Ellipse
+            _issueIcon.Height = 20
+            _issueIcon.Width = 20
 
             ' Same rule as defects: no issues means green, and otherwise the open share of all
             ' issues is used.
             If _issues.Count = 0 OrElse _openIssues / _issues.Count * 100 <= 10 Then
-                _icIcon.Fill = Brushes.Green
+                _issueIcon.Fill = Brushes.Green
             ElseIf _openIssues / _issues.Count * 100 > 10 And _openIssues / _issues.Count * 100 <= 20 Then
-                _icIcon.Fill = Brushes.Orange
+                _issueIcon.Fill = Brushes.Orange
             Else
-                _icIcon.Fill = Brushes.Red
+                _issueIcon.Fill = Brushes.Red
 
             End If
 
-            _icIcon.Margin = _spacing
+            _issueIcon.Margin = _spacing
 
-            Dim _icLabel As New Label
-            _icLabel.FontSize = 10
-            _icLabel.FontWeight = FontWeights.DemiBold
-            _icLabel.Content = _openIssues & " Issues Open With " & _issues.Count & " Project Issues Reported"
-            _icLabel.Margin = _spacing
+            Dim _issueLabel As New Label
+            _issueLabel.FontSize = 10
+            _issueLabel.FontWeight = FontWeights.DemiBold
+            _issueLabel.Content = _openIssues & " Issues Open With " & _issues.Count & " Project Issues Reported"
+            _issueLabel.Margin = _spacing
 
-            _ic.Children.Add(_icIcon)
-            _ic.Children.Add(_icLabel)
+            _issueRow.Children.Add(_issueIcon)
+            _issueRow.Children.Add(_issueLabel)
 
-            projectDetailStackPanel.Children.Add(_ic)
+            projectDetailStackPanel.Children.Add(_issueRow)
 
             'Get Project Ris Count
             Dim _riskManager As New RiskManager
@@ -196,36 +196,36 @@ Partial Public Class PortfolioDetail
 
             Next _risk
 
-            Dim _rc As New StackPanel
-            _rc.Orientation = Orientation.Horizontal
+            Dim _riskRow As New StackPanel
+            _riskRow.Orientation = Orientation.Horizontal
 
-            Dim _rcIcon As New System.Windows.Shapes.Ellipse
-            _rcIcon.Height = 20
-            _rcIcon.Width = 20
+            Dim _riskIcon As New System.Windows.Shapes.Ellipse
+            _riskIcon.Height = 20
+            _riskIcon.Width = 20
 
             ' Same rule as defects: no risks means green, and otherwise the open share of all
             ' risks is used.
             If _risks.Count = 0 OrElse _openRisks / _risks.Count * 100 <= 10 Then
-                _rcIcon.Fill = Brushes.Green
+                _riskIcon.Fill = Brushes.Green
             ElseIf _openRisks / _risks.Count * 100 > 10 And _openRisks / _risks.Count * 100 <= 20 Then
-                _rcIcon.Fill = Brushes.Orange
+                _riskIcon.Fill = Brushes.Orange
             Else
-                _rcIcon.Fill = Brushes.Red
+                _riskIcon.Fill = Brushes.Red
 
             End If
 
-            _rcIcon.Margin = _spacing
+            _riskIcon.Margin = _spacing
 
-            Dim _rcLabel As New Label
-            _rcLabel.FontSize = 10
-            _rcLabel.FontWeight = FontWeights.DemiBold
-            _rcLabel.Content = _openRisks & " Risks Open With " & _risks.Count & " Project Risks Reported"
-            _rcLabel.Margin = _spacing
+            Dim _riskLabel As New Label
+            _riskLabel.FontSize = 10
+            _riskLabel.FontWeight = FontWeights.DemiBold
+            _riskLabel.Content = _openRisks & " Risks Open With " & _risks.Count & " Project Risks Reported"
+            _riskLabel.Margin = _spacing
 
-            _rc.Children.Add(_rcIcon)
-            _rc.Children.Add(_rcLabel)
+            _riskRow.Children.Add(_riskIcon)
+            _riskRow.Children.Add(_riskLabel)
 
-            projectDetailStackPanel.Children.Add(_rc)
+            projectDetailStackPanel.Children.Add(_riskRow)
 
         Catch ex As Exception
 

@@ -77,10 +77,10 @@ Public Class PortfolioIssues
     End Sub
 
     Private Sub editPortfolioIssuesButton_Click(sender As Object, e As RoutedEventArgs) Handles editPortfolioIssuesButton.Click
-        Dim i As IssueItem = portfolioIssuesDataGrid.SelectedItem
+        Dim selectedIssue As IssueItem = portfolioIssuesDataGrid.SelectedItem
 
-        If i IsNot Nothing Then
-            Dim editIssue As New EditIssue(i)
+        If selectedIssue IsNot Nothing Then
+            Dim editIssue As New EditIssue(selectedIssue)
             ' Shares the same reload handler as New, so an edited issue is read back from the
             ' store rather than from the grid's copy.
             AddHandler editIssue.Unloaded, AddressOf newIssueClosing
@@ -93,12 +93,12 @@ Public Class PortfolioIssues
 
     Private Sub deletePortfolioIssuessButton_Click(sender As Object, e As RoutedEventArgs) Handles deletePortfolioIssuessButton.Click
 
-        Dim i As IssueItem = portfolioIssuesDataGrid.SelectedItem
+        Dim selectedIssue As IssueItem = portfolioIssuesDataGrid.SelectedItem
 
-        If i IsNot Nothing Then
+        If selectedIssue IsNot Nothing Then
             Dim issueManager As New IssueManager()
             Try
-                issueManager.DeleteItem(i)
+                issueManager.DeleteItem(selectedIssue)
                 Dim newCurrentIssueList As New List(Of IssueItem)()
                 ' Delete opens no dialog, so the list is reloaded here directly.
                 newCurrentIssueList = issueManager.GetItems("")
@@ -135,9 +135,9 @@ Public Class PortfolioIssues
 
     Private Sub discussPortfolioIssuesButton_Click(sender As Object, e As RoutedEventArgs) Handles discussPortfolioIssuesButton.Click
 
-        Dim i As IssueItem = portfolioIssuesDataGrid.SelectedItem
-        If i IsNot Nothing Then
-            Dim newDiscussionWorkspace As New Discussion(i.ID, "Issue")
+        Dim selectedIssue As IssueItem = portfolioIssuesDataGrid.SelectedItem
+        If selectedIssue IsNot Nothing Then
+            Dim newDiscussionWorkspace As New Discussion(selectedIssue.ID, "Issue")
             newDiscussionWorkspace.ShowDialog()
         Else
             MessageBox.Show("Please Select An Issue To Discuss Before Selecting 'Discuss'.", "No Issue Selected", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)

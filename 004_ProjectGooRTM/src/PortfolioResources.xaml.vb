@@ -33,9 +33,9 @@ Public Class PortfolioResources
         End If
 
         'Retrieve the portfolio resources information
-        Dim portfolioManager As New ProjectGooManager.ResourceManager
+        Dim resourceManager As New ProjectGooManager.ResourceManager
         Try
-            _portfolioResources = portfolioManager.GetItems(False)
+            _portfolioResources = resourceManager.GetItems(False)
         Catch ex As Exception
             MessageBox.Show("Retrieving Portfolio Resources Has Failed. Please Select 'Portfolio Resources' Again To Retry." & Environment.NewLine & ex.Message, "Portfolio Resources Not Retrieved", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
             ' Exit Sub stops the grid setup and the open-plan check from running on a window
@@ -45,14 +45,14 @@ Public Class PortfolioResources
         End Try
 
         'set up the datagrid control
-        Dim resourceTypeGroup As New DataGridGroupDescription
+        Dim resourceStatusGroup As New DataGridGroupDescription
         ' ResourceStatus is hidden and excluded from group-by in the XAML, so status only
         ' shows up as group headers.
-        resourceTypeGroup.PropertyName = "ResourceStatus"
+        resourceStatusGroup.PropertyName = "ResourceStatus"
         Dim resourceGroupConfig As New GroupConfiguration()
         resourceGroupConfig.InitiallyExpanded = True
-        resourceTypeGroup.GroupConfiguration = resourceGroupConfig
-        portfolioResourcesDataGrid.Items.GroupDescriptions.Add(resourceTypeGroup)
+        resourceStatusGroup.GroupConfiguration = resourceGroupConfig
+        portfolioResourcesDataGrid.Items.GroupDescriptions.Add(resourceStatusGroup)
         Dim sort As New System.ComponentModel.SortDescription()
         ' Within each status group, rows are ordered by ResourceType ascending.
         sort.PropertyName = "ResourceType"
@@ -74,15 +74,15 @@ Public Class PortfolioResources
 
     Private Sub newPortfolioResourceButton_Click(sender As Object, e As Windows.RoutedEventArgs) Handles newPortfolioResourceButton.Click
         'Create a new resource
-        Dim tResource As New ProjectGooManager.ResourceItem
+        Dim newResourceItem As New ProjectGooManager.ResourceItem
         ' New resources start as Active, so they land in the Active group and can be offered
         ' by the picker, which lists only Active resources.
-        tResource.ResourceStatus = "Active"
-        Dim editResource As New NewResource(tResource, _portfolioResources)
+        newResourceItem.ResourceStatus = "Active"
+        Dim newResourceForm As New NewResource(newResourceItem, _portfolioResources)
         ' Unloaded fires when the dialog closes, whether it was saved or cancelled, so the
         ' grid always reloads afterwards.
-        AddHandler editResource.Unloaded, AddressOf editResourceClosing
-        editResource.ShowDialog()
+        AddHandler newResourceForm.Unloaded, AddressOf editResourceClosing
+        newResourceForm.ShowDialog()
     End Sub
 
     Private Sub editPortfolioResourceButton_Click(sender As Object, e As Windows.RoutedEventArgs) Handles editPortfolioResourceButton.Click
@@ -90,10 +90,10 @@ Public Class PortfolioResources
         If portfolioResourcesDataGrid.SelectedItem IsNot Nothing Then
 
             'Get the selected resource
-            Dim rItem As ProjectGooManager.ResourceItem = portfolioResourcesDataGrid.SelectedItem
+            Dim selectedResource As ProjectGooManager.ResourceItem = portfolioResourcesDataGrid.SelectedItem
 
             'Display the edit form
-            Dim editResource As New EditResource(rItem, _portfolioResources)
+            Dim editResource As New EditResource(selectedResource, _portfolioResources)
             AddHandler editResource.Unloaded, AddressOf editResourceClosing
             editResource.ShowDialog()
 
@@ -120,13 +120,13 @@ Public Class PortfolioResources
         If portfolioResourcesDataGrid.SelectedItem IsNot Nothing Then
 
             'Get the selected resource
-            Dim tResource As ProjectGooManager.ResourceItem = portfolioResourcesDataGrid.SelectedItem
+            Dim selectedResource As ProjectGooManager.ResourceItem = portfolioResourcesDataGrid.SelectedItem
 
             'Delete the resource
-            If (tResource.ResourceGroup <> "Portfolio Administrator") Then
+            If (selectedResource.ResourceGroup <> "Portfolio Administrator") Then
                 Dim resourceManager As New ProjectGooManager.ResourceManager
                 Try
-                    resourceManager.DeleteItem(tResource)
+                    resourceManager.DeleteItem(selectedResource)
 
                     'Refresh datagrid
                     portfolioResourcesDataGrid.ItemsSource = Nothing

@@ -58,10 +58,10 @@ Public Class PortfolioRisks
         End Try
 
         'Create a new "Data Grid Group Description" object.
-        Dim groupByPriority As New DataGridGroupDescription
+        Dim groupByProject As New DataGridGroupDescription
 
         'Set the propertyname to the project name.
-        groupByPriority.PropertyName = "projName"
+        groupByProject.PropertyName = "projName"
 
         'Create a new "group configuration object.
         Dim groupConfig As New GroupConfiguration
@@ -70,23 +70,23 @@ Public Class PortfolioRisks
         groupConfig.InitiallyExpanded = True
 
         'Set the groupconfiguration for objects in the grid to that of the grouplevel description.
-        groupByPriority.GroupConfiguration = groupConfig
+        groupByProject.GroupConfiguration = groupConfig
 
         'Add the group description to the grid.
-        portfolioRisksDataGrid.Items.GroupDescriptions.Add(groupByPriority)
+        portfolioRisksDataGrid.Items.GroupDescriptions.Add(groupByProject)
 
 
         'Create a new "SortDescription" object.  This sorts the grid by status.
-        Dim sortByDate As New SortDescription
+        Dim sortByStatus As New SortDescription
 
         'Set the datagrid to be sorted by the riskstatus property of the object
-        sortByDate.PropertyName = "riskStatus"
+        sortByStatus.PropertyName = "riskStatus"
         'Set the sort direction of the datagrid to ascending. 
         'For descending order use ListSortDirection.Descending
-        sortByDate.Direction = ListSortDirection.Ascending
+        sortByStatus.Direction = ListSortDirection.Ascending
 
         'Add the sort description to the grid.
-        portfolioRisksDataGrid.Items.SortDescriptions.Add(sortByDate)
+        portfolioRisksDataGrid.Items.SortDescriptions.Add(sortByStatus)
 
 
         'connect to an itemssource for the datagrid using a list created from the manager
@@ -100,34 +100,34 @@ Public Class PortfolioRisks
     ''' status of "Active".
     ''' </summary>
     Private Sub newPortfolioRisksButton_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles newPortfolioRisksButton.Click
-        Dim rsk As New RiskItem
+        Dim risk As New RiskItem
         Dim user As New AuthManager
 
         '****Build the Manager
         Dim rmgr As New ResourceManager
 
-        Dim risks As New List(Of ResourceItem)
-        Dim risk As ResourceItem
+        Dim resources As New List(Of ResourceItem)
+        Dim reporter As ResourceItem
 
-        risks = rmgr.GetItems(True)
+        resources = rmgr.GetItems(True)
 
         ' The login name is matched against resource email addresses, so it has to be the user's
         ' email for a reporter to be found.
-        risk = ListSorter.findResourceItemByEmail(user.Username, risks)
+        reporter = ListSorter.findResourceItemByEmail(user.Username, resources)
 
         ' With no matching resource the reporter is simply left unset.
-        If Not risk Is Nothing Then
-            rsk.riskReporter = risk.ResourceName
+        If Not reporter Is Nothing Then
+            risk.riskReporter = reporter.ResourceName
         End If
 
-        rsk.riskStatus = "Active"
+        risk.riskStatus = "Active"
 
-        Dim attld As New NewRisk(rsk)
+        Dim newRiskWindow As New NewRisk(risk)
 
         ' This is attached before ShowDialog, which blocks until the dialog closes, so the grid
         ' reloads once the dialog unloads.
-        AddHandler attld.Unloaded, AddressOf editRiskClosing
-        attld.ShowDialog()
+        AddHandler newRiskWindow.Unloaded, AddressOf editRiskClosing
+        newRiskWindow.ShowDialog()
     End Sub
 
     ''' <summary>

@@ -103,22 +103,22 @@ Public Class ProjectAnalysis
         defectAgeingGraph.Width = 600
         'CHART WILL BE BROKEN DOWN BY DEFECT SEVERITY. DETERMINE THE AVERAGE AGE OF OPEN DEFECTS BY SEVERITY AND LABEL IT ACCORDINGLY
         Dim defectAgeingDataSeries As New Visifire.Charts.DataSeries
-        Dim defectCount1 As Integer = 0
-        Dim defectCount2 As Integer = 0
-        Dim defectCount3 As Integer = 0
-        Dim defectCount4 As Integer = 0
-        Dim defectCount5 As Integer = 0
-        Dim defectCount6 As Integer = 0
-        Dim defectCount7 As Integer = 0
-        Dim defectCount8 As Integer = 0
-        Dim defectAge1 As Integer = 0
-        Dim defectAge2 As Integer = 0
-        Dim defectAge3 As Integer = 0
-        Dim defectAge4 As Integer = 0
-        Dim defectAge5 As Integer = 0
-        Dim defectAge6 As Integer = 0
-        Dim defectAge7 As Integer = 0
-        Dim defectAge8 As Integer = 0
+        Dim defectBlockerCount As Integer = 0
+        Dim defectCrashCount As Integer = 0
+        Dim defectMajorCount As Integer = 0
+        Dim defectNormalCount As Integer = 0
+        Dim defectLowCount As Integer = 0
+        Dim defectMinorCount As Integer = 0
+        Dim defectMinimalCount As Integer = 0
+        Dim defectNoneCount As Integer = 0
+        Dim defectBlockerAge As Integer = 0
+        Dim defectCrashAge As Integer = 0
+        Dim defectMajorAge As Integer = 0
+        Dim defectNormalAge As Integer = 0
+        Dim defectLowAge As Integer = 0
+        Dim defectMinorAge As Integer = 0
+        Dim defectMinimalAge As Integer = 0
+        Dim defectNoneAge As Integer = 0
         ' Closed defects are left out of the age averages but still count in the status pie
         ' further down. Severities not listed in the cases are skipped without any point.
         For Each defect In projectDefects
@@ -129,113 +129,113 @@ Public Class ProjectAnalysis
                     Case "Blocker"
                         ' DateDiff counts whole days from the report date to now. For example, two
                         ' open "Major" defects reported 3 and 6 days ago give (3 + 6) / 2 = 4.5.
-                        defectAge1 = defectAge1 + DateDiff(DateInterval.Day, defect.defectReportDate, Date.Now)
-                        defectCount1 = defectCount1 + 1
+                        defectBlockerAge = defectBlockerAge + DateDiff(DateInterval.Day, defect.defectReportDate, Date.Now)
+                        defectBlockerCount = defectBlockerCount + 1
                     Case "Crash"
-                        defectAge2 = defectAge2 + DateDiff(DateInterval.Day, defect.defectReportDate, Date.Now)
-                        defectCount2 = defectCount2 + 1
+                        defectCrashAge = defectCrashAge + DateDiff(DateInterval.Day, defect.defectReportDate, Date.Now)
+                        defectCrashCount = defectCrashCount + 1
                     Case "Major"
-                        defectAge3 = defectAge3 + DateDiff(DateInterval.Day, defect.defectReportDate, Date.Now)
-                        defectCount3 = defectCount3 + 1
+                        defectMajorAge = defectMajorAge + DateDiff(DateInterval.Day, defect.defectReportDate, Date.Now)
+                        defectMajorCount = defectMajorCount + 1
                     Case "Normal"
-                        defectAge4 = defectAge4 + DateDiff(DateInterval.Day, defect.defectReportDate, Date.Now)
-                        defectCount4 = defectCount4 + 1
+                        defectNormalAge = defectNormalAge + DateDiff(DateInterval.Day, defect.defectReportDate, Date.Now)
+                        defectNormalCount = defectNormalCount + 1
                     Case "Low"
-                        defectAge5 = defectAge5 + DateDiff(DateInterval.Day, defect.defectReportDate, Date.Now)
-                        defectCount5 = defectCount5 + 1
+                        defectLowAge = defectLowAge + DateDiff(DateInterval.Day, defect.defectReportDate, Date.Now)
+                        defectLowCount = defectLowCount + 1
                     Case "Minor"
-                        defectAge6 = defectAge6 + DateDiff(DateInterval.Day, defect.defectReportDate, Date.Now)
-                        defectCount6 = defectCount6 + 1
+                        defectMinorAge = defectMinorAge + DateDiff(DateInterval.Day, defect.defectReportDate, Date.Now)
+                        defectMinorCount = defectMinorCount + 1
                     Case "Minimal"
-                        defectAge7 = defectAge7 + DateDiff(DateInterval.Day, defect.defectReportDate, Date.Now)
-                        defectCount7 = defectCount7 + 1
+                        defectMinimalAge = defectMinimalAge + DateDiff(DateInterval.Day, defect.defectReportDate, Date.Now)
+                        defectMinimalCount = defectMinimalCount + 1
                     Case "None"
-                        defectAge8 = defectAge8 + DateDiff(DateInterval.Day, defect.defectReportDate, Date.Now)
-                        defectCount8 = defectCount8 + 1
+                        defectNoneAge = defectNoneAge + DateDiff(DateInterval.Day, defect.defectReportDate, Date.Now)
+                        defectNoneCount = defectNoneCount + 1
                 End Select
             End If
         Next
-        Dim defectAvgAge1 As New Visifire.Charts.DataPoint
-        defectAvgAge1.AxisXLabel = "Blocker"
+        Dim defectBlockerAvgAge As New Visifire.Charts.DataPoint
+        defectBlockerAvgAge.AxisXLabel = "Blocker"
         ' Every severity gets a point, and a 0 stands in when it has no open defects. This keeps
         ' all eight labels on the axis in a fixed order. A 0 therefore cannot be told apart from
         ' defects reported earlier today.
-        If Not defectCount1 = 0 Then
-            defectAvgAge1.YValue = defectAge1 / defectCount1
-            defectAgeingDataSeries.DataPoints.Add(defectAvgAge1)
+        If Not defectBlockerCount = 0 Then
+            defectBlockerAvgAge.YValue = defectBlockerAge / defectBlockerCount
+            defectAgeingDataSeries.DataPoints.Add(defectBlockerAvgAge)
         Else
-            defectAvgAge1.YValue = 0
-            defectAgeingDataSeries.DataPoints.Add(defectAvgAge1)
+            defectBlockerAvgAge.YValue = 0
+            defectAgeingDataSeries.DataPoints.Add(defectBlockerAvgAge)
         End If
 
-        Dim defectAvgAge2 As New Visifire.Charts.DataPoint
-        defectAvgAge2.AxisXLabel = "Crash"
-        If Not defectCount2 = 0 Then
-            defectAvgAge2.YValue = defectAge2 / defectCount2
-            defectAgeingDataSeries.DataPoints.Add(defectAvgAge2)
+        Dim defectCrashAvgAge As New Visifire.Charts.DataPoint
+        defectCrashAvgAge.AxisXLabel = "Crash"
+        If Not defectCrashCount = 0 Then
+            defectCrashAvgAge.YValue = defectCrashAge / defectCrashCount
+            defectAgeingDataSeries.DataPoints.Add(defectCrashAvgAge)
         Else
-            defectAvgAge2.YValue = 0
-            defectAgeingDataSeries.DataPoints.Add(defectAvgAge2)
+            defectCrashAvgAge.YValue = 0
+            defectAgeingDataSeries.DataPoints.Add(defectCrashAvgAge)
         End If
 
-        Dim defectAvgAge3 As New Visifire.Charts.DataPoint
-        defectAvgAge3.AxisXLabel = "Major"
-        If Not defectCount3 = 0 Then
-            defectAvgAge3.YValue = defectAge3 / defectCount3
-            defectAgeingDataSeries.DataPoints.Add(defectAvgAge3)
+        Dim defectMajorAvgAge As New Visifire.Charts.DataPoint
+        defectMajorAvgAge.AxisXLabel = "Major"
+        If Not defectMajorCount = 0 Then
+            defectMajorAvgAge.YValue = defectMajorAge / defectMajorCount
+            defectAgeingDataSeries.DataPoints.Add(defectMajorAvgAge)
         Else
-            defectAvgAge3.YValue = 0
-            defectAgeingDataSeries.DataPoints.Add(defectAvgAge3)
+            defectMajorAvgAge.YValue = 0
+            defectAgeingDataSeries.DataPoints.Add(defectMajorAvgAge)
         End If
 
-        Dim defectAvgAge4 As New Visifire.Charts.DataPoint
-        defectAvgAge4.AxisXLabel = "Normal"
-        If Not defectCount4 = 0 Then
-            defectAvgAge4.YValue = defectAge4 / defectCount4
-            defectAgeingDataSeries.DataPoints.Add(defectAvgAge4)
+        Dim defectNormalAvgAge As New Visifire.Charts.DataPoint
+        defectNormalAvgAge.AxisXLabel = "Normal"
+        If Not defectNormalCount = 0 Then
+            defectNormalAvgAge.YValue = defectNormalAge / defectNormalCount
+            defectAgeingDataSeries.DataPoints.Add(defectNormalAvgAge)
         Else
-            defectAvgAge4.YValue = 0
-            defectAgeingDataSeries.DataPoints.Add(defectAvgAge4)
+            defectNormalAvgAge.YValue = 0
+            defectAgeingDataSeries.DataPoints.Add(defectNormalAvgAge)
         End If
 
-        Dim defectAvgAge5 As New Visifire.Charts.DataPoint
-        defectAvgAge5.AxisXLabel = "Low"
-        If Not defectCount5 = 0 Then
-            defectAvgAge5.YValue = defectAge5 / defectCount5
-            defectAgeingDataSeries.DataPoints.Add(defectAvgAge5)
+        Dim defectLowAvgAge As New Visifire.Charts.DataPoint
+        defectLowAvgAge.AxisXLabel = "Low"
+        If Not defectLowCount = 0 Then
+            defectLowAvgAge.YValue = defectLowAge / defectLowCount
+            defectAgeingDataSeries.DataPoints.Add(defectLowAvgAge)
         Else
-            defectAvgAge5.YValue = 0
-            defectAgeingDataSeries.DataPoints.Add(defectAvgAge5)
+            defectLowAvgAge.YValue = 0
+            defectAgeingDataSeries.DataPoints.Add(defectLowAvgAge)
         End If
 
-        Dim defectAvgAge6 As New Visifire.Charts.DataPoint
-        defectAvgAge6.AxisXLabel = "Minor"
-        If Not defectCount6 = 0 Then
-            defectAvgAge6.YValue = defectAge6 / defectCount6
-            defectAgeingDataSeries.DataPoints.Add(defectAvgAge6)
+        Dim defectMinorAvgAge As New Visifire.Charts.DataPoint
+        defectMinorAvgAge.AxisXLabel = "Minor"
+        If Not defectMinorCount = 0 Then
+            defectMinorAvgAge.YValue = defectMinorAge / defectMinorCount
+            defectAgeingDataSeries.DataPoints.Add(defectMinorAvgAge)
         Else
-            defectAvgAge6.YValue = 0
-            defectAgeingDataSeries.DataPoints.Add(defectAvgAge6)
+            defectMinorAvgAge.YValue = 0
+            defectAgeingDataSeries.DataPoints.Add(defectMinorAvgAge)
         End If
 
-        Dim defectAvgAge7 As New Visifire.Charts.DataPoint
-        defectAvgAge7.AxisXLabel = "Minimal"
-        If Not defectCount7 = 0 Then
-            defectAvgAge7.YValue = defectAge7 / defectCount7
-            defectAgeingDataSeries.DataPoints.Add(defectAvgAge7)
+        Dim defectMinimalAvgAge As New Visifire.Charts.DataPoint
+        defectMinimalAvgAge.AxisXLabel = "Minimal"
+        If Not defectMinimalCount = 0 Then
+            defectMinimalAvgAge.YValue = defectMinimalAge / defectMinimalCount
+            defectAgeingDataSeries.DataPoints.Add(defectMinimalAvgAge)
         Else
-            defectAvgAge7.YValue = 0
-            defectAgeingDataSeries.DataPoints.Add(defectAvgAge7)
+            defectMinimalAvgAge.YValue = 0
+            defectAgeingDataSeries.DataPoints.Add(defectMinimalAvgAge)
         End If
 
-        Dim defectAvgAge8 As New Visifire.Charts.DataPoint
-        defectAvgAge8.AxisXLabel = "None"
-        If Not defectCount8 = 0 Then
-            defectAvgAge8.YValue = defectAge8 / defectCount8
-            defectAgeingDataSeries.DataPoints.Add(defectAvgAge8)
+        Dim defectNoneAvgAge As New Visifire.Charts.DataPoint
+        defectNoneAvgAge.AxisXLabel = "None"
+        If Not defectNoneCount = 0 Then
+            defectNoneAvgAge.YValue = defectNoneAge / defectNoneCount
+            defectAgeingDataSeries.DataPoints.Add(defectNoneAvgAge)
         Else
-            defectAvgAge8.YValue = 0
-            defectAgeingDataSeries.DataPoints.Add(defectAvgAge8)
+            defectNoneAvgAge.YValue = 0
+            defectAgeingDataSeries.DataPoints.Add(defectNoneAvgAge)
         End If
 
         defectAgeingGraph.Series.Add(defectAgeingDataSeries)
@@ -251,33 +251,33 @@ Public Class ProjectAnalysis
         defectStatusGraph.Height = 200
         defectStatusGraph.Width = 600
         'CHART WILL BE BROKEN DOWN BY DEFECT STATUS. DETERMINE THE SHARE OF DEFECTS IN EACH STATUS AND LABEL IT ACCORDINGLY
-        Dim defectStatusCount1 As Integer = 0
-        Dim defectStatusCount2 As Integer = 0
-        Dim defectStatusCount3 As Integer = 0
-        Dim defectStatusCount4 As Integer = 0
-        Dim defectStatusCount5 As Integer = 0
-        Dim defectStatusCount6 As Integer = 0
-        Dim defectStatusCount7 As Integer = 0
-        Dim defectStatusCount8 As Integer = 0
+        Dim defectNewCount As Integer = 0
+        Dim defectFeedbackCount As Integer = 0
+        Dim defectAcknowledgedCount As Integer = 0
+        Dim defectConfirmedCount As Integer = 0
+        Dim defectAssignedCount As Integer = 0
+        Dim defectResolvedCount As Integer = 0
+        Dim defectPostponedCount As Integer = 0
+        Dim defectClosedCount As Integer = 0
         For Each defect In projectDefects
             'DETERMINE DEFECT STATUS
             Select Case defect.defectStatus
                 Case "New"
-                    defectStatusCount1 = defectStatusCount1 + 1
+                    defectNewCount = defectNewCount + 1
                 Case "Feedback"
-                    defectStatusCount2 = defectStatusCount2 + 1
+                    defectFeedbackCount = defectFeedbackCount + 1
                 Case "Acknowledged"
-                    defectStatusCount3 = defectStatusCount3 + 1
+                    defectAcknowledgedCount = defectAcknowledgedCount + 1
                 Case "Confirmed"
-                    defectStatusCount4 = defectStatusCount4 + 1
+                    defectConfirmedCount = defectConfirmedCount + 1
                 Case "Assigned"
-                    defectStatusCount5 = defectStatusCount5 + 1
+                    defectAssignedCount = defectAssignedCount + 1
                 Case "Resolved"
-                    defectStatusCount6 = defectStatusCount6 + 1
+                    defectResolvedCount = defectResolvedCount + 1
                 Case "Postponed"
-                    defectStatusCount7 = defectStatusCount7 + 1
+                    defectPostponedCount = defectPostponedCount + 1
                 Case "Closed"
-                    defectStatusCount8 = defectStatusCount8 + 1
+                    defectClosedCount = defectClosedCount + 1
             End Select
         Next
         Dim defectStatusDS As New Visifire.Charts.DataSeries
@@ -289,42 +289,42 @@ Public Class ProjectAnalysis
         ' truncated count. For example, 3 "New" defects out of 8 gives 0.375. The denominator
         ' counts every defect, including those whose status matches no case, so the slices then
         ' sum to less than 1.
-        defectStatus1.YValue = defectStatusCount1 / projectDefects.Count
+        defectStatus1.YValue = defectNewCount / projectDefects.Count
         defectStatus1.AxisXLabel = "New"
         defectStatusDS.DataPoints.Add(defectStatus1)
 
         Dim defectStatus2 As New Visifire.Charts.DataPoint
-        defectStatus2.YValue = defectStatusCount2 / projectDefects.Count
+        defectStatus2.YValue = defectFeedbackCount / projectDefects.Count
         defectStatus2.AxisXLabel = "Feedback"
         defectStatusDS.DataPoints.Add(defectStatus2)
 
         Dim defectStatus3 As New Visifire.Charts.DataPoint
-        defectStatus3.YValue = defectStatusCount3 / projectDefects.Count
+        defectStatus3.YValue = defectAcknowledgedCount / projectDefects.Count
         defectStatus3.AxisXLabel = "Acknowledged"
         defectStatusDS.DataPoints.Add(defectStatus3)
 
         Dim defectStatus4 As New Visifire.Charts.DataPoint
-        defectStatus4.YValue = defectStatusCount4 / projectDefects.Count
+        defectStatus4.YValue = defectConfirmedCount / projectDefects.Count
         defectStatus4.AxisXLabel = "Confirmed"
         defectStatusDS.DataPoints.Add(defectStatus4)
 
         Dim defectStatus5 As New Visifire.Charts.DataPoint
-        defectStatus5.YValue = defectStatusCount5 / projectDefects.Count
+        defectStatus5.YValue = defectAssignedCount / projectDefects.Count
         defectStatus5.AxisXLabel = "Assigned"
         defectStatusDS.DataPoints.Add(defectStatus5)
 
         Dim defectStatus6 As New Visifire.Charts.DataPoint
-        defectStatus6.YValue = defectStatusCount6 / projectDefects.Count
+        defectStatus6.YValue = defectResolvedCount / projectDefects.Count
         defectStatus6.AxisXLabel = "Resolved"
         defectStatusDS.DataPoints.Add(defectStatus6)
 
         Dim defectStatus7 As New Visifire.Charts.DataPoint
-        defectStatus7.YValue = defectStatusCount7 / projectDefects.Count
+        defectStatus7.YValue = defectPostponedCount / projectDefects.Count
         defectStatus7.AxisXLabel = "Postponed"
         defectStatusDS.DataPoints.Add(defectStatus7)
 
         Dim defectStatus8 As New Visifire.Charts.DataPoint
-        defectStatus8.YValue = defectStatusCount8 / projectDefects.Count
+        defectStatus8.YValue = defectClosedCount / projectDefects.Count
         defectStatus8.AxisXLabel = "Closed"
         defectStatusDS.DataPoints.Add(defectStatus8)
 
@@ -422,16 +422,16 @@ Public Class ProjectAnalysis
         issueDateGraph.Width = 600
         'CHART WILL BE BROKEN DOWN BY ISSUE CATEGORY. DETERMINE THE AVERAGE DAYS TO PLANNED RESOLUTION BY ISSUE AND LABEL IT ACCORDINGLY
         Dim issueDateDataSeries As New Visifire.Charts.DataSeries
-        Dim issueCount1 As Integer = 0
-        Dim issueCount2 As Integer = 0
-        Dim issueCount3 As Integer = 0
-        Dim issueCount4 As Integer = 0
-        Dim issueCount5 As Integer = 0
-        Dim issueAge1 As Integer = 0
-        Dim issueAge2 As Integer = 0
-        Dim issueAge3 As Integer = 0
-        Dim issueAge4 As Integer = 0
-        Dim issueAge5 As Integer = 0
+        Dim issueCriticalCount As Integer = 0
+        Dim issueMajorCount As Integer = 0
+        Dim issueNormalCount As Integer = 0
+        Dim issueMinorCount As Integer = 0
+        Dim issueWarningCount As Integer = 0
+        Dim issueCriticalAge As Integer = 0
+        Dim issueMajorAge As Integer = 0
+        Dim issueNormalAge As Integer = 0
+        Dim issueMinorAge As Integer = 0
+        Dim issueWarningAge As Integer = 0
         ' Only open issues feed the due-date averages. Categories outside the five listed cases
         ' are ignored here but still counted in the status pie.
         For Each issue In projectIssues
@@ -444,73 +444,73 @@ Public Class ProjectAnalysis
                         ' now to the due date. Overdue issues add negative days, so a category's
                         ' average can be zero or below. For example, one issue due in 10 days and
                         ' one 4 days overdue give (10 + -4) / 2 = 3.
-                        issueAge1 = issueAge1 + DateDiff(DateInterval.Day, Date.Now, issue.issueDueDate)
-                        issueCount1 = issueCount1 + 1
+                        issueCriticalAge = issueCriticalAge + DateDiff(DateInterval.Day, Date.Now, issue.issueDueDate)
+                        issueCriticalCount = issueCriticalCount + 1
                     Case "Major Issue"
-                        issueAge2 = issueAge2 + DateDiff(DateInterval.Day, Date.Now, issue.issueDueDate)
-                        issueCount2 = issueCount2 + 1
+                        issueMajorAge = issueMajorAge + DateDiff(DateInterval.Day, Date.Now, issue.issueDueDate)
+                        issueMajorCount = issueMajorCount + 1
                     Case "Normal Issue"
-                        issueAge3 = issueAge3 + DateDiff(DateInterval.Day, Date.Now, issue.issueDueDate)
-                        issueCount3 = issueCount3 + 1
+                        issueNormalAge = issueNormalAge + DateDiff(DateInterval.Day, Date.Now, issue.issueDueDate)
+                        issueNormalCount = issueNormalCount + 1
                     Case "Minor Issue"
-                        issueAge4 = issueAge4 + DateDiff(DateInterval.Day, Date.Now, issue.issueDueDate)
-                        issueCount4 = issueCount4 + 1
+                        issueMinorAge = issueMinorAge + DateDiff(DateInterval.Day, Date.Now, issue.issueDueDate)
+                        issueMinorCount = issueMinorCount + 1
                     Case "Warning Issue"
-                        issueAge5 = issueAge5 + DateDiff(DateInterval.Day, Date.Now, issue.issueDueDate)
-                        issueCount5 = issueCount5 + 1
+                        issueWarningAge = issueWarningAge + DateDiff(DateInterval.Day, Date.Now, issue.issueDueDate)
+                        issueWarningCount = issueWarningCount + 1
                 End Select
             End If
         Next
-        Dim issueAge1Avg As New Visifire.Charts.DataPoint
-        issueAge1Avg.AxisXLabel = "Critical Issue"
+        Dim issueCriticalAvgAge As New Visifire.Charts.DataPoint
+        issueCriticalAvgAge.AxisXLabel = "Critical Issue"
         ' Each category always gets a point, with 0 when it has no open issues. Because overdue
         ' items can also average to 0, the value alone does not show whether a category is empty.
-        If Not issueCount1 = 0 Then
-            issueAge1Avg.YValue = issueAge1 / issueCount1
-            issueDateDataSeries.DataPoints.Add(issueAge1Avg)
+        If Not issueCriticalCount = 0 Then
+            issueCriticalAvgAge.YValue = issueCriticalAge / issueCriticalCount
+            issueDateDataSeries.DataPoints.Add(issueCriticalAvgAge)
         Else
-            issueAge1Avg.YValue = 0
-            issueDateDataSeries.DataPoints.Add(issueAge1Avg)
+            issueCriticalAvgAge.YValue = 0
+            issueDateDataSeries.DataPoints.Add(issueCriticalAvgAge)
         End If
 
-        Dim issueAge2Avg As New Visifire.Charts.DataPoint
-        issueAge2Avg.AxisXLabel = "Major Issue"
-        If Not issueCount2 = 0 Then
-            issueAge2Avg.YValue = issueAge2 / issueCount2
-            issueDateDataSeries.DataPoints.Add(issueAge2Avg)
+        Dim issueMajorAvgAge As New Visifire.Charts.DataPoint
+        issueMajorAvgAge.AxisXLabel = "Major Issue"
+        If Not issueMajorCount = 0 Then
+            issueMajorAvgAge.YValue = issueMajorAge / issueMajorCount
+            issueDateDataSeries.DataPoints.Add(issueMajorAvgAge)
         Else
-            issueAge2Avg.YValue = 0
-            issueDateDataSeries.DataPoints.Add(issueAge2Avg)
+            issueMajorAvgAge.YValue = 0
+            issueDateDataSeries.DataPoints.Add(issueMajorAvgAge)
         End If
 
-        Dim issueAge3Avg As New Visifire.Charts.DataPoint
-        issueAge3Avg.AxisXLabel = "Normal Issue"
-        If Not issueCount3 = 0 Then
-            issueAge3Avg.YValue = issueAge3 / issueCount3
-            issueDateDataSeries.DataPoints.Add(issueAge3Avg)
+        Dim issueNormalAvgAge As New Visifire.Charts.DataPoint
+        issueNormalAvgAge.AxisXLabel = "Normal Issue"
+        If Not issueNormalCount = 0 Then
+            issueNormalAvgAge.YValue = issueNormalAge / issueNormalCount
+            issueDateDataSeries.DataPoints.Add(issueNormalAvgAge)
         Else
-            issueAge3Avg.YValue = 0
-            issueDateDataSeries.DataPoints.Add(issueAge3Avg)
+            issueNormalAvgAge.YValue = 0
+            issueDateDataSeries.DataPoints.Add(issueNormalAvgAge)
         End If
 
-        Dim issueAge4Avg As New Visifire.Charts.DataPoint
-        issueAge4Avg.AxisXLabel = "Minor Issue"
-        If Not issueCount4 = 0 Then
-            issueAge4Avg.YValue = issueAge4 / issueCount4
-            issueDateDataSeries.DataPoints.Add(issueAge4Avg)
+        Dim issueMinorAvgAge As New Visifire.Charts.DataPoint
+        issueMinorAvgAge.AxisXLabel = "Minor Issue"
+        If Not issueMinorCount = 0 Then
+            issueMinorAvgAge.YValue = issueMinorAge / issueMinorCount
+            issueDateDataSeries.DataPoints.Add(issueMinorAvgAge)
         Else
-            issueAge4Avg.YValue = 0
-            issueDateDataSeries.DataPoints.Add(issueAge4Avg)
+            issueMinorAvgAge.YValue = 0
+            issueDateDataSeries.DataPoints.Add(issueMinorAvgAge)
         End If
 
-        Dim issueAge5Avg As New Visifire.Charts.DataPoint
-        issueAge5Avg.AxisXLabel = "Warning Issue"
-        If Not issueCount5 = 0 Then
-            issueAge5Avg.YValue = issueAge5 / issueCount5
-            issueDateDataSeries.DataPoints.Add(issueAge5Avg)
+        Dim issueWarningAvgAge As New Visifire.Charts.DataPoint
+        issueWarningAvgAge.AxisXLabel = "Warning Issue"
+        If Not issueWarningCount = 0 Then
+            issueWarningAvgAge.YValue = issueWarningAge / issueWarningCount
+            issueDateDataSeries.DataPoints.Add(issueWarningAvgAge)
         Else
-            issueAge5Avg.YValue = 0
-            issueDateDataSeries.DataPoints.Add(issueAge5Avg)
+            issueWarningAvgAge.YValue = 0
+            issueDateDataSeries.DataPoints.Add(issueWarningAvgAge)
         End If
 
         issueDateGraph.Series.Add(issueDateDataSeries)
@@ -659,14 +659,14 @@ Public Class ProjectAnalysis
         riskDateGraph.Width = 600
         'CHART WILL BE BROKEN DOWN BY RISK CATEGORY. DETERMINE THE AVERAGE DAYS TO PLANNED RESOLUTION BY RISK AND LABEL IT ACCORDINGLY
         Dim riskDateDataSeries As New Visifire.Charts.DataSeries
-        Dim riskCount1 As Integer = 0
-        Dim riskCount2 As Integer = 0
-        Dim riskCount3 As Integer = 0
-        Dim riskCount4 As Integer = 0
-        Dim riskAge1 As Integer = 0
-        Dim riskAge2 As Integer = 0
-        Dim riskAge3 As Integer = 0
-        Dim riskAge4 As Integer = 0
+        Dim riskScheduleCount As Integer = 0
+        Dim riskCostCount As Integer = 0
+        Dim riskStaffingCount As Integer = 0
+        Dim riskImplementationCount As Integer = 0
+        Dim riskScheduleAge As Integer = 0
+        Dim riskCostAge As Integer = 0
+        Dim riskStaffingAge As Integer = 0
+        Dim riskImplementationAge As Integer = 0
         ' Only open risks are averaged by category. Risks in unlisted categories are skipped here
         ' but remain in the status pie's denominator.
         For Each risk In projectRisks
@@ -678,60 +678,60 @@ Public Class ProjectAnalysis
                         ' Days run from now to the due date, so overdue risks pull the category
                         ' average down, possibly below zero. For example, risks due in 6 days and
                         ' 2 days overdue give (6 + -2) / 2 = 2.
-                        riskAge1 = riskAge1 + DateDiff(DateInterval.Day, Date.Now, risk.riskDueDate)
-                        riskCount1 = riskCount1 + 1
+                        riskScheduleAge = riskScheduleAge + DateDiff(DateInterval.Day, Date.Now, risk.riskDueDate)
+                        riskScheduleCount = riskScheduleCount + 1
                     Case "Cost Risk"
-                        riskAge2 = riskAge2 + DateDiff(DateInterval.Day, Date.Now, risk.riskDueDate)
-                        riskCount2 = riskCount2 + 1
+                        riskCostAge = riskCostAge + DateDiff(DateInterval.Day, Date.Now, risk.riskDueDate)
+                        riskCostCount = riskCostCount + 1
                     Case "Staffing Risk"
-                        riskAge3 = riskAge3 + DateDiff(DateInterval.Day, Date.Now, risk.riskDueDate)
-                        riskCount3 = riskCount3 + 1
+                        riskStaffingAge = riskStaffingAge + DateDiff(DateInterval.Day, Date.Now, risk.riskDueDate)
+                        riskStaffingCount = riskStaffingCount + 1
                     Case "Implementation Risk"
-                        riskAge4 = riskAge4 + DateDiff(DateInterval.Day, Date.Now, risk.riskDueDate)
-                        riskCount4 = riskCount4 + 1
+                        riskImplementationAge = riskImplementationAge + DateDiff(DateInterval.Day, Date.Now, risk.riskDueDate)
+                        riskImplementationCount = riskImplementationCount + 1
                 End Select
             End If
         Next
-        Dim riskAge1Avg As New Visifire.Charts.DataPoint
-        riskAge1Avg.AxisXLabel = "Schedule Risk"
+        Dim riskScheduleAvgAge As New Visifire.Charts.DataPoint
+        riskScheduleAvgAge.AxisXLabel = "Schedule Risk"
         ' A point is added for every category, with 0 when no open risk falls in it. The four
         ' labels therefore always appear in the same order.
-        If Not riskCount1 = 0 Then
-            riskAge1Avg.YValue = riskAge1 / riskCount1
-            riskDateDataSeries.DataPoints.Add(riskAge1Avg)
+        If Not riskScheduleCount = 0 Then
+            riskScheduleAvgAge.YValue = riskScheduleAge / riskScheduleCount
+            riskDateDataSeries.DataPoints.Add(riskScheduleAvgAge)
         Else
-            riskAge1Avg.YValue = 0
-            riskDateDataSeries.DataPoints.Add(riskAge1Avg)
+            riskScheduleAvgAge.YValue = 0
+            riskDateDataSeries.DataPoints.Add(riskScheduleAvgAge)
         End If
 
-        Dim riskAge2Avg As New Visifire.Charts.DataPoint
-        riskAge2Avg.AxisXLabel = "Cost Risk"
-        If Not riskCount2 = 0 Then
-            riskAge2Avg.YValue = riskAge2 / riskCount2
-            riskDateDataSeries.DataPoints.Add(riskAge2Avg)
+        Dim riskCostAvgAge As New Visifire.Charts.DataPoint
+        riskCostAvgAge.AxisXLabel = "Cost Risk"
+        If Not riskCostCount = 0 Then
+            riskCostAvgAge.YValue = riskCostAge / riskCostCount
+            riskDateDataSeries.DataPoints.Add(riskCostAvgAge)
         Else
-            riskAge2Avg.YValue = 0
-            riskDateDataSeries.DataPoints.Add(riskAge2Avg)
+            riskCostAvgAge.YValue = 0
+            riskDateDataSeries.DataPoints.Add(riskCostAvgAge)
         End If
 
-        Dim riskAge3Avg As New Visifire.Charts.DataPoint
-        riskAge3Avg.AxisXLabel = "Staffing Risk"
-        If Not riskCount3 = 0 Then
-            riskAge3Avg.YValue = riskAge3 / riskCount3
-            riskDateDataSeries.DataPoints.Add(riskAge3Avg)
+        Dim riskStaffingAvgAge As New Visifire.Charts.DataPoint
+        riskStaffingAvgAge.AxisXLabel = "Staffing Risk"
+        If Not riskStaffingCount = 0 Then
+            riskStaffingAvgAge.YValue = riskStaffingAge / riskStaffingCount
+            riskDateDataSeries.DataPoints.Add(riskStaffingAvgAge)
         Else
-            riskAge3Avg.YValue = 0
-            riskDateDataSeries.DataPoints.Add(riskAge3Avg)
+            riskStaffingAvgAge.YValue = 0
+            riskDateDataSeries.DataPoints.Add(riskStaffingAvgAge)
         End If
 
-        Dim riskAge4Avg As New Visifire.Charts.DataPoint
-        riskAge4Avg.AxisXLabel = "Implementation Risk"
-        If Not riskCount4 = 0 Then
-            riskAge4Avg.YValue = riskAge4 / riskCount4
-            riskDateDataSeries.DataPoints.Add(riskAge4Avg)
+        Dim riskImplementationAvgAge As New Visifire.Charts.DataPoint
+        riskImplementationAvgAge.AxisXLabel = "Implementation Risk"
+        If Not riskImplementationCount = 0 Then
+            riskImplementationAvgAge.YValue = riskImplementationAge / riskImplementationCount
+            riskDateDataSeries.DataPoints.Add(riskImplementationAvgAge)
         Else
-            riskAge4Avg.YValue = 0
-            riskDateDataSeries.DataPoints.Add(riskAge4Avg)
+            riskImplementationAvgAge.YValue = 0
+            riskDateDataSeries.DataPoints.Add(riskImplementationAvgAge)
         End If
 
         riskDateGraph.Series.Add(riskDateDataSeries)

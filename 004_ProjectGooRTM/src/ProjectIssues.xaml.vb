@@ -56,12 +56,12 @@ Public Class ProjectIssues
 
         projectIssuesDataGrid.Items.GroupDescriptions.Add(groupDescription)
 
-        Dim sortDesciption As New SortDescription
+        Dim sortDescription As New SortDescription
 
-        sortDesciption.PropertyName = "issuePriority"
-        sortDesciption.Direction = ListSortDirection.Ascending
+        sortDescription.PropertyName = "issuePriority"
+        sortDescription.Direction = ListSortDirection.Ascending
 
-        projectIssuesDataGrid.Items.SortDescriptions.Add(sortDesciption)
+        projectIssuesDataGrid.Items.SortDescriptions.Add(sortDescription)
 
         projectIssuesDataGrid.ItemsSource = _projectIssues
 

@@ -147,7 +147,7 @@ Public Class ProjectRisks
 
         ' Create an Empty List and fill it with appropriate TaskItems
         ' Deselect the Previously Selected Risk's Task (if applicable)
-        Dim previousSelectedTasks As New List(Of TaskItem)
+        Dim tasksImpacted As New List(Of TaskItem)
 
         For Each risk As RiskItem In _projectRisks
             ' Risks with no linked task are skipped.
@@ -157,12 +157,12 @@ Public Class ProjectRisks
                 ' "g1" and name "Build". A value without "|" makes index 1 throw.
                 task.taskGuid = Split(risk.riskTaskID, "|")(0).Trim
                 task.taskName = Split(risk.riskTaskID, "|")(1).Trim
-                previousSelectedTasks.Add(task)
+                tasksImpacted.Add(task)
             End If
         Next
         ' "ColorAutomatic" resets the tasks to their default colour. The Show button uses
         ' "Fuchsia" instead.
-        projectManager.HighlightTasks(ListSorter.findTaskItemPosition(previousSelectedTasks), "ColorAutomatic")
+        projectManager.HighlightTasks(ListSorter.findTaskItemPosition(tasksImpacted), "ColorAutomatic")
 
     End Sub
 
@@ -171,17 +171,17 @@ Public Class ProjectRisks
 
         ' Create an Empty List and fill it with appropriate TaskItems
         ' Deselect ALL of the Displayed Risks Task 
-        Dim previousSelectedTasks As New List(Of TaskItem)
+        Dim tasksImpacted As New List(Of TaskItem)
 
         For Each risk As RiskItem In _projectRisks
             If Not String.IsNullOrEmpty(risk.riskTaskID) Then
                 Dim task As TaskItem = New TaskItem
                 task.taskGuid = Split(risk.riskTaskID, "|")(0).Trim
                 task.taskName = Split(risk.riskTaskID, "|")(1).Trim
-                previousSelectedTasks.Add(task)
+                tasksImpacted.Add(task)
             End If
         Next
-        projectManager.HighlightTasks(ListSorter.findTaskItemPosition(previousSelectedTasks), "ColorAutomatic")
+        projectManager.HighlightTasks(ListSorter.findTaskItemPosition(tasksImpacted), "ColorAutomatic")
     End Sub
 
     Private Sub showImpactedTaskRiskButton_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles showImpactedTaskRiskButton.Click
@@ -189,17 +189,17 @@ Public Class ProjectRisks
 
         ' Create an Empty List and fill it with appropriate TaskItems
         ' Highlight ALL of the Displayed Risks Task 
-        Dim previousSelectedTasks As New List(Of TaskItem)
+        Dim tasksImpacted As New List(Of TaskItem)
 
         For Each risk As RiskItem In _projectRisks
             If Not String.IsNullOrEmpty(risk.riskTaskID) Then
                 Dim task As TaskItem = New TaskItem
                 task.taskGuid = Split(risk.riskTaskID, "|")(0).Trim
                 task.taskName = Split(risk.riskTaskID, "|")(1).Trim
-                previousSelectedTasks.Add(task)
+                tasksImpacted.Add(task)
             End If
         Next
-        projectManager.HighlightTasks(ListSorter.findTaskItemPosition(previousSelectedTasks), "Fuchsia")
+        projectManager.HighlightTasks(ListSorter.findTaskItemPosition(tasksImpacted), "Fuchsia")
     End Sub
 
     Private Sub discussProjectRiskButton_Click(sender As Object, e As RoutedEventArgs) Handles discussProjectRiskButton.Click

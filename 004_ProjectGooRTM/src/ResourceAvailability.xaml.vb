@@ -37,12 +37,12 @@ Public Class ResourceAvailability
         Dim workingDayStartHours As Integer = Split(workingDayStartTimeComboBox.Text, ":")(0)
         Dim workingDayStartMinutes As Integer = Split(workingDayStartTimeComboBox.Text, ":")(1)
         Dim dateList As New List(Of Date)
-        Dim tempStartDate As Date = startDate
+        Dim currentDate As Date = startDate
         ' Both ends are included: the 1st to the 3rd gives three days, and an end before the start
         ' gives none.
-        While tempStartDate <= endDate
-            dateList.Add(tempStartDate)
-            tempStartDate = tempStartDate.AddDays(1)
+        While currentDate <= endDate
+            dateList.Add(currentDate)
+            currentDate = currentDate.AddDays(1)
         End While
         Try
             assignments = availabilityManager.GetAssignments(startDate, endDate)

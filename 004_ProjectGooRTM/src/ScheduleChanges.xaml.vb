@@ -15,11 +15,11 @@ Partial Public Class ScheduleChanges : Inherits System.Windows.Window
         InitializeComponent()
 
         Dim ProjectManager As New ProjectManager
-        Dim ScheduleChange As New ScheduleChangeManager
+        Dim scheduleChangeManager As New ScheduleChangeManager
         Dim ScheduleChangeList As List(Of ScheduleChangeItem)
 
         Try
-            ScheduleChangeList = ScheduleChange.GetItems(ProjectManager.GetActiveProject)
+            ScheduleChangeList = scheduleChangeManager.GetItems(ProjectManager.GetActiveProject)
         Catch ex As Exception
             MessageBox.Show("Retrieving Schedule Changes Has Failed. Please Review The Message Below And Try Again." & System.Environment.NewLine & System.Environment.NewLine & ex.Message, "Retrieving Schedule Changes Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
             Dispatcher.BeginInvoke(New Action(AddressOf Me.Close))
@@ -36,13 +36,13 @@ Partial Public Class ScheduleChanges : Inherits System.Windows.Window
             schedulechangeitem.TaskPosition = CStr(taskitem.taskPosition)
         Next
 
-        Dim grpstat As New Xceed.Wpf.DataGrid.DataGridGroupDescription
-        grpstat.PropertyName = "Status"
-        Dim groupstat As New Xceed.Wpf.DataGrid.GroupConfiguration
+        Dim statusGroupDesc As New Xceed.Wpf.DataGrid.DataGridGroupDescription
+        statusGroupDesc.PropertyName = "Status"
+        Dim statusGroupConfig As New Xceed.Wpf.DataGrid.GroupConfiguration
         ' Each status group opens expanded, so every change is visible at first.
-        groupstat.InitiallyExpanded = True
-        grpstat.GroupConfiguration = groupstat
-        scheduleChangesDataGrid.Items.GroupDescriptions.Add(grpstat)
+        statusGroupConfig.InitiallyExpanded = True
+        statusGroupDesc.GroupConfiguration = statusGroupConfig
+        scheduleChangesDataGrid.Items.GroupDescriptions.Add(statusGroupDesc)
 
         ' Sort keys apply in the order added: status, then owner, then newest EnteredDate first.
         ' Of two changes with the same status and owner, the later entry is listed on top.
@@ -65,7 +65,7 @@ Partial Public Class ScheduleChanges : Inherits System.Windows.Window
 
     End Sub
 
-    Private Sub editPortfolioIssuesButton_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles editScheduleChangeButton.Click
+    Private Sub editScheduleChangeButton_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles editScheduleChangeButton.Click
 
         ' SelectedItem is Nothing when no row is selected, which the check below handles.
         Dim selecteditem As ScheduleChangeItem = scheduleChangesDataGrid.SelectedItem
@@ -91,10 +91,10 @@ Partial Public Class ScheduleChanges : Inherits System.Windows.Window
         scheduleChangesDataGrid.ItemsSource = Nothing
 
         Dim ProjectManager As New ProjectManager
-        Dim ScheduleChange As New ScheduleChangeManager
+        Dim scheduleChangeManager As New ScheduleChangeManager
         Dim ScheduleChangeList As New List(Of ScheduleChangeItem)
         Try
-            ScheduleChangeList = ScheduleChange.GetItems(ProjectManager.GetActiveProject)
+            ScheduleChangeList = scheduleChangeManager.GetItems(ProjectManager.GetActiveProject)
         Catch ex As Exception
             MessageBox.Show("Retrieving Schedule Changes Has Failed. Please Review The Message Below And Try Again." & System.Environment.NewLine & System.Environment.NewLine & ex.Message, "Retrieving Schedule Changes Failed", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.DefaultDesktopOnly)
         End Try
@@ -115,10 +115,10 @@ Partial Public Class ScheduleChanges : Inherits System.Windows.Window
         If selecteditem IsNot Nothing Then
             ' Discussion gets the change's ID with the kind "ScheduleChange". The task window
             ' passes "Task" instead.
-            Dim schedulechangeiid As String = selecteditem.ID
+            Dim scheduleChangeId As String = selecteditem.ID
 
             'Let's launch our discussion!
-            Dim discussion As New Discussion(schedulechangeiid, "ScheduleChange")
+            Dim discussion As New Discussion(scheduleChangeId, "ScheduleChange")
             discussion.ShowDialog()
 
         Else

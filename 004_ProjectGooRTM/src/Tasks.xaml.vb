@@ -26,13 +26,13 @@ Public Class Tasks
         ' view.
         projectTasksDataGrid.ItemsSource = tasklist
 
-        Dim grpclient As New Xceed.Wpf.DataGrid.DataGridGroupDescription
-        grpclient.PropertyName = "ProjectName"
+        Dim projectNameGroup As New Xceed.Wpf.DataGrid.DataGridGroupDescription
+        projectNameGroup.PropertyName = "ProjectName"
 
-        Dim grpproject As New Xceed.Wpf.DataGrid.DataGridGroupDescription
-        grpproject.PropertyName = "projName"
+        Dim projNameGroup As New Xceed.Wpf.DataGrid.DataGridGroupDescription
+        projNameGroup.PropertyName = "projName"
 
-        projectTasksDataGrid.Items.GroupDescriptions.Add(grpclient)
+        projectTasksDataGrid.Items.GroupDescriptions.Add(projectNameGroup)
 
         Dim SortDescription As New System.ComponentModel.SortDescription()
         SortDescription.PropertyName = "StartTime"
@@ -54,8 +54,8 @@ Public Class Tasks
             Dim tguid As String = selectedtaskitem.taskGuid
 
             'Let's launch our discussion!
-            Dim defectdiscussion As New Discussion(tguid, "Task")
-            defectdiscussion.ShowDialog()
+            Dim taskDiscussion As New Discussion(tguid, "Task")
+            taskDiscussion.ShowDialog()
 
         Else
             MessageBox.Show("Please Select A Task To Discuss Before Selecting 'Discuss'.", "No Task Selected", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)

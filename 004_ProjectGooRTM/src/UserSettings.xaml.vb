@@ -50,10 +50,10 @@ Public Class UserSettings
 
     '' Sub to save user settings
     Private Sub userSettingsSaveButton_Click(sender As Object, e As RoutedEventArgs) Handles userSettingsSaveButton.Click
-        Dim int_temp_port As Integer
+        Dim parsedPort As Integer
         ' TryParse fails on an empty box as well, so a missing port is reported here as
         ' non-numeric. Any Int32, such as 0 or 99999, passes.
-        If Int32.TryParse(Me.smtpPortTextBox.Text, int_temp_port) = 0 Then
+        If Int32.TryParse(Me.smtpPortTextBox.Text, parsedPort) = 0 Then
             System.Windows.Forms.MessageBox.Show("SMTP Port Requires Numeric Values. Please Enter A Numeric Value For The Port", "Only Numeric Values Allowed", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Stop, System.Windows.Forms.MessageBoxDefaultButton.Button1, System.Windows.Forms.MessageBoxOptions.DefaultDesktopOnly)
 
         Else

@@ -16,20 +16,20 @@ Public Class NewIssue
         newissuePriorityComboBox.ItemsSource = My.Settings.issuePriority
 
         'populate relations fields
-        Dim pm As New PortfolioManager
-        Dim projects As List(Of PortfolioItem) = pm.GetItems("", True)
+        Dim portfolioManager As New PortfolioManager
+        Dim projects As List(Of PortfolioItem) = portfolioManager.GetItems("", True)
         newissueProjectNameComboBox.ItemsSource = projects
 
-        Dim rm As New ResourceManager
-        Dim resources As List(Of ResourceItem) = rm.GetItems(True)
+        Dim resourceManager As New ResourceManager
+        Dim resources As List(Of ResourceItem) = resourceManager.GetItems(True)
         newissueReporterNameComboBox.ItemsSource = resources
         newissueOwnerComboBox.ItemsSource = resources
 
         'Populate task linking field
-        Dim timp = New ProjectManager
-        If String.IsNullOrEmpty(timp.GetActiveProject) = False Then
+        Dim projectManager = New ProjectManager
+        If String.IsNullOrEmpty(projectManager.GetActiveProject) = False Then
             'project is set, populate task list
-            Dim tasks As List(Of TaskItem) = timp.GetAllTasks
+            Dim tasks As List(Of TaskItem) = projectManager.GetAllTasks
             newissueTaskLinkComboBox.ItemsSource = tasks
         Else
             ' With no active project, no task can be picked, so the link box holds only what the
@@ -83,8 +83,8 @@ Public Class NewIssue
 
             'save
             Try
-                Dim im As New IssueManager
-                im.SaveItem(_newIssueItem)
+                Dim issueManager As New IssueManager
+                issueManager.SaveItem(_newIssueItem)
 
                 'Close new report once complete
                 Me.Close()
