@@ -92,7 +92,7 @@ Public Class EditDocument
                 Dim sharedResource As ResourceItem = ListSorter.findResourceItemByEmail(sharedEmail, combinedResourceList)
                 ' Emails with no entry in the offered list, such as the administrator's, stay
                 ' unselected and are not part of the list that gets saved.
-                If Not sharedResource Is Nothing Then editDocumentSharedWithListBox.SelectedItems.Add(ListSorter.findResourceItemByEmail(sharedEmail, combinedResourceList))
+                If Not sharedResource Is Nothing Then editDocumentSharedWithListBox.SelectedItems.Add(sharedResource)
             Next
 
             '********************************************************************
